@@ -1,0 +1,415 @@
+<Global.Microsoft.VisualBasic.CompilerServices.DesignerGenerated()> _
+Partial Class FormMostraRisultatiAnalisi
+    Inherits System.Windows.Forms.UserControl
+
+    'UserControl esegue l'override del metodo Dispose per pulire l'elenco dei componenti.
+    <System.Diagnostics.DebuggerNonUserCode()> _
+    Protected Overrides Sub Dispose(ByVal disposing As Boolean)
+        Try
+            If disposing AndAlso components IsNot Nothing Then
+                components.Dispose()
+            End If
+        Finally
+            MyBase.Dispose(disposing)
+        End Try
+    End Sub
+
+    'Richiesto da Progettazione Windows Form
+    Private components As System.ComponentModel.IContainer
+
+    'NOTA: la procedura che segue è richiesta da Progettazione Windows Form
+    'Può essere modificata in Progettazione Windows Form.  
+    'Non modificarla con l'editor del codice.
+    <System.Diagnostics.DebuggerStepThrough()> _
+    Private Sub InitializeComponent()
+        Dim DataGridViewCellStyle1 As System.Windows.Forms.DataGridViewCellStyle = New System.Windows.Forms.DataGridViewCellStyle()
+        Dim DataGridViewCellStyle2 As System.Windows.Forms.DataGridViewCellStyle = New System.Windows.Forms.DataGridViewCellStyle()
+        Me.TreeView1 = New System.Windows.Forms.TreeView()
+        Me.RichTextBox1 = New System.Windows.Forms.RichTextBox()
+        Me.ButtonOpenReport = New System.Windows.Forms.Button()
+        Me.TextBoxNomeTracciato = New System.Windows.Forms.TextBox()
+        Me.Label1 = New System.Windows.Forms.Label()
+        Me.ButtonRefreshReport = New System.Windows.Forms.Button()
+        Me.ComboTratte = New System.Windows.Forms.ComboBox()
+        Me.Label2 = New System.Windows.Forms.Label()
+        Me.ButtonInsertTable = New System.Windows.Forms.Button()
+        Me.lblTipoEnt = New System.Windows.Forms.Label()
+        Me.GroupBox1 = New System.Windows.Forms.GroupBox()
+        Me.dgProgressive = New System.Windows.Forms.DataGridView()
+        Me.Dato = New System.Windows.Forms.DataGridViewTextBoxColumn()
+        Me.Valore = New System.Windows.Forms.DataGridViewTextBoxColumn()
+        Me.GroupBox2 = New System.Windows.Forms.GroupBox()
+        Me.dgEdit = New System.Windows.Forms.DataGridView()
+        Me.Dato1 = New System.Windows.Forms.DataGridViewTextBoxColumn()
+        Me.Valore1 = New System.Windows.Forms.DataGridViewTextBoxColumn()
+        Me.salva = New System.Windows.Forms.DataGridViewButtonColumn()
+        Me.GroupBox3 = New System.Windows.Forms.GroupBox()
+        Me.dgVerifiche = New System.Windows.Forms.DataGridView()
+        Me.DataGridViewTextBoxColumn1 = New System.Windows.Forms.DataGridViewTextBoxColumn()
+        Me.DataGridViewTextBoxColumn2 = New System.Windows.Forms.DataGridViewTextBoxColumn()
+        Me.Min = New System.Windows.Forms.DataGridViewTextBoxColumn()
+        Me.Max = New System.Windows.Forms.DataGridViewTextBoxColumn()
+        Me.lblRanghi = New System.Windows.Forms.Label()
+        Me.ComboRanghi = New System.Windows.Forms.ComboBox()
+        Me.GroupBox1.SuspendLayout()
+        CType(Me.dgProgressive, System.ComponentModel.ISupportInitialize).BeginInit()
+        Me.GroupBox2.SuspendLayout()
+        CType(Me.dgEdit, System.ComponentModel.ISupportInitialize).BeginInit()
+        Me.GroupBox3.SuspendLayout()
+        CType(Me.dgVerifiche, System.ComponentModel.ISupportInitialize).BeginInit()
+        Me.SuspendLayout()
+        '
+        'TreeView1
+        '
+        Me.TreeView1.BorderStyle = System.Windows.Forms.BorderStyle.FixedSingle
+        Me.TreeView1.Location = New System.Drawing.Point(8, 133)
+        Me.TreeView1.Name = "TreeView1"
+        Me.TreeView1.Size = New System.Drawing.Size(355, 689)
+        Me.TreeView1.TabIndex = 1
+        '
+        'RichTextBox1
+        '
+        Me.RichTextBox1.Anchor = CType(((System.Windows.Forms.AnchorStyles.Top Or System.Windows.Forms.AnchorStyles.Bottom) _
+            Or System.Windows.Forms.AnchorStyles.Left), System.Windows.Forms.AnchorStyles)
+        Me.RichTextBox1.BackColor = System.Drawing.SystemColors.Window
+        Me.RichTextBox1.BorderStyle = System.Windows.Forms.BorderStyle.None
+        Me.RichTextBox1.Location = New System.Drawing.Point(32, 609)
+        Me.RichTextBox1.Margin = New System.Windows.Forms.Padding(1, 2, 1, 2)
+        Me.RichTextBox1.Name = "RichTextBox1"
+        Me.RichTextBox1.ReadOnly = True
+        Me.RichTextBox1.Size = New System.Drawing.Size(309, 86)
+        Me.RichTextBox1.TabIndex = 3
+        Me.RichTextBox1.Text = ""
+        Me.RichTextBox1.Visible = False
+        '
+        'ButtonOpenReport
+        '
+        Me.ButtonOpenReport.Location = New System.Drawing.Point(539, 9)
+        Me.ButtonOpenReport.Name = "ButtonOpenReport"
+        Me.ButtonOpenReport.Size = New System.Drawing.Size(125, 30)
+        Me.ButtonOpenReport.TabIndex = 4
+        Me.ButtonOpenReport.Text = "Apre Report"
+        Me.ButtonOpenReport.UseVisualStyleBackColor = True
+        '
+        'TextBoxNomeTracciato
+        '
+        Me.TextBoxNomeTracciato.BackColor = System.Drawing.SystemColors.Window
+        Me.TextBoxNomeTracciato.BorderStyle = System.Windows.Forms.BorderStyle.None
+        Me.TextBoxNomeTracciato.Font = New System.Drawing.Font("Microsoft Sans Serif", 10.0!, System.Drawing.FontStyle.Bold, System.Drawing.GraphicsUnit.Point, CType(0, Byte))
+        Me.TextBoxNomeTracciato.Location = New System.Drawing.Point(8, 32)
+        Me.TextBoxNomeTracciato.Name = "TextBoxNomeTracciato"
+        Me.TextBoxNomeTracciato.ReadOnly = True
+        Me.TextBoxNomeTracciato.Size = New System.Drawing.Size(353, 19)
+        Me.TextBoxNomeTracciato.TabIndex = 5
+        '
+        'Label1
+        '
+        Me.Label1.AutoSize = True
+        Me.Label1.Location = New System.Drawing.Point(4, 9)
+        Me.Label1.Name = "Label1"
+        Me.Label1.Size = New System.Drawing.Size(69, 20)
+        Me.Label1.TabIndex = 6
+        Me.Label1.Text = "Tracciato"
+        '
+        'ButtonRefreshReport
+        '
+        Me.ButtonRefreshReport.Location = New System.Drawing.Point(389, 9)
+        Me.ButtonRefreshReport.Name = "ButtonRefreshReport"
+        Me.ButtonRefreshReport.Size = New System.Drawing.Size(144, 30)
+        Me.ButtonRefreshReport.TabIndex = 7
+        Me.ButtonRefreshReport.Text = "Aggiorna Report"
+        Me.ButtonRefreshReport.UseVisualStyleBackColor = True
+        '
+        'ComboTratte
+        '
+        Me.ComboTratte.DropDownStyle = System.Windows.Forms.ComboBoxStyle.DropDownList
+        Me.ComboTratte.Font = New System.Drawing.Font("Microsoft Sans Serif", 8.0!, System.Drawing.FontStyle.Regular, System.Drawing.GraphicsUnit.Point, CType(0, Byte))
+        Me.ComboTratte.FormattingEnabled = True
+        Me.ComboTratte.Location = New System.Drawing.Point(8, 89)
+        Me.ComboTratte.Margin = New System.Windows.Forms.Padding(4, 5, 4, 5)
+        Me.ComboTratte.Name = "ComboTratte"
+        Me.ComboTratte.Size = New System.Drawing.Size(260, 24)
+        Me.ComboTratte.TabIndex = 8
+        '
+        'Label2
+        '
+        Me.Label2.AutoSize = True
+        Me.Label2.Location = New System.Drawing.Point(4, 64)
+        Me.Label2.Name = "Label2"
+        Me.Label2.Size = New System.Drawing.Size(47, 20)
+        Me.Label2.TabIndex = 9
+        Me.Label2.Text = "Tratta"
+        '
+        'ButtonInsertTable
+        '
+        Me.ButtonInsertTable.Location = New System.Drawing.Point(670, 9)
+        Me.ButtonInsertTable.Name = "ButtonInsertTable"
+        Me.ButtonInsertTable.Size = New System.Drawing.Size(125, 30)
+        Me.ButtonInsertTable.TabIndex = 10
+        Me.ButtonInsertTable.Text = "Inserisce Tabella"
+        Me.ButtonInsertTable.UseVisualStyleBackColor = True
+        '
+        'lblTipoEnt
+        '
+        Me.lblTipoEnt.Anchor = CType((System.Windows.Forms.AnchorStyles.Top Or System.Windows.Forms.AnchorStyles.Right), System.Windows.Forms.AnchorStyles)
+        Me.lblTipoEnt.Font = New System.Drawing.Font("Segoe UI", 12.0!, System.Drawing.FontStyle.Regular, System.Drawing.GraphicsUnit.Point, CType(0, Byte))
+        Me.lblTipoEnt.ImageAlign = System.Drawing.ContentAlignment.MiddleRight
+        Me.lblTipoEnt.Location = New System.Drawing.Point(582, 41)
+        Me.lblTipoEnt.Name = "lblTipoEnt"
+        Me.lblTipoEnt.Size = New System.Drawing.Size(410, 28)
+        Me.lblTipoEnt.TabIndex = 11
+        Me.lblTipoEnt.Text = "Tipo entità"
+        Me.lblTipoEnt.TextAlign = System.Drawing.ContentAlignment.MiddleRight
+        '
+        'GroupBox1
+        '
+        Me.GroupBox1.Anchor = CType(((System.Windows.Forms.AnchorStyles.Top Or System.Windows.Forms.AnchorStyles.Left) _
+            Or System.Windows.Forms.AnchorStyles.Right), System.Windows.Forms.AnchorStyles)
+        Me.GroupBox1.Controls.Add(Me.dgProgressive)
+        Me.GroupBox1.Location = New System.Drawing.Point(389, 72)
+        Me.GroupBox1.Name = "GroupBox1"
+        Me.GroupBox1.Size = New System.Drawing.Size(603, 297)
+        Me.GroupBox1.TabIndex = 12
+        Me.GroupBox1.TabStop = False
+        Me.GroupBox1.Text = "Dati geometrici"
+        '
+        'dgProgressive
+        '
+        Me.dgProgressive.AllowUserToAddRows = False
+        Me.dgProgressive.AllowUserToDeleteRows = False
+        Me.dgProgressive.Anchor = CType(((System.Windows.Forms.AnchorStyles.Top Or System.Windows.Forms.AnchorStyles.Left) _
+            Or System.Windows.Forms.AnchorStyles.Right), System.Windows.Forms.AnchorStyles)
+        Me.dgProgressive.ColumnHeadersHeightSizeMode = System.Windows.Forms.DataGridViewColumnHeadersHeightSizeMode.AutoSize
+        Me.dgProgressive.Columns.AddRange(New System.Windows.Forms.DataGridViewColumn() {Me.Dato, Me.Valore})
+        DataGridViewCellStyle1.Alignment = System.Windows.Forms.DataGridViewContentAlignment.MiddleLeft
+        DataGridViewCellStyle1.BackColor = System.Drawing.SystemColors.InactiveCaption
+        DataGridViewCellStyle1.Font = New System.Drawing.Font("Segoe UI", 9.0!)
+        DataGridViewCellStyle1.ForeColor = System.Drawing.SystemColors.ControlText
+        DataGridViewCellStyle1.SelectionBackColor = System.Drawing.SystemColors.Highlight
+        DataGridViewCellStyle1.SelectionForeColor = System.Drawing.SystemColors.HighlightText
+        DataGridViewCellStyle1.WrapMode = System.Windows.Forms.DataGridViewTriState.[False]
+        Me.dgProgressive.DefaultCellStyle = DataGridViewCellStyle1
+        Me.dgProgressive.Location = New System.Drawing.Point(6, 26)
+        Me.dgProgressive.Name = "dgProgressive"
+        Me.dgProgressive.ReadOnly = True
+        Me.dgProgressive.RowHeadersVisible = False
+        Me.dgProgressive.RowHeadersWidth = 51
+        Me.dgProgressive.SelectionMode = System.Windows.Forms.DataGridViewSelectionMode.CellSelect
+        Me.dgProgressive.Size = New System.Drawing.Size(591, 265)
+        Me.dgProgressive.TabIndex = 1
+        '
+        'Dato
+        '
+        Me.Dato.HeaderText = "Dato"
+        Me.Dato.MinimumWidth = 6
+        Me.Dato.Name = "Dato"
+        Me.Dato.ReadOnly = True
+        Me.Dato.Width = 200
+        '
+        'Valore
+        '
+        Me.Valore.HeaderText = "Valore"
+        Me.Valore.MinimumWidth = 6
+        Me.Valore.Name = "Valore"
+        Me.Valore.ReadOnly = True
+        Me.Valore.Width = 250
+        '
+        'GroupBox2
+        '
+        Me.GroupBox2.Anchor = CType(((System.Windows.Forms.AnchorStyles.Top Or System.Windows.Forms.AnchorStyles.Left) _
+            Or System.Windows.Forms.AnchorStyles.Right), System.Windows.Forms.AnchorStyles)
+        Me.GroupBox2.Controls.Add(Me.dgEdit)
+        Me.GroupBox2.Location = New System.Drawing.Point(389, 375)
+        Me.GroupBox2.Name = "GroupBox2"
+        Me.GroupBox2.Size = New System.Drawing.Size(603, 95)
+        Me.GroupBox2.TabIndex = 13
+        Me.GroupBox2.TabStop = False
+        Me.GroupBox2.Text = "Dati editabili"
+        '
+        'dgEdit
+        '
+        Me.dgEdit.AllowUserToAddRows = False
+        Me.dgEdit.AllowUserToDeleteRows = False
+        Me.dgEdit.Anchor = CType(((System.Windows.Forms.AnchorStyles.Top Or System.Windows.Forms.AnchorStyles.Left) _
+            Or System.Windows.Forms.AnchorStyles.Right), System.Windows.Forms.AnchorStyles)
+        Me.dgEdit.ColumnHeadersHeightSizeMode = System.Windows.Forms.DataGridViewColumnHeadersHeightSizeMode.AutoSize
+        Me.dgEdit.Columns.AddRange(New System.Windows.Forms.DataGridViewColumn() {Me.Dato1, Me.Valore1, Me.salva})
+        Me.dgEdit.Location = New System.Drawing.Point(6, 26)
+        Me.dgEdit.Name = "dgEdit"
+        Me.dgEdit.RowHeadersVisible = False
+        Me.dgEdit.RowHeadersWidth = 51
+        Me.dgEdit.SelectionMode = System.Windows.Forms.DataGridViewSelectionMode.CellSelect
+        Me.dgEdit.Size = New System.Drawing.Size(591, 63)
+        Me.dgEdit.TabIndex = 0
+        '
+        'Dato1
+        '
+        Me.Dato1.HeaderText = "Dato"
+        Me.Dato1.MinimumWidth = 6
+        Me.Dato1.Name = "Dato1"
+        Me.Dato1.Width = 200
+        '
+        'Valore1
+        '
+        Me.Valore1.HeaderText = "Valore"
+        Me.Valore1.MinimumWidth = 6
+        Me.Valore1.Name = "Valore1"
+        Me.Valore1.Width = 250
+        '
+        'salva
+        '
+        Me.salva.HeaderText = ""
+        Me.salva.MinimumWidth = 6
+        Me.salva.Name = "salva"
+        Me.salva.Width = 125
+        '
+        'GroupBox3
+        '
+        Me.GroupBox3.Anchor = CType(((System.Windows.Forms.AnchorStyles.Top Or System.Windows.Forms.AnchorStyles.Left) _
+            Or System.Windows.Forms.AnchorStyles.Right), System.Windows.Forms.AnchorStyles)
+        Me.GroupBox3.Controls.Add(Me.dgVerifiche)
+        Me.GroupBox3.Location = New System.Drawing.Point(389, 476)
+        Me.GroupBox3.Name = "GroupBox3"
+        Me.GroupBox3.Size = New System.Drawing.Size(603, 346)
+        Me.GroupBox3.TabIndex = 14
+        Me.GroupBox3.TabStop = False
+        Me.GroupBox3.Text = "Verifiche"
+        '
+        'dgVerifiche
+        '
+        Me.dgVerifiche.AllowUserToAddRows = False
+        Me.dgVerifiche.AllowUserToDeleteRows = False
+        Me.dgVerifiche.Anchor = CType(((System.Windows.Forms.AnchorStyles.Top Or System.Windows.Forms.AnchorStyles.Left) _
+            Or System.Windows.Forms.AnchorStyles.Right), System.Windows.Forms.AnchorStyles)
+        Me.dgVerifiche.ColumnHeadersHeightSizeMode = System.Windows.Forms.DataGridViewColumnHeadersHeightSizeMode.AutoSize
+        Me.dgVerifiche.Columns.AddRange(New System.Windows.Forms.DataGridViewColumn() {Me.DataGridViewTextBoxColumn1, Me.DataGridViewTextBoxColumn2, Me.Min, Me.Max})
+        DataGridViewCellStyle2.Alignment = System.Windows.Forms.DataGridViewContentAlignment.MiddleLeft
+        DataGridViewCellStyle2.BackColor = System.Drawing.SystemColors.InactiveCaption
+        DataGridViewCellStyle2.Font = New System.Drawing.Font("Segoe UI", 9.0!)
+        DataGridViewCellStyle2.ForeColor = System.Drawing.SystemColors.ControlText
+        DataGridViewCellStyle2.SelectionBackColor = System.Drawing.SystemColors.Highlight
+        DataGridViewCellStyle2.SelectionForeColor = System.Drawing.SystemColors.HighlightText
+        DataGridViewCellStyle2.WrapMode = System.Windows.Forms.DataGridViewTriState.[False]
+        Me.dgVerifiche.DefaultCellStyle = DataGridViewCellStyle2
+        Me.dgVerifiche.Location = New System.Drawing.Point(6, 26)
+        Me.dgVerifiche.MultiSelect = False
+        Me.dgVerifiche.Name = "dgVerifiche"
+        Me.dgVerifiche.ReadOnly = True
+        Me.dgVerifiche.RowHeadersVisible = False
+        Me.dgVerifiche.RowHeadersWidth = 51
+        Me.dgVerifiche.SelectionMode = System.Windows.Forms.DataGridViewSelectionMode.CellSelect
+        Me.dgVerifiche.Size = New System.Drawing.Size(591, 314)
+        Me.dgVerifiche.TabIndex = 2
+        '
+        'DataGridViewTextBoxColumn1
+        '
+        Me.DataGridViewTextBoxColumn1.HeaderText = "Verifica"
+        Me.DataGridViewTextBoxColumn1.MinimumWidth = 6
+        Me.DataGridViewTextBoxColumn1.Name = "DataGridViewTextBoxColumn1"
+        Me.DataGridViewTextBoxColumn1.ReadOnly = True
+        Me.DataGridViewTextBoxColumn1.Width = 250
+        '
+        'DataGridViewTextBoxColumn2
+        '
+        Me.DataGridViewTextBoxColumn2.HeaderText = "Valore"
+        Me.DataGridViewTextBoxColumn2.MinimumWidth = 6
+        Me.DataGridViewTextBoxColumn2.Name = "DataGridViewTextBoxColumn2"
+        Me.DataGridViewTextBoxColumn2.ReadOnly = True
+        Me.DataGridViewTextBoxColumn2.Width = 125
+        '
+        'Min
+        '
+        Me.Min.HeaderText = "Min"
+        Me.Min.MinimumWidth = 6
+        Me.Min.Name = "Min"
+        Me.Min.ReadOnly = True
+        Me.Min.Width = 125
+        '
+        'Max
+        '
+        Me.Max.HeaderText = "Max"
+        Me.Max.MinimumWidth = 6
+        Me.Max.Name = "Max"
+        Me.Max.ReadOnly = True
+        Me.Max.Width = 125
+        '
+        'lblRanghi
+        '
+        Me.lblRanghi.AutoSize = True
+        Me.lblRanghi.Location = New System.Drawing.Point(276, 64)
+        Me.lblRanghi.Name = "lblRanghi"
+        Me.lblRanghi.Size = New System.Drawing.Size(52, 20)
+        Me.lblRanghi.TabIndex = 16
+        Me.lblRanghi.Text = "Rango"
+        '
+        'ComboRanghi
+        '
+        Me.ComboRanghi.DropDownStyle = System.Windows.Forms.ComboBoxStyle.DropDownList
+        Me.ComboRanghi.Font = New System.Drawing.Font("Microsoft Sans Serif", 8.0!, System.Drawing.FontStyle.Regular, System.Drawing.GraphicsUnit.Point, CType(0, Byte))
+        Me.ComboRanghi.FormattingEnabled = True
+        Me.ComboRanghi.Location = New System.Drawing.Point(276, 89)
+        Me.ComboRanghi.Margin = New System.Windows.Forms.Padding(4, 5, 4, 5)
+        Me.ComboRanghi.Name = "ComboRanghi"
+        Me.ComboRanghi.Size = New System.Drawing.Size(87, 24)
+        Me.ComboRanghi.TabIndex = 15
+        '
+        'FormMostraRisultatiAnalisi
+        '
+        Me.AutoScaleDimensions = New System.Drawing.SizeF(8.0!, 20.0!)
+        Me.AutoScaleMode = System.Windows.Forms.AutoScaleMode.Font
+        Me.BorderStyle = System.Windows.Forms.BorderStyle.FixedSingle
+        Me.Controls.Add(Me.lblRanghi)
+        Me.Controls.Add(Me.GroupBox3)
+        Me.Controls.Add(Me.GroupBox2)
+        Me.Controls.Add(Me.ComboRanghi)
+        Me.Controls.Add(Me.GroupBox1)
+        Me.Controls.Add(Me.lblTipoEnt)
+        Me.Controls.Add(Me.ButtonInsertTable)
+        Me.Controls.Add(Me.Label2)
+        Me.Controls.Add(Me.ComboTratte)
+        Me.Controls.Add(Me.ButtonRefreshReport)
+        Me.Controls.Add(Me.Label1)
+        Me.Controls.Add(Me.TextBoxNomeTracciato)
+        Me.Controls.Add(Me.ButtonOpenReport)
+        Me.Controls.Add(Me.RichTextBox1)
+        Me.Controls.Add(Me.TreeView1)
+        Me.Name = "FormMostraRisultatiAnalisi"
+        Me.Size = New System.Drawing.Size(1007, 838)
+        Me.GroupBox1.ResumeLayout(False)
+        CType(Me.dgProgressive, System.ComponentModel.ISupportInitialize).EndInit()
+        Me.GroupBox2.ResumeLayout(False)
+        CType(Me.dgEdit, System.ComponentModel.ISupportInitialize).EndInit()
+        Me.GroupBox3.ResumeLayout(False)
+        CType(Me.dgVerifiche, System.ComponentModel.ISupportInitialize).EndInit()
+        Me.ResumeLayout(False)
+        Me.PerformLayout()
+
+    End Sub
+    Friend WithEvents TreeView1 As TreeView
+    Friend WithEvents RichTextBox1 As RichTextBox
+    Friend WithEvents ButtonOpenReport As Button
+    Friend WithEvents TextBoxNomeTracciato As TextBox
+    Friend WithEvents Label1 As Label
+    Friend WithEvents ButtonRefreshReport As Button
+    Friend WithEvents ComboTratte As ComboBox
+    Friend WithEvents Label2 As Label
+    Friend WithEvents ButtonInsertTable As Button
+    Friend WithEvents lblTipoEnt As Label
+    Friend WithEvents GroupBox1 As GroupBox
+    Friend WithEvents dgProgressive As DataGridView
+    Friend WithEvents GroupBox2 As GroupBox
+    Friend WithEvents dgEdit As DataGridView
+    Friend WithEvents GroupBox3 As GroupBox
+    Friend WithEvents dgVerifiche As DataGridView
+    Friend WithEvents Dato As DataGridViewTextBoxColumn
+    Friend WithEvents Valore As DataGridViewTextBoxColumn
+    Friend WithEvents DataGridViewTextBoxColumn1 As DataGridViewTextBoxColumn
+    Friend WithEvents DataGridViewTextBoxColumn2 As DataGridViewTextBoxColumn
+    Friend WithEvents Min As DataGridViewTextBoxColumn
+    Friend WithEvents Max As DataGridViewTextBoxColumn
+    Friend WithEvents Dato1 As DataGridViewTextBoxColumn
+    Friend WithEvents Valore1 As DataGridViewTextBoxColumn
+    Friend WithEvents salva As DataGridViewButtonColumn
+    Friend WithEvents lblRanghi As Label
+    Friend WithEvents ComboRanghi As ComboBox
+End Class
