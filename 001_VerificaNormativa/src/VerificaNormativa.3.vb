@@ -218,8 +218,10 @@ Partial Public Class VerificaNormativa
                 Try
                     ' Cycle paths and intersections get their own default axis-to-edge distance,
                     ' while roads keep the form's own value. Each type shows only its own picture.
+                    ' CStr writes the current culture's decimal separator, which the conversion
+                    ' into m_DistAsseCiglio reads back.
                     If tipoCalcolo = "C" Then
-                        myForm.txtDistAsseCiglio.Text = "2.5"
+                        myForm.txtDistAsseCiglio.Text = CStr(2.5)
                         myForm.txtMsgLargStrada.Text = "Larghezza sede ciclabile"
                         myForm.PictureBox1.Visible = False
                         myForm.PictureBox2.Visible = True
@@ -229,7 +231,7 @@ Partial Public Class VerificaNormativa
                         myForm.PictureBox2.Visible = False
                         myForm.PictureBox3.Visible = False
                     ElseIf tipoCalcolo = "R" Then
-                        myForm.txtDistAsseCiglio.Text = "4.0"
+                        myForm.txtDistAsseCiglio.Text = CStr(4.0)
                         myForm.PictureBox1.Visible = False
                         myForm.PictureBox2.Visible = False
                         myForm.PictureBox3.Visible = True
@@ -855,6 +857,7 @@ Partial Public Class VerificaNormativa
                                     Else
                                         Verifica_sCs(l_indice, ".2", scs, myPalette.TreeView1.Nodes, sw, de)
                                     End If
+                                    m_listaDati.Add(de)
 
                                     ' Clotoide uscente
                                     de = New datiEnt
@@ -1020,10 +1023,10 @@ Partial Public Class VerificaNormativa
                                 sw.WriteLine("ID=" & l_indice + 1 & l_msgTipo)
 
                                 ' Unsupported elements are keyed and tagged with the one-based
-                                ' index and flagged KO so they stand out in the palette.
+                                ' index and get the STOP icon so they stand out in the palette.
                                 nodoMaster = myPalette.TreeView1.Nodes.Add(Convert.ToString(l_indice + 1), Convert.ToString(l_indice + 1) & l_msgTipo)
                                 nodoMaster.Tag = (l_indice + 1).ToString
-                                IconaNodo(nodoMaster, "KO")
+                                IconaNodo(nodoMaster, "STOP")
                                 de.pos = (l_indice + 1).ToString
                                 de.tipo = l_msgTipo
 
@@ -1096,6 +1099,27 @@ Partial Public Class VerificaNormativa
             MsgBox("Nessun Tracciato Selezionato", MsgBoxStyle.Critical, "Verifica normativa")
         End If
     End Sub
+
+    ''' <summary>
+    ''' Reads R', the radius from which an arc needs no transition curves, for tipoStrada: the
+    ''' rMax attribute of the MinimumRadiusTable with that name in the alignment's criteria file,
+    ''' parsed with the current culture as verifica parses speeds and radii. With no value, every
+    ''' arc is checked for transition curves.
+    ''' </summary>
+    Public Function leggeXMLRMax(ByVal tipoStrada As String) As Double
+        leggeXMLRMax = Double.PositiveInfinity
+        Try
+            Dim doc As New XmlDocument()
+            doc.Load(m_Alignment.CriteriaFileName)
+            For Each tabella As XmlNode In doc.GetElementsByTagName("MinimumRadiusTable")
+                If tabella.Attributes("name").InnerText = tipoStrada Then
+                    Return Convert.ToDouble(tabella.Attributes("rMax").InnerText)
+                End If
+            Next
+        Catch ex As System.Exception
+            MsgBox("Lettura R' dal file XML - " & ex.Message, MsgBoxStyle.Exclamation, "Verifica normativa")
+        End Try
+    End Function
 
 #End Region
 

@@ -165,8 +165,6 @@ Partial Public Class VerificaNormativa
         Dim ed As Editor = doc.Editor
         Dim db As Database = HostApplicationServices.WorkingDatabase
 
-        'Lancio la transazione corrente di lavoro
-        Using acTrans As Transaction = db.TransactionManager.TopTransaction
             Try
 
                 Dim Rmin As Double
@@ -237,7 +235,6 @@ Partial Public Class VerificaNormativa
                 End Try
 
             End Try
-        End Using
     End Sub
 
     ''' <summary>

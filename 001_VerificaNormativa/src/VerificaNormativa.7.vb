@@ -98,7 +98,7 @@ Partial Public Class VerificaNormativa
                     If el.EntityType = 258 Then      'AlignmentArc
                         r1 = DirectCast(el, AlignmentArc).Radius
                     ElseIf el.EntityType = 260 Or el.EntityType = 264 Then  'AlignmentSCS o AlignmentSCC
-                        Dim arco As AlignmentArc = DirectCast(el, AlignmentSCS).Arc
+                        Dim arco As AlignmentSubEntityArc = DirectCast(el, AlignmentSCS).Arc
                         r1 = arco.Radius
                     ElseIf pos - 1 > 0 Then       'Se non l'ho trovato e sono al secondo elemento, posso provare a vedere il precedente e vedere,se è presente, un rettilineo. Continuo quindi a togliere 1.
                         ' Only a plain arc two positions back supplies r1. Anything else leaves r1
@@ -118,7 +118,7 @@ Partial Public Class VerificaNormativa
                     If el.EntityType = 258 Then
                         r2 = DirectCast(el, AlignmentArc).Radius
                     ElseIf el.EntityType = 260 Or el.EntityType = 264 Then
-                        Dim arco As AlignmentArc = DirectCast(el, AlignmentSCS).Arc
+                        Dim arco As AlignmentSubEntityArc = DirectCast(el, AlignmentSCS).Arc
                         r2 = arco.Radius
                     ElseIf pos + 1 < num_elem Then
                         ' As for r1, only a plain arc two positions ahead supplies r2. Once pos
@@ -201,7 +201,6 @@ Partial Public Class VerificaNormativa
         Try
             Dim ed As Editor = Application.DocumentManager.MdiActiveDocument.Editor
 
-            Using tr As Transaction = HostApplicationServices.WorkingDatabase.TransactionManager.TopTransaction
 
                 'Controllo entita' su indice i
                 If i > 0 And i < m_Alignment.Entities.Count - 1 Then            'se l'elemento corrette che sto analizzando è tra il secondo e il penultimo (quindi escluso primo e ultimo). Altrimenti, non avendo l'elemento h-1 (primo) o h+1(ultimo) non posso fare le verifiche seguenti
@@ -210,9 +209,10 @@ Partial Public Class VerificaNormativa
                     Dim er1 As AlignmentEntity = m_Alignment.Entities.GetEntityByOrder(i - 1)
                     Dim er2 As AlignmentEntity = m_Alignment.Entities.GetEntityByOrder(i + 1)
                     ' The preceding entity counts as a spiral if it is a standalone spiral or if
-                    ' its last subentity has type 2, the part adjoining the straight.
+                    ' its last subentity has type 2, the part adjoining the straight; the following
+                    ' entity likewise by its first subentity.
                     r1 = (er1.EntityType = 259 Or (er1.SubEntityCount > 1 And er1(er1.SubEntityCount - 1).SubEntityType = 2))
-                    r2 = (er2.EntityType = 259 Or (er2.SubEntityCount > 1 And er2(er2.SubEntityCount - 1).SubEntityType = 2))
+                    r2 = (er2.EntityType = 259 Or (er2.SubEntityCount > 1 And er2(0).SubEntityType = 2))
                     If r1 And r2 Then                                     'Se gli elementi h+ 1 e h -1 sono delle spirali / reverse
 
                         Dim A1 As Double
@@ -268,7 +268,6 @@ Partial Public Class VerificaNormativa
 
                 End If
 
-            End Using
 
             If Not uscita Then
                 'fuori dal solito caso

@@ -143,6 +143,11 @@ Partial Public Class VerificaNormativa
 
   End Sub
 
+  Public Structure SimplePoint
+    Public X As Double
+    Public Y As Double
+  End Structure
+
   ''' <summary>
   ''' Winding-angle test. It sums the signed angle each polygon edge subtends at the point. The
   ''' total is near 0 outside and near ±2π inside, so |total| &lt; π is treated as outside.
@@ -627,6 +632,62 @@ Partial Public Class VerificaNormativa
     Catch ex As System.Exception
     End Try
 
+  End Sub
+
+  ''' <summary>
+  ''' Sets the radius of the arc tagged pos, "n" for the n-th entity or "n.m" for its m-th
+  ''' sub-entity, 1-based as in ZoomToSegment. valore is parsed with the current culture, as the
+  ''' palette wrote it. Any failure, a tag that is not an arc included, changes nothing.
+  ''' </summary>
+  Public Sub modificaRaggio(ByVal pos As String, ByVal valore As String)
+    Try
+      Dim doc As Document = Autodesk.AutoCAD.ApplicationServices.Core.Application.DocumentManager.MdiActiveDocument
+      Dim tag() As String = pos.Split("."c)
+      ' The palette runs outside a command, so the document is locked for the change.
+      Using doc.LockDocument()
+        Using tr As Transaction = doc.Database.TransactionManager.StartTransaction()
+          Dim tracciato As Alignment = tr.GetObject(m_Alignment.ObjectId, OpenMode.ForWrite)
+          Dim ent As AlignmentEntity = tracciato.Entities.GetEntityByOrder(CInt(tag(0)) - 1)
+          If tag.Length > 1 Then
+            Dim arco As AlignmentSubEntityArc = ent(CInt(tag(1)) - 1)
+            arco.Radius = CDbl(valore)
+          Else
+            Dim arco As AlignmentArc = ent
+            arco.Radius = CDbl(valore)
+          End If
+          tr.Commit()
+        End Using
+      End Using
+    Catch ex As System.Exception
+      MsgBox("Soluzione impossibile", MsgBoxStyle.Exclamation, "Verifica normativa")
+    End Try
+  End Sub
+
+  ''' <summary>
+  ''' Sets the parameter A of the spiral tagged pos, as modificaRaggio does for arcs. For a
+  ''' clothoid the radius it joins is kept, so its length becomes A²/R.
+  ''' </summary>
+  Public Sub modificaParA(ByVal pos As String, ByVal valore As String)
+    Try
+      Dim doc As Document = Autodesk.AutoCAD.ApplicationServices.Core.Application.DocumentManager.MdiActiveDocument
+      Dim tag() As String = pos.Split("."c)
+      Using doc.LockDocument()
+        Using tr As Transaction = doc.Database.TransactionManager.StartTransaction()
+          Dim tracciato As Alignment = tr.GetObject(m_Alignment.ObjectId, OpenMode.ForWrite)
+          Dim ent As AlignmentEntity = tracciato.Entities.GetEntityByOrder(CInt(tag(0)) - 1)
+          If tag.Length > 1 Then
+            Dim clotoide As AlignmentSubEntitySpiral = ent(CInt(tag(1)) - 1)
+            clotoide.A = CDbl(valore)
+          Else
+            Dim clotoide As AlignmentSpiral = ent
+            clotoide.A = CDbl(valore)
+          End If
+          tr.Commit()
+        End Using
+      End Using
+    Catch ex As System.Exception
+      MsgBox("Soluzione impossibile", MsgBoxStyle.Exclamation, "Verifica normativa")
+    End Try
   End Sub
 
   Private Shared Sub ZoomToWindow(ByVal PointA As Point2d, ByVal PointB As Point2d)

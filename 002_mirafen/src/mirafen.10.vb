@@ -35,7 +35,7 @@ Partial Public Class mirafen
             Dim rC2 As Double = oC.RadiusOut
             ' Empty fields are kept, so positions stay aligned with nomiRanghi. The header lines
             ' need at least four fields; fewer ends the method before any rank is checked.
-            Dim c() As String = datiT.Split(",", StringSplitOptions.None)
+            Dim c() As String = datiT.Split({","c}, StringSplitOptions.None)
             Dim targa As String = ReadObjectXDATA("NE")
 
             Dim varSopra As Double = 0

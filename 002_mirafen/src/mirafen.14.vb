@@ -55,7 +55,7 @@ Partial Public Class mirafen
             ' datiT must hold at least four comma-separated numbers. With fewer, or with
             ' non-numeric text, the exception ends the method in the empty Catch after part of the
             ' report is written.
-            Dim NomiParametri() As String = datiT.Split(",", StringSplitOptions.None)
+            Dim NomiParametri() As String = datiT.Split({","c}, StringSplitOptions.None)
 
             ' Selects the project whose settings leggeXML reads below.
             Dim ProgettoSel As String = ReadObjectXDATA("NE")
@@ -333,7 +333,7 @@ Partial Public Class mirafen
                 indice += 1
             Next
 
-        Catch ex As Exception
+        Catch ex As System.Exception
         End Try
     End Sub
 
@@ -347,9 +347,9 @@ Partial Public Class mirafen
             Dim FirstTag As String
             ' oTag is "n" for a whole arc or "n.m" plus a rank letter for a sub-entity. Example:
             ' "3.2B" selects entity 3, sub-entity 2. A dot in the first position counts as no dot.
-            If oTag.IndexOf(".") > 0 Then FirstTag = oTag.Split(".", StringSplitOptions.None).First Else FirstTag = oTag
+            If oTag.IndexOf(".") > 0 Then FirstTag = oTag.Split({"."c}, StringSplitOptions.None).First Else FirstTag = oTag
             Dim SecondTag As String
-            If oTag.IndexOf(".") > 0 Then SecondTag = oTag.Split(".", StringSplitOptions.None).Last Else SecondTag = ""
+            If oTag.IndexOf(".") > 0 Then SecondTag = oTag.Split({"."c}, StringSplitOptions.None).Last Else SecondTag = ""
             ' Strips the rank letters so that only the sub-entity number remains.
             SecondTag = SecondTag.Replace("A", "").Replace("B", "").Replace("C", "").Replace("P", "")
 
@@ -374,7 +374,7 @@ Partial Public Class mirafen
                 End Using
             End If
 
-        Catch ex As Exception
+        Catch ex As System.Exception
             ' Every failure, including a radius the geometry cannot accept, gives this same
             ' message.
             MsgBox("Soluzione impossibile", MsgBoxStyle.Exclamation, "Verifica normativa")
@@ -406,7 +406,7 @@ Partial Public Class mirafen
                 End Using
             End If
 
-        Catch ex As Exception
+        Catch ex As System.Exception
             MsgBox("Soluzione impossibile", MsgBoxStyle.Exclamation, "Verifica normativa")
         End Try
 

@@ -45,7 +45,7 @@ Partial Public Class mirafen
                     ' previous report. If the file cannot be created, the run stops before the
                     ' palette is prepared.
                     txtfile = New StreamWriter(fs)
-                Catch exFile As Exception
+                Catch exFile As System.Exception
                     MsgBox("ERRORE: non riesco a creare il file di output '" & fs & "'", MsgBoxStyle.Critical, "ERRORE")
                     Return
                 End Try
@@ -161,7 +161,7 @@ Partial Public Class mirafen
                                 trovato = True
                             End If
 
-                        Catch ex As Exception
+                        Catch ex As System.Exception
                         End Try
                     Next
 
@@ -175,7 +175,7 @@ Partial Public Class mirafen
 
                             Try
                                 Dim vel As Double = myDesignSpeeds.GetDesignSpeed(chainage).Value
-                            Catch exV As Exception
+                            Catch exV As System.Exception
                             End Try
 
                             Select Case objEnt.EntityType
@@ -275,7 +275,7 @@ Partial Public Class mirafen
                                                 Exit For
                                             End If
                                         Next
-                                    Catch ex As Exception
+                                    Catch ex As System.Exception
                                         ' se si va in erro legacy, la clotoide apparterrà allo spazio SCS: si presenta in italia in campagnia
                                         ClotoideSCS = objEnt
                                         ' ciclo sulle velocità
@@ -598,7 +598,7 @@ Partial Public Class mirafen
                     End If
                     ' apre la finestra se è la prima volta o la seleziona se già attiva
                     FormRisultatiAnalisi_Mostra()
-                Catch ex As Exception
+                Catch ex As System.Exception
                     Dim msg As String = "Errore di sistema - " & ex.Message
                     MsgBox("Segmento[" & i & "] - " & msg, MsgBoxStyle.Critical, "Verifica normativa")
                     txtfile.Close()

@@ -302,6 +302,39 @@ Partial Public Class mirafen
         Return result
     End Function
 
+    ''' <summary>
+    ''' Inserts in model space, at a point picked by the user, a table titled with the check type and
+    ''' the alignment name, with one row per report line read by leggeReport.
+    ''' </summary>
+    Public Sub creaTabella(ByVal tipoTab As String, ByVal nomeTracciato As String, ByVal tipoReport As String, ByVal dati As List(Of datiTabella))
+        Dim acDoc = Autodesk.AutoCAD.ApplicationServices.Core.Application.DocumentManager.MdiActiveDocument
+        Dim ppr As PromptPointResult = acDoc.Editor.GetPoint(New PromptPointOptions(vbLf & "Punto di inserimento tabella: "))
+        If ppr.Status <> PromptStatus.OK Then Exit Sub
+        Dim intestazioni() As String = {"Elemento", "Rango", "Verifica", "Valore"}
+        Using acDoc.LockDocument()
+            Using tr As Transaction = acDoc.Database.TransactionManager.StartTransaction
+                Dim bt As BlockTable = tr.GetObject(acDoc.Database.BlockTableId, OpenMode.ForRead)
+                Dim ms As BlockTableRecord = tr.GetObject(bt(BlockTableRecord.ModelSpace), OpenMode.ForWrite)
+                Dim tb As New Table()
+                tb.Position = ppr.Value
+                ' Title row, header row, then one row per datiTabella.
+                tb.SetSize(dati.Count + 2, intestazioni.Length)
+                tb.Cells(0, 0).TextString = tipoTab & " - " & nomeTracciato
+                For c As Integer = 0 To intestazioni.Length - 1
+                    tb.Cells(1, c).TextString = intestazioni(c)
+                Next
+                For r As Integer = 0 To dati.Count - 1
+                    tb.Cells(r + 2, 0).TextString = dati(r).ent
+                    tb.Cells(r + 2, 1).TextString = dati(r).rango
+                    tb.Cells(r + 2, 2).TextString = dati(r).tipo
+                    tb.Cells(r + 2, 3).TextString = dati(r).val
+                Next
+                ms.AppendEntity(tb)
+                tr.AddNewlyCreatedDBObject(tb, True)
+                tr.Commit()
+            End Using
+        End Using
+    End Sub
     Public Function selDiagramma(ByVal tipo As String) As Boolean
         Dim bOk As Boolean = False
         Try

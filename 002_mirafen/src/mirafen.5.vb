@@ -73,7 +73,7 @@ Partial Public Class mirafen
                             Exit Sub
                         End If
 
-                    Catch ex As Exception
+                    Catch ex As System.Exception
                         MsgBox("Selezione tracciato - " & ex.Message, 16, "ERRORE")
                         Exit Sub
                     End Try
@@ -231,7 +231,7 @@ Partial Public Class mirafen
                     End Select
 
                 Next i
-            Catch ex As Exception
+            Catch ex As System.Exception
                 m_Editor.WriteMessage("ERRORE: " & ex.Message & vbLf)
             End Try
             acTrans.Abort()
@@ -296,7 +296,7 @@ Partial Public Class mirafen
                     tv = tvs.MoveNext
                 End While
             End If
-        Catch ex As Exception
+        Catch ex As System.Exception
 
         End Try
         ' Empty when there is no xdata for the app, no matching entry, or any error.
@@ -358,7 +358,7 @@ Partial Public Class mirafen
             End Using
             ' Reached only after Commit, so any exception leaves the result False.
             valoreWritten = True
-        Catch ex As Exception
+        Catch ex As System.Exception
         End Try
         Return valoreWritten
     End Function
@@ -407,7 +407,7 @@ Partial Public Class mirafen
                     acTrans.Commit()
                 End If
             End Using
-        Catch ex As Exception
+        Catch ex As System.Exception
         End Try
         Return valoreDeleted
     End Function

@@ -340,7 +340,7 @@ Partial Public Class mirafen
                     Dim progressiva As Double = designSpeedSelected.Station
                     Dim velocità As Double = DesignSpeedSDC(i).Value
                     'Recupera da Xdata i valori aggiuntivi
-                    Dim divValori() As String = ReadObjectXDATA("Tratta" & designSpeedSelected.SpeedNumber.ToString).Split(",", StringSplitOptions.None)
+                    Dim divValori() As String = ReadObjectXDATA("Tratta" & designSpeedSelected.SpeedNumber.ToString).Split({","c}, StringSplitOptions.None)
                     Dim idx As Integer = lstDati.Rows.Add()
                     lstDati.Rows(idx).Cells(0).Value = progressiva
                     lstDati.Rows(idx).Cells(1).Value = velocità

@@ -1,0 +1,122 @@
+''' <summary>
+''' Test helper that plays the user: it opens a copy of a drawing in the host, loads the plug-ins
+''' from their build folders, types commands on the host's Windows Forms thread and answers each
+''' modal dialog or message box that opens, in order, with the given action.
+''' </summary>
+Public Module Utente
+
+    Private ui As Control
+    ''' <summary>Texts of the message boxes answered during the last command.</summary>
+    Public Messaggi As New List(Of String)
+    ''' <summary>What the command line showed during the last command.</summary>
+    Public RigaComando As String = ""
+
+    Private ReadOnly radice As String = Path.GetFullPath(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "..", "..", "..", ".."))
+
+    ''' <summary>Copies a drawing of tests/data (or stubs/) to a temporary folder and opens it with both plug-ins.</summary>
+    Public Function Apri(disegno As String) As String
+        Dim sorgente = Path.Combine(radice, "tests", "data", disegno)
+        If Not File.Exists(sorgente) Then sorgente = Path.Combine(radice, "stubs", disegno)
+        Dim copia = Path.Combine(Path.GetTempPath(), "verifiche-test", Path.GetFileName(disegno))
+        Directory.CreateDirectory(Path.GetDirectoryName(copia))
+        File.Copy(sorgente, copia, True)
+        ' Relative paths in the drawing (criteria files) are resolved from the drawing's folder.
+        For Each criteri In Directory.GetFiles(Path.Combine(radice, "001_VerificaNormativa", "data"), "*.xml")
+            Dim dest = Path.Combine(Path.GetTempPath(), "001_VerificaNormativa", "data")
+            Directory.CreateDirectory(dest)
+            File.Copy(criteri, Path.Combine(dest, Path.GetFileName(criteri)), True)
+        Next
+        SulThreadUI(Sub()
+                        Civil3D.Host.Open(copia)
+                        Civil3D.Host.Load(Path.Combine(radice, "002_mirafen", "src", "bin", "Debug", "net48", "mirafen.dll"))
+                    End Sub)
+        Return copia
+    End Function
+
+    ''' <summary>
+    ''' Types a command. Each time a new modal form opens, the next answer is applied to it; a
+    ''' message box is read into Messaggi and closed with its first button.
+    ''' </summary>
+    Public Sub Digita(comando As String, ParamArray risposte() As Action(Of Form))
+        Messaggi.Clear()
+        Dim visti As New HashSet(Of Form)
+        Dim prossima As Integer = 0
+        Dim uscita As New StringWriter()
+        Dim precedente = Console.Out
+        Console.SetOut(uscita)
+        Try
+            SulThreadUI(Sub()
+                            Dim timer As New Timer With {.Interval = 100}
+                            AddHandler timer.Tick, Sub()
+                                                       For Each f As Form In Application.OpenForms.Cast(Of Form).ToList()
+                                                           If Not f.Modal OrElse Not f.Visible OrElse visti.Contains(f) Then Continue For
+                                                           visti.Add(f)
+                                                           Dim testo = f.GetType().GetField("msgbox_text", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance)
+                                                           If testo IsNot Nothing Then
+                                                               Messaggi.Add(testo.GetValue(f))
+                                                               f.Controls.OfType(Of Button).First().PerformClick()
+                                                           ElseIf prossima < risposte.Length Then
+                                                               prossima += 1
+                                                               risposte(prossima - 1)(f)
+                                                           Else
+                                                               f.Close()
+                                                           End If
+                                                       Next
+                                                   End Sub
+                            timer.Start()
+                            Try
+                                Assert.True(Civil3D.Host.Execute(comando), "comando sconosciuto " & comando)
+                            Finally
+                                timer.Dispose()
+                            End Try
+                        End Sub)
+        Finally
+            Console.SetOut(precedente)
+            RigaComando = uscita.ToString()
+            Console.Write(RigaComando)
+        End Try
+    End Sub
+
+    ''' <summary>Sets a text box or picks a combo item of an open form.</summary>
+    Public Sub Compila(f As Form, nome As String, valore As String)
+        Dim c = f.Controls.Find(nome, True).Single()
+        If TypeOf c Is ComboBox Then CType(c, ComboBox).SelectedItem = valore Else c.Text = valore
+    End Sub
+
+    Public Sub Premi(f As Form, nome As String)
+        CType(f.Controls.Find(nome, True).Single(), Button).PerformClick()
+    End Sub
+
+    ''' <summary>Runs the action on the one Windows Forms thread that the host and its windows live on.</summary>
+    Public Sub SulThreadUI(azione As Action)
+        If ui Is Nothing Then
+            Dim pronto As New Threading.ManualResetEvent(False)
+            Dim t As New Threading.Thread(Sub()
+                                              ui = New Control()
+                                              ui.CreateControl()
+                                              pronto.Set()
+                                              Application.Run()
+                                          End Sub)
+            t.IsBackground = True
+            t.SetApartmentState(Threading.ApartmentState.STA)
+            t.Start()
+            pronto.WaitOne()
+        End If
+        Dim errore As Exception = Nothing
+        ui.Invoke(Sub()
+                      Try
+                          azione()
+                      Catch ex As Exception
+                          errore = ex
+                      End Try
+                  End Sub)
+        If errore IsNot Nothing Then Throw New Exception(errore.Message, errore)
+    End Sub
+
+    ''' <summary>Saves the drawing and returns it as XML, to read what the commands wrote.</summary>
+    Public Function Salva(disegno As String) As XDocument
+        SulThreadUI(Sub() Civil3D.Host.Save())
+        Return XDocument.Load(disegno)
+    End Function
+
+End Module
