@@ -52,7 +52,7 @@ Namespace Civil3D
                 If TypeOf entity Is AcDb.Table Then root.Add(SaveTable(DirectCast(entity, AcDb.Table)))
             Next
             Dim document As New XDocument(New XComment(" Drawing of the AutoCAD Civil 3D stand-in (not the real product) "), root)
-            Dim settings As New XmlWriterSettings() With {.Indent = True, .NewLineChars = vbLf, .Encoding = New Text.UTF8Encoding(False)}
+            Dim settings As New XmlWriterSettings() With {.Indent = True, .NewLineChars = vbLf, .Encoding = New Text.UTF8Encoding(False), .OmitXmlDeclaration = True}
             Using writer = XmlWriter.Create(path, settings)
                 document.Save(writer)
             End Using
