@@ -120,3 +120,13 @@ Public Module Utente
     End Function
 
 End Module
+
+''' <summary>All tests share the host's one Windows Forms thread, which is ended after the last one.</summary>
+<CollectionDefinition("host")>
+Public Class Ospite
+    Implements ICollectionFixture(Of Ospite), IDisposable
+
+    Public Sub Dispose() Implements IDisposable.Dispose
+        SulThreadUI(Sub() Application.ExitThread())
+    End Sub
+End Class
