@@ -2,7 +2,7 @@
 '
 ' A drawing is an XML file, read by Host.Open and written back in the same form by SAVE:
 '   <Drawing colorTheme="1">                        COLORTHEME system variable (0 dark, 1 light)
-'     <Alignment name="…" criteria="…">           criteria: design criteria file, relative to the drawing's folder
+'     <Alignment name="…" criteria="…">             criteria: design criteria file, relative to the drawing's folder
 '       <XData app="C3DCKFERIT"><Value code="1000">T=…</Value>…</XData>      one element per application
 '       <DesignSpeed station="0" value="160" />                              km/h, in force from the station on
 '       <CrossSlope station="0" slope="-0.025" />                            right inside lane, interpolated linearly
@@ -10,7 +10,9 @@
 '       <Arc … radius="2000" />
 '       <Spiral … a="632.46" radiusIn="INF" radiusOut="2000" definition="Clothoid" direction="DirectionRight" />
 '       <SpiralCurveSpiral><Spiral …/><Arc …/><Spiral …/></SpiralCurveSpiral>
-'       <CantCurve start="800" end="1250"><CriticalStation station="600" type="768" cant="0" />…</CantCurve>
+'       <CantCurve start="800" end="1250">                                   along the arc; critical stations (type 768-771,
+'         <CriticalStation station="600" type="768" cant="0" />…             applied cant in metres) also over the transitions
+'       </CantCurve>
 '       <Profile name="…">
 '         <Tangent start="0" end="1000" startElevation="120" endElevation="125" />
 '         <Circular … radius="15000" curve="Crest" />  <ParabolaSymmetric … radius="…" curve="Sag" />

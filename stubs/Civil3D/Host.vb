@@ -6,7 +6,6 @@ Imports System.Threading
 Imports System.Windows.Forms
 Imports Autodesk.AutoCAD.Runtime
 Imports AcAp = Autodesk.AutoCAD.ApplicationServices
-Imports AcDb = Autodesk.AutoCAD.DatabaseServices
 
 Namespace Civil3D
 
@@ -34,8 +33,7 @@ Namespace Civil3D
             Next
             interactive = True
             Dim ui As New Control()
-            ui.CreateControl()
-            Dim handle = ui.Handle
+            Dim handle = ui.Handle ' created on this (the UI) thread, so Invoke on ui runs here
             Dim reader As New Thread(AddressOf ReadInput) With {.IsBackground = True}
             reader.Start()
             Dim dispatcher As New Thread(Sub() Dispatch(ui)) With {.IsBackground = True}
