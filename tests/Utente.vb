@@ -29,6 +29,7 @@ Public Module Utente
         SulThreadUI(Sub()
                         Civil3D.Host.Open(copia)
                         Civil3D.Host.Load(Path.Combine(radice, "002_mirafen", "src", "bin", "Debug", "net48", "mirafen.dll"))
+                        Civil3D.Host.Load(Path.Combine(radice, "001_VerificaNormativa", "src", "bin", "Debug", "net48", "VerificaNormativa.dll"))
                     End Sub)
         Return copia
     End Function
@@ -38,6 +39,11 @@ Public Module Utente
     ''' message box is read into Messaggi and closed with its first button.
     ''' </summary>
     Public Sub Digita(comando As String, ParamArray risposte() As Action(Of Form))
+        Esegui(Sub() Assert.True(Civil3D.Host.Execute(comando), "comando sconosciuto " & comando), risposte)
+    End Sub
+
+    ''' <summary>Runs an action on the UI thread (e.g. a palette's handler), answering forms and message boxes as Digita does.</summary>
+    Public Sub Esegui(azione As Action, ParamArray risposte() As Action(Of Form))
         Messaggi.Clear()
         Dim visti As New HashSet(Of Form)
         Dim prossima As Integer = 0
@@ -65,7 +71,7 @@ Public Module Utente
                                                    End Sub
                             timer.Start()
                             Try
-                                Assert.True(Civil3D.Host.Execute(comando), "comando sconosciuto " & comando)
+                                azione()
                             Finally
                                 timer.Dispose()
                             End Try
@@ -86,6 +92,11 @@ Public Module Utente
     Public Sub Premi(f As Form, nome As String)
         CType(f.Controls.Find(nome, True).Single(), Button).PerformClick()
     End Sub
+
+    ''' <summary>Calls a member of an object by name, private ones too (e.g. an event handler, as a click would).</summary>
+    Public Function Invoca(oggetto As Object, metodo As String, ParamArray argomenti() As Object) As Object
+        Return oggetto.GetType().GetMethod(metodo, Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Public Or Reflection.BindingFlags.Instance).Invoke(oggetto, argomenti)
+    End Function
 
     ''' <summary>Runs the action on the one Windows Forms thread that the host and its windows live on.</summary>
     Public Sub SulThreadUI(azione As Action)

@@ -182,7 +182,7 @@ Public Class FormMostraRisultatiAnalisi
                 fName = GetRTFfile("Relazione_rettifilo_curve" + ciclo + ".rtf")
             Case "Sviluppo minimo curva".ToUpper
                 fName = GetRTFfile("Sviluppo_minimo_curva" + ciclo + ".rtf")
-            Case "Raggio minimo curva".ToUpper
+            Case "Raggio minimo curva".ToUpper, "Raggio minimo ciglio interno".ToUpper
                 fName = GetRTFfile("Raggio_minimo_curva" + ciclo + ".rtf")
             Case "Limitazione contraccolpo".ToUpper
                 fName = GetRTFfile("Limitazione_contraccolpo" + ciclo + ".rtf")

@@ -39,9 +39,9 @@ Partial Public Class VerificaNormativa
         ' A speed profile, when set, takes precedence over the design speeds stored on the
         ' alignment.
         If m_ProfiloVel Is Nothing Then
-            ' Only speeds whose station lies within [startStation, endStation] count. A speed set
-            ' before startStation and still in force is ignored, and 0 is returned when none fall
-            ' inside.
+            ' The speed in force at startStation counts, and so does every speed whose station lies
+            ' within [startStation, endStation]. With no speed in force at startStation this throws.
+            calcolaVelMax = m_Alignment.DesignSpeeds.GetDesignSpeed(startStation).Value
             For i As Integer = 0 To m_Alignment.DesignSpeeds.Count - 1
                 If m_Alignment.DesignSpeeds(i).Station >= startStation And m_Alignment.DesignSpeeds(i).Station <= endStation Then
                     If m_Alignment.DesignSpeeds(i).Value > calcolaVelMax Then

@@ -271,11 +271,10 @@ Partial Public Class mirafen
             End If
             If Ψ <= contraccolpo Then
                 writer.WriteLine("       > Contraccolpo Ψ OK (minore di " & Math.Round(contraccolpo, 4) & "m/s2)")
-                ' This list has no empty third item, so the limit sits at index 2.
-                datiIn.verifiche.Add("Contraccolpo", New List(Of String) From {"OK", Math.Round(Ψ, 4) & "m/s2", Math.Round(contraccolpo, 4) & "m/s2"})
+                datiIn.verifiche.Add("Contraccolpo", New List(Of String) From {"OK", Math.Round(Ψ, 4) & "m/s2", "", Math.Round(contraccolpo, 4) & "m/s2"})
             Else
                 writer.WriteLine("       > Contraccolpo Ψ NON verificato (maggiore di " & Math.Round(contraccolpo, 4) & "m/s2)")
-                datiIn.verifiche.Add("Contraccolpo", New List(Of String) From {"KO", Math.Round(Ψ, 4) & "m/s2", Math.Round(contraccolpo, 4) & "m/s2"})
+                datiIn.verifiche.Add("Contraccolpo", New List(Of String) From {"KO", Math.Round(Ψ, 4) & "m/s2", "", Math.Round(contraccolpo, 4) & "m/s2"})
                 IconaNodoErrore(cNodo, "STOP")
             End If
             ' The entry is added only after every check has completed.

@@ -307,12 +307,10 @@ Partial Public Class mirafen
             End If
             If (contraccolpo <= contraccolpoVal) Then
                 writer.WriteLine("       > Contraccolpo Ψ OK (minore di " & Math.Round(contraccolpoVal, 4) & "m/s2)")
-                ' Unlike the other limit checks, this entry has no empty slot, so the limit sits
-                ' at index 2.
-                datoStazione.verifiche.Add("Contraccolpo", New List(Of String)({"OK", Math.Round(contraccolpo, 4) & "m/s2", Math.Round(contraccolpoVal, 4) & "m/s2"}))
+                datoStazione.verifiche.Add("Contraccolpo", New List(Of String)({"OK", Math.Round(contraccolpo, 4) & "m/s2", "", Math.Round(contraccolpoVal, 4) & "m/s2"}))
             Else
                 writer.WriteLine("       > Contraccolpo Ψ NON verificato (maggiore di " & Math.Round(contraccolpoVal, 4) & "m/s2)")
-                datoStazione.verifiche.Add("Contraccolpo", New List(Of String)({"KO", Math.Round(contraccolpo, 4) & "m/s2", Math.Round(contraccolpoVal, 4) & "m/s2"}))
+                datoStazione.verifiche.Add("Contraccolpo", New List(Of String)({"KO", Math.Round(contraccolpo, 4) & "m/s2", "", Math.Round(contraccolpoVal, 4) & "m/s2"}))
                 IconaNodoErrore(aNodo, "STOP")
             End If
 

@@ -287,10 +287,10 @@ Partial Public Class mirafen
             Dim eccAmax As Double = 110
             If eccessoSopraelevazione <= eccAmax Then
                 writer.WriteLine("       > Eccesso sopraeleveazione massimo OK (minore di " & eccAmax & "mm)")
-                dato.verifiche.Add("Eccesso sopraeleveazione massimo", New List(Of String) From {"OK", Math.Round(eccessoSopraelevazione, 0) & "mm", Math.Round(eccAmax, 0) & "mm"})
+                dato.verifiche.Add("Eccesso sopraeleveazione massimo", New List(Of String) From {"OK", Math.Round(eccessoSopraelevazione, 0) & "mm", "", Math.Round(eccAmax, 0) & "mm"})
             Else
                 writer.WriteLine("       > Eccesso sopraeleveazione massimo NON verificata (maggiore di " & eccAmax & "mm)")
-                dato.verifiche.Add("Eccesso sopraeleveazione massimo", New List(Of String) From {"KO", Math.Round(eccessoSopraelevazione, 0) & "mm", Math.Round(eccAmax, 0) & "mm"})
+                dato.verifiche.Add("Eccesso sopraeleveazione massimo", New List(Of String) From {"KO", Math.Round(eccessoSopraelevazione, 0) & "mm", "", Math.Round(eccAmax, 0) & "mm"})
                 IconaNodoErrore(node, "STOP")
             End If
             '------------------------------------

@@ -188,11 +188,10 @@ Partial Public Class mirafen
             Dim excessoDiSopraelevazioneMAX As Double = 110
             If excessoDiSopraelevazio <= excessoDiSopraelevazioneMAX Then
                 writer.WriteLine("       > Eccesso sopraeleveazione massimo OK (minore di " & excessoDiSopraelevazioneMAX & "mm)")
-                ' This list has no empty slot, so the limit sits at index 2 instead of 3.
-                nuovaCurva.verifiche.Add("Eccesso sopraeleveazione massimo", New List(Of String) From {"OK", Math.Round(excessoDiSopraelevazio, 0) & "mm", Math.Round(excessoDiSopraelevazioneMAX, 0) & "mm"})
+                nuovaCurva.verifiche.Add("Eccesso sopraeleveazione massimo", New List(Of String) From {"OK", Math.Round(excessoDiSopraelevazio, 0) & "mm", "", Math.Round(excessoDiSopraelevazioneMAX, 0) & "mm"})
             Else
                 writer.WriteLine("       > Eccesso sopraeleveazione massimo NON verificata (maggiore di " & excessoDiSopraelevazioneMAX & "mm)")
-                nuovaCurva.verifiche.Add("Eccesso sopraeleveazione massimo", New List(Of String) From {"KO", Math.Round(excessoDiSopraelevazio, 0) & "mm", Math.Round(excessoDiSopraelevazioneMAX, 0) & "mm"})
+                nuovaCurva.verifiche.Add("Eccesso sopraeleveazione massimo", New List(Of String) From {"KO", Math.Round(excessoDiSopraelevazio, 0) & "mm", "", Math.Round(excessoDiSopraelevazioneMAX, 0) & "mm"})
                 IconaNodoErrore(nodoCurva, "STOP")
             End If
 

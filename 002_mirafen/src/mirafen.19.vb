@@ -284,10 +284,10 @@ Partial Public Class mirafen
             'verifico accelerazione verticale massiva (art.5.2.7 D.M. 05-11-2001 n.6792)
             Dim acmax As Double = (Vmax ^ 2) / (12.96 * RMin)
             If Ac <= acmax Then
-                writer.WriteLine("       > Accelerazione verticale MAX del raccordo altimetrico circolare OK (minore di " & Math.Round(acmax, 4) & "m/s2)")
+                writer.WriteLine("       > Accelerazione verticale MAX del raccordo altimetrico parabolico OK (minore di " & Math.Round(acmax, 4) & "m/s2)")
                 ent.verifiche.Add("Accelerazione verticale massima", New List(Of String) From {"OK", Math.Round(Ac, 4) & "m/s2", "", Math.Round(acmax, 4) & "m/s2"})
             Else
-                writer.WriteLine("       > Accelerazione verticale MAX del raccordo altimetrico circolare NON verificata (maggiore di " & Math.Round(acmax, 4) & "m/s2)")
+                writer.WriteLine("       > Accelerazione verticale MAX del raccordo altimetrico parabolico NON verificata (maggiore di " & Math.Round(acmax, 4) & "m/s2)")
                 ent.verifiche.Add("Accelerazione verticale massima", New List(Of String) From {"KO", Math.Round(Ac, 4) & "m/s2", "", Math.Round(acmax, 4) & "m/s2"})
                 IconaNodoErrore(node, "STOP")
             End If

@@ -145,12 +145,12 @@ Partial Public Class mirafen
             If _av <= Amax Then
                 ' Amax and _av share V² and the 12.96 divisor, so for positive values this passes
                 ' exactly when RaggioRC >= ver2 and always gives the same verdict as check 2.
-                writer.WriteLine("       > Accelerazione verticale MAX del raccordo altimetrico circolare OK (minore di " & Math.Round(Amax, 4) & "m/s2)")
+                writer.WriteLine("       > Accelerazione verticale MAX del raccordo altimetrico parabolico OK (minore di " & Math.Round(Amax, 4) & "m/s2)")
                 ' Verification lists are {status, value, minimum, maximum}. Length and radius
                 ' checks stop at three items, so readers of index 3 must expect shorter lists.
                 dati.verifiche.Add("Accelerazione verticale massima", New List(Of String) From {"OK", Math.Round(_av, 4) & "m/s2", "", Math.Round(Amax, 4) & "m/s2"})
             Else
-                writer.WriteLine("       > Accelerazione verticale MAX del raccordo altimetrico circolare NON verificata (maggiore di " & Math.Round(Amax, 4) & "m/s2)")
+                writer.WriteLine("       > Accelerazione verticale MAX del raccordo altimetrico parabolico NON verificata (maggiore di " & Math.Round(Amax, 4) & "m/s2)")
                 dati.verifiche.Add("Accelerazione verticale massima", New List(Of String) From {"KO", Math.Round(_av, 4) & "m/s2", "", Math.Round(Amax, 4) & "m/s2"})
                 IconaNodoErrore(n, "STOP") 'Segnala errore sulla treeview
             End If
@@ -177,7 +177,7 @@ Partial Public Class mirafen
                     For j = 0 To ent.SubEntityCount - 1
                         Dim _sub As AlignmentSubEntity = ent(j)
                         If i >= _sub.StartStation And i <= _sub.EndStation Then
-                            If _sub.SubEntityType = AlignmentSubEntityType.Line Or _sub.SubEntityType = AlignmentSubEntityType.Arc Then
+                            If _sub.SubEntityType = AlignmentSubEntityType.Arc Or _sub.SubEntityType = AlignmentSubEntityType.Spiral Then
                                 ver4 = False
                                 Exit For
                             End If

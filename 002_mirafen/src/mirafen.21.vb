@@ -48,7 +48,7 @@ Partial Public Class mirafen
             nodo.Tag = pos + 1 & "." & subentity
             IconaNodo(nodo, "OK")
 
-            dati.pos = (pos + 1).ToString
+            dati.pos = (pos + 1).ToString & "." & subentity
             dati.tipo = "Rettifilo"
             dati.progressive.Add("Iniziale", ScriviProgressiva(oLine.StartStation))
             dati.progressive.Add("Finale", ScriviProgressiva(oLine.EndStation))
@@ -194,8 +194,7 @@ Partial Public Class mirafen
                     Dim dati As New datiEnt
                     dati.progressive = New Dictionary(Of String, String)
                     dati.verifiche = New Dictionary(Of String, List(Of String))
-                    ' dati.pos carries no subentity number, unlike the node key and tag.
-                    dati.pos = (pos + 1).ToString & Rango
+                    dati.pos = (pos + 1).ToString & "." & subentity & Rango
                     dati.tipo = "Rettifilo"
                     dati.progressive.Add("Iniziale", ScriviProgressiva(oLine.StartStation))
                     dati.progressive.Add("Finale", ScriviProgressiva(oLine.EndStation))
@@ -265,11 +264,12 @@ Partial Public Class mirafen
 
                         ' ent is the text between "ID=" and the first comma. "ID=3.1 Rettifilo, da
                         ' progressiva ..." gives "3.1 Rettifilo", and val gets everything after
-                        ' that comma.
-                        ent = lineStr.Substring(3, lineStr.IndexOf(",") - 3)
+                        ' that comma. A line without a comma (an unsupported element) is all ent.
+                        Dim virgola As Integer = If(lineStr.Contains(","), lineStr.IndexOf(","), lineStr.Length)
+                        ent = lineStr.Substring(3, virgola - 3)
                         rango = ""
                         tipo = "Dati"
-                        val = lineStr.Substring(lineStr.IndexOf(",") + 1)
+                        val = If(virgola < lineStr.Length, lineStr.Substring(virgola + 1), "")
                         salva = True
 
                     ElseIf lineStr.StartsWith("       > ") Then

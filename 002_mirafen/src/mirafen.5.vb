@@ -426,7 +426,7 @@ Partial Public Class mirafen
         Dim ProgressivaMetri As Double = p / 1000
         ' The "00000" padding guarantees five digits for the substrings. Example: p 2500 gives
         ' fraction "5", then "500000", then "2+500.00". p 3000 gives "3+000.00".
-        Dim decimale As String = (ProgressivaMetri - Math.Truncate(ProgressivaMetri)).ToString.Replace("0.", "") & "00000"
+        Dim decimale As String = ((p - Math.Truncate(ProgressivaMetri) * 1000) / 1000).ToString.Replace("0.", "") & "00000"
 
         If p >= 0 Then
             prog = (Convert.ToString(Math.Abs(Math.Truncate(ProgressivaMetri))) & "+" & decimale.Substring(0, 3) + "." + decimale.Substring(3, 2))
@@ -470,7 +470,6 @@ Partial Public Class mirafen
             myImages.Images.Add("BLUE_WARNING", GetIcon("blue_warning.ico"))
             myImages.Images.Add("GREEN_WARNING", GetIcon("green_warning.ico"))
             myPalette.TreeView1.ImageList = myImages
-            myPalette.TextBoxNomeTracciato.Text = m_Alignment.Name
 
             m_PaletteSet_ProfileCheck.Icon = GetIcon("italia.ico")
             m_PaletteSet_ProfileCheck.Dock = DockSides.None
@@ -487,6 +486,7 @@ Partial Public Class mirafen
             ' è previamente aperto
             myPalette.TreeView1.Nodes.Clear()
         End If
+        myPalette.TextBoxNomeTracciato.Text = m_Alignment.Name
 
         ' True means the palette was already set up and its tree has just been emptied.
         Return previouslyOpened

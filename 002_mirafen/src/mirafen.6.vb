@@ -406,27 +406,36 @@ Partial Public Class mirafen
                     WriteObjectXDATA("Emax", Emax)
                 End If
 
-                ' Worked example: with Vmax 150, Vmin 80, Emax 100 and Imax 130, this gives 11.8 ×
-                ' (22500 − 6400) / 230 = 826. Equal Vmax and Vmin give Rmin 0.
-                Rmin = 11.8 * (Vmax ^ 2 - Vmin ^ 2) / (Emax_calcolato + Imax_calcolato)
-                ' With the same inputs, Dmax = (130 × 6400 + 100 × 22500) / 16100 ≈ 191.43, before
-                ' the cap below is applied.
-                Dmax = ((Imax_calcolato * (Vmin ^ 2) + Emax_calcolato * (Vmax ^ 2)) / (Vmax ^ 2 - Vmin ^ 2))
+                ' Rmin and Dmax for the speed V: Vmax for the alignment, Vp for a design-speed section.
+                Dim calcola = Sub(V As Double)
+                                  ' Worked example: with Vmax 150, Vmin 80, Emax 100 and Imax 130, this gives 11.8 ×
+                                  ' (22500 − 6400) / 230 = 826. Equal Vmax and Vmin give Rmin 0.
+                                  Rmin = 11.8 * (V ^ 2 - Vmin ^ 2) / (Emax_calcolato + Imax_calcolato)
+                                  ' With the same inputs, Dmax = (130 × 6400 + 100 × 22500) / 16100 ≈ 191.43, before
+                                  ' the cap below is applied.
+                                  Dmax = ((Imax_calcolato * (Vmin ^ 2) + Emax_calcolato * (V ^ 2)) / (V ^ 2 - Vmin ^ 2))
 
-                ' Dmax never exceeds the Dmax_massimo value for the chosen normativa.
-                If Dmax > leggeXML(normativa, "DEFINIZIONEVEL", "Dmax_massimo", "") Then
-                    Dmax = leggeXML(normativa, "DEFINIZIONEVEL", "Dmax_massimo", "")
-                End If
+                                  ' Dmax never exceeds the Dmax_massimo value for the chosen normativa.
+                                  If Dmax > leggeXML(normativa, "DEFINIZIONEVEL", "Dmax_massimo", "") Then
+                                      Dmax = leggeXML(normativa, "DEFINIZIONEVEL", "Dmax_massimo", "")
+                                  End If
 
-                Rmin = Round(Rmin, 2)
-                Dmax = Round(Dmax, 2)
+                                  Rmin = Round(Rmin, 2)
+                                  Dmax = Round(Dmax, 2)
 
-                ' The normativa defaults are used only when both rounded results are exactly zero.
-                If Rmin = 0 And Dmax = 0 Then
-                    Rmin = leggeXML(normativa, "DEFINIZIONEVEL", "Raggio_minimo", "")
-                    Dmax = leggeXML(normativa, "DEFINIZIONEVEL", "Dmax_massimo", "")
-                End If
+                                  ' The normativa defaults are used only when both rounded results are exactly zero.
+                                  If Rmin = 0 And Dmax = 0 Then
+                                      Rmin = leggeXML(normativa, "DEFINIZIONEVEL", "Raggio_minimo", "")
+                                      Dmax = leggeXML(normativa, "DEFINIZIONEVEL", "Dmax_massimo", "")
+                                  End If
+                              End Sub
 
+                ' Each section's "Vp,Rcalc,Dmax", read by VerificaSopraelevFerr.
+                For Each tratta As DesignSpeed In m_Alignment.DesignSpeeds
+                    calcola(tratta.Value)
+                    WriteObjectXDATA("Dati" & tratta.SpeedNumber, tratta.Value & "," & Rmin & "," & Dmax)
+                Next
+                calcola(Vmax)
                 WriteObjectXDATA("Rmin", Rmin)
                 WriteObjectXDATA("Dmax", Dmax)
 

@@ -312,10 +312,10 @@ Partial Public Class mirafen
             End If
             If dContraccolpo <= MaxContraccolpo Then
                 writer.WriteLine("       > Contraccolpo Ψ OK (minore di " & CStr(Math.Round(MaxContraccolpo, 4)) & "m/s2)")
-                oDati.verifiche.Add("Contraccolpo", New List(Of String) From {"OK", CStr(Math.Round(dContraccolpo, 4)) + "m/s2", CStr(Math.Round(MaxContraccolpo, 4)) + "m/s2"})
+                oDati.verifiche.Add("Contraccolpo", New List(Of String) From {"OK", CStr(Math.Round(dContraccolpo, 4)) + "m/s2", "", CStr(Math.Round(MaxContraccolpo, 4)) + "m/s2"})
             Else
                 writer.WriteLine("       > Contraccolpo Ψ NON verificato (maggiore di " & CStr(Math.Round(MaxContraccolpo, 4)) & "m/s2)")
-                oDati.verifiche.Add("Contraccolpo", New List(Of String) From {"KO", CStr(Math.Round(dContraccolpo, 4)) + "m/s2", CStr(Math.Round(MaxContraccolpo, 4)) + "m/s2"})
+                oDati.verifiche.Add("Contraccolpo", New List(Of String) From {"KO", CStr(Math.Round(dContraccolpo, 4)) + "m/s2", "", CStr(Math.Round(MaxContraccolpo, 4)) + "m/s2"})
                 IconaNodoErrore(currentNode, "STOP")
             End If
             ' Reached only when every step above succeeded.

@@ -201,9 +201,9 @@ Partial Public Class mirafen
                 Dim VMin_Extraurb As String = ReadObjectXDATA("Vmin")
                 Dim VMax_Extraurb As String = ReadObjectXDATA("Vmax")
 
-                ' Only the stored type "Circolazione omotachica" skips the form. Any other value,
+                ' Only the stored type "Circolazione Omotachica" skips the form. Any other value,
                 ' including an empty one, opens it.
-                If tipoStrada <> "Circolazione omotachica" Then
+                If tipoStrada <> "Circolazione Omotachica" Then
                     Dim fForm As New FormRanghi
                     fForm.tema = m_tema
                     ' A stored value is preselected only when one exists. Otherwise the combo

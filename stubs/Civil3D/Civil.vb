@@ -670,8 +670,8 @@ Namespace Autodesk.Civil.DatabaseServices
                 Return AValue
             End Get
             Set(value As Double)
-                AValue = value
                 If SpiralDefinition = Civil.SpiralType.Clothoid Then Length = value * value * Math.Abs(1 / RadiusIn - 1 / RadiusOut)
+                AValue = value
             End Set
         End Property
 
