@@ -49,22 +49,28 @@ Public Class PaletteTest
 
     <Fact>
     Public Sub Clic_destro_riempie_le_griglie()
-        Apri("composte.xml")
-        Digita("VerificaFerroviaria")
         Dim griglie = ""
-        For Each nodo In {"2.4", "2.3", "5.2"}
-            Esegui(Sub()
-                       Clic(nodo)
-                       griglie &= Controllo(Of Label)("lblTipoEnt").Text & vbLf & Griglia("dgProgressive") & vbLf & Griglia("dgVerifiche") & vbLf & Griglia("dgEdit") & vbLf
-                   End Sub)
+        For Each prova In {"ferrovia.xml|3|2", "composte.xml|2.4|2.3|2.1|5.2"}
+            Dim parti = prova.Split("|"c)
+            Apri(parti(0))
+            Digita("VerificaFerroviaria")
+            For Each nodo In parti.Skip(1)
+                Esegui(Sub()
+                           Clic(nodo)
+                           griglie &= Controllo(Of Label)("lblTipoEnt").Text & vbLf & Griglia("dgProgressive") & vbLf & Griglia("dgVerifiche") & vbLf & Griglia("dgEdit") & vbLf
+                       End Sub)
+            Next
         Next
         Assert.Contains("2.4 - Curva circolare" & vbLf & "Iniziale;0+650.00|Finale;0+850.00|", griglie)
         Assert.Contains("|Raggio;1200m|", griglie)
-        ' Maximum limits go in the Max column (the fourth).
         Assert.Contains(vbLf & "Raggio della curva;1200m;1631.6049m|", griglie)
-        Assert.Contains("|Eccesso sopraeleveazione massimo;72mm;;110mm|", griglie)
         Assert.Contains(vbLf & "Raggio;1200.0;Applica" & vbLf & "2.3 - Curva a raggio variabile", griglie)
+        ' Maximum limits go in the Max column (the fourth), for arcs and spirals, whole or parts of a compound shape.
+        Assert.Contains("|Eccesso sopraeleveazione massimo;51mm;;110mm|", griglie)
+        Assert.Contains("|Eccesso sopraeleveazione massimo;72mm;;110mm|", griglie)
+        Assert.Contains("|Contraccolpo;0.1326m/s2;;0.36m/s2" & vbLf & "Lunghezza;200.0;Applica", griglie)
         Assert.Contains("|Contraccolpo;0.3754m/s2;;0.36m/s2" & vbLf & "Lunghezza;50.0;Applica", griglie)
+        Assert.Contains("|Contraccolpo;0.2979m/s2;;0.36m/s2" & vbLf & "Lunghezza;100.0;Applica", griglie)
         ' The tangent of a spiral-line-spiral.
         Assert.Contains("5.2 - Rettifilo" & vbLf & "Iniziale;1+900.00|Finale;2+100.00|", griglie)
     End Sub
@@ -155,8 +161,10 @@ Public Class PaletteTest
     Public Sub Inserisce_la_tabella_del_report()
         Apri("ferrovia.xml")
         Digita("VerificaFerroviaria")
+        SulThreadUI(Sub() Assert.Equal("Ferrovia", Controllo(Of TextBox)("TextBoxNomeTracciato").Text))
         Dim disegno = Apri("composte.xml")
         Digita("VerificaFerroviaria")
+        SulThreadUI(Sub() Assert.Equal("Composta", Controllo(Of TextBox)("TextBoxNomeTracciato").Text))
         Civil3D.Host.Typed.Add("100,200")
         Esegui(Sub() Bottone("ButtonInsertTable"))
         Assert.Contains("Punto di inserimento tabella: 100,200", RigaComando)

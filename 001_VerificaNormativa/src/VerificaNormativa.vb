@@ -637,9 +637,25 @@ Partial Public Class VerificaNormativa
   ''' <summary>
   ''' Sets the radius of the arc tagged pos, "n" for the n-th entity or "n.m" for its m-th
   ''' sub-entity, 1-based as in ZoomToSegment. valore is parsed with the current culture, as the
-  ''' palette wrote it. Any failure, a tag that is not an arc included, changes nothing.
+  ''' palette wrote it.
   ''' </summary>
   Public Sub modificaRaggio(ByVal pos As String, ByVal valore As String)
+    modificaElemento(pos, Sub(el) el.Radius = CDbl(valore))
+  End Sub
+
+  ''' <summary>
+  ''' Sets the parameter A of the spiral tagged pos, as modificaRaggio does for arcs. For a
+  ''' clothoid the radius it joins is kept, so its length becomes A²/R.
+  ''' </summary>
+  Public Sub modificaParA(ByVal pos As String, ByVal valore As String)
+    modificaElemento(pos, Sub(el) el.A = CDbl(valore))
+  End Sub
+
+  ''' <summary>
+  ''' Applies the change, late bound, to the element tagged pos and commits it. Any failure, a
+  ''' tag whose element lacks the property included, changes nothing.
+  ''' </summary>
+  Private Sub modificaElemento(ByVal pos As String, ByVal modifica As Action(Of Object))
     Try
       Dim doc As Document = Autodesk.AutoCAD.ApplicationServices.Core.Application.DocumentManager.MdiActiveDocument
       Dim tag() As String = pos.Split("."c)
@@ -648,40 +664,7 @@ Partial Public Class VerificaNormativa
         Using tr As Transaction = doc.Database.TransactionManager.StartTransaction()
           Dim tracciato As Alignment = tr.GetObject(m_Alignment.ObjectId, OpenMode.ForWrite)
           Dim ent As AlignmentEntity = tracciato.Entities.GetEntityByOrder(CInt(tag(0)) - 1)
-          If tag.Length > 1 Then
-            Dim arco As AlignmentSubEntityArc = ent(CInt(tag(1)) - 1)
-            arco.Radius = CDbl(valore)
-          Else
-            Dim arco As AlignmentArc = ent
-            arco.Radius = CDbl(valore)
-          End If
-          tr.Commit()
-        End Using
-      End Using
-    Catch ex As System.Exception
-      MsgBox("Soluzione impossibile", MsgBoxStyle.Exclamation, "Verifica normativa")
-    End Try
-  End Sub
-
-  ''' <summary>
-  ''' Sets the parameter A of the spiral tagged pos, as modificaRaggio does for arcs. For a
-  ''' clothoid the radius it joins is kept, so its length becomes A²/R.
-  ''' </summary>
-  Public Sub modificaParA(ByVal pos As String, ByVal valore As String)
-    Try
-      Dim doc As Document = Autodesk.AutoCAD.ApplicationServices.Core.Application.DocumentManager.MdiActiveDocument
-      Dim tag() As String = pos.Split("."c)
-      Using doc.LockDocument()
-        Using tr As Transaction = doc.Database.TransactionManager.StartTransaction()
-          Dim tracciato As Alignment = tr.GetObject(m_Alignment.ObjectId, OpenMode.ForWrite)
-          Dim ent As AlignmentEntity = tracciato.Entities.GetEntityByOrder(CInt(tag(0)) - 1)
-          If tag.Length > 1 Then
-            Dim clotoide As AlignmentSubEntitySpiral = ent(CInt(tag(1)) - 1)
-            clotoide.A = CDbl(valore)
-          Else
-            Dim clotoide As AlignmentSpiral = ent
-            clotoide.A = CDbl(valore)
-          End If
+          modifica(If(tag.Length > 1, ent(CInt(tag(1)) - 1), ent))
           tr.Commit()
         End Using
       End Using
