@@ -36,7 +36,7 @@ Public Class ComandiFerroviaTest
     End Function
 
     Private Shared Function Sopraelevazioni(disegno As XDocument) As String
-        Return String.Join(" ", disegno.Descendants("CriticalStation").Select(Function(c) c.@station & "=" & c.@cant))
+        Return String.Join(" ", disegno.Descendants("CriticalStation").Select(Function(c) c.@station & "=" & Xml.XmlConvert.ToString(Math.Round(Xml.XmlConvert.ToDouble(c.@cant), 6))))
     End Function
 
     ''' <summary>The mirafen palette's control of that name; to be called on the UI thread.</summary>
@@ -83,8 +83,7 @@ Public Class ComandiFerroviaTest
         Assert.Equal({"Sopraelevazione verificata correttamente dopo correzione"}, Messaggi)
         ' Curve 800-1250 (R 2000) lies in section 1 (Dati1=160,876.57,160): 160 · 876.57 / 2000 / 1000;
         ' curve 2330-2850 lies in section 2, whose data equal the alignment's: unchanged.
-        Assert.Equal("600=0 800=0.0701256 1250=0.0701256 1450=0 2150=0 2330=0.115 2850=0.115 3030=0",
-                     Sopraelevazioni(Salva(disegno)).Replace("0.07012560000000001", "0.0701256"))
+        Assert.Equal("600=0 800=0.070126 1250=0.070126 1450=0 2150=0 2330=0.115 2850=0.115 3030=0", Sopraelevazioni(Salva(disegno)))
     End Sub
 
     <Fact>
@@ -97,6 +96,7 @@ Public Class ComandiFerroviaTest
 
     <Fact>
     Public Sub VerificaRanghi_riscrive_le_tratte_e_verifica_ogni_tratta()
+        File.Delete(Path.Combine(Path.GetTempPath(), "Verifica_Ranghi.txt"))
         Dim disegno = Apri("ferrovia.xml")
         Dim calcolate As String = Nothing
         Digita("VerificaRanghi", Sub(f)
