@@ -150,6 +150,28 @@ Public Class ComandiFerroviaTest
     End Sub
 
     <Fact>
+    Public Sub VerificaRanghi_il_messaggio_sulla_finestra_attiva_non_le_resta_legato()
+        Apri("ferrovia.xml")
+        Digita("VerificaRanghi", Sub(f)
+                                     ' The user works in the dialog, the active form when the message shows (after this answer).
+                                     f.Activate()
+                                     f.BeginInvoke(New MethodInvoker(Sub()
+                                                                         Dim griglia = CType(f.Controls.Find("lstTratte", True).Single(), DataGridView)
+                                                                         griglia.CurrentCell = griglia.Rows(0).Cells(5)
+                                                                         griglia.BeginEdit(True)
+                                                                         griglia.EditingControl.Text = "400"
+                                                                         griglia.EndEdit()
+                                                                         Premi(f, "btVerifica")
+                                                                     End Sub))
+                                 End Sub)
+        Assert.Equal({"Velocità impostata maggiore di quella massima 250 per il rango P"}, Messaggi)
+        ' Under Mono the message box took the dialog as its owner; a link left after closing lets the finalizer of the
+        ' one lay out the other, which may be finalized already, and end the host.
+        Assert.Equal(2, Finestre.Count)
+        Assert.All(Finestre, Sub(f) Assert.Null(f.Owner))
+    End Sub
+
+    <Fact>
     Public Sub VerificaRanghi_conferma_solo_con_i_dati_completi_e_salta_la_circolazione_omotachica()
         Apri("ferrovia-corta.xml")
         Dim rifiuti As New List(Of Boolean)

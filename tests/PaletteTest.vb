@@ -165,9 +165,16 @@ Public Class PaletteTest
         Dim disegno = Apri("composte.xml")
         Digita("VerificaFerroviaria")
         SulThreadUI(Sub() Assert.Equal("Composta", Controllo(Of TextBox)("TextBoxNomeTracciato").Text))
-        Civil3D.Host.Typed.Add("100,200")
-        Esegui(Sub() Bottone("ButtonInsertTable"))
-        Assert.Contains("Punto di inserimento tabella: 100,200", RigaComando)
+        ' With the command loop running, as in the start, the line typed at the button's prompt is the prompt's.
+        Dim comandi = Ascolta()
+        Battute("Punto di inserimento tabella:") = "100,200"
+        ' Should the loop take the line, the prompt would wait forever: the end of the input then cancels it.
+        Using attesa As New Threading.Timer(Sub(s) Civil3D.Host.Typed.CompleteAdding(), Nothing, 10000, Threading.Timeout.Infinite)
+            Esegui(Sub() Bottone("ButtonInsertTable"))
+        End Using
+        Civil3D.Host.Typed.Add("QUIT")
+        comandi.Join()
+        Assert.DoesNotContain("Comando sconosciuto", RigaComando)
         Dim tabella = Salva(disegno).Root.Element("Table")
         Assert.Equal("100,200,0", tabella.@position)
         Dim celle = tabella.Elements("Cell").ToDictionary(Function(c) c.@row & "," & c.@column, Function(c) c.Value)

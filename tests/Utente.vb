@@ -8,8 +8,12 @@ Public Module Utente
     Private ui As Control
     ''' <summary>Texts of the message boxes answered during the last command.</summary>
     Public Messaggi As New List(Of String)
+    ''' <summary>The message boxes and dialogs answered during the last command.</summary>
+    Public Finestre As New List(Of Form)
     ''' <summary>What the command line showed during the last command.</summary>
     Public RigaComando As String = ""
+    ''' <summary>The line the user types when the command line shows a prompt (its text, trimmed), once.</summary>
+    Public Battute As New Dictionary(Of String, String)
 
     Private ReadOnly radice As String = Path.GetFullPath(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "..", "..", "..", ".."))
 
@@ -45,9 +49,9 @@ Public Module Utente
     ''' <summary>Runs an action on the UI thread (e.g. a palette's handler), answering forms and message boxes as Digita does.</summary>
     Public Sub Esegui(azione As Action, ParamArray risposte() As Action(Of Form))
         Messaggi.Clear()
-        Dim visti As New HashSet(Of Form)
+        Finestre.Clear()
         Dim prossima As Integer = 0
-        Dim uscita As New StringWriter()
+        Dim uscita As New Terminale()
         Dim precedente = Console.Out
         Console.SetOut(uscita)
         Try
@@ -55,8 +59,8 @@ Public Module Utente
                             Dim timer As New Timer With {.Interval = 100}
                             AddHandler timer.Tick, Sub()
                                                        For Each f As Form In Application.OpenForms.Cast(Of Form).ToList()
-                                                           If Not f.Modal OrElse Not f.Visible OrElse visti.Contains(f) Then Continue For
-                                                           visti.Add(f)
+                                                           If Not f.Modal OrElse Not f.Visible OrElse Finestre.Contains(f) Then Continue For
+                                                           Finestre.Add(f)
                                                            Dim testo = f.GetType().GetField("msgbox_text", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance)
                                                            If testo IsNot Nothing Then
                                                                Messaggi.Add(testo.GetValue(f))
@@ -82,6 +86,27 @@ Public Module Utente
             Console.Write(RigaComando)
         End Try
     End Sub
+
+    ''' <summary>The command line as the user reads it: when it shows a prompt of Battute, its line is typed.</summary>
+    Private Class Terminale
+        Inherits StringWriter
+
+        Public Overrides Sub Write(value As String)
+            MyBase.Write(value)
+            Dim riga As String = Nothing
+            If value IsNot Nothing AndAlso Battute.TryGetValue(value.Trim(), riga) Then
+                Battute.Remove(value.Trim())
+                Civil3D.Host.Typed.Add(riga)
+            End If
+        End Sub
+    End Class
+
+    ''' <summary>Starts the host's command loop on its own thread, as the start does; typing QUIT ends it.</summary>
+    Public Function Ascolta() As Threading.Thread
+        Dim comandi As New Threading.Thread(Sub() Civil3D.Host.Dispatch(ui)) With {.IsBackground = True}
+        comandi.Start()
+        Return comandi
+    End Function
 
     ''' <summary>Sets a text box or picks a combo item of an open form.</summary>
     Public Sub Compila(f As Form, nome As String, valore As String)

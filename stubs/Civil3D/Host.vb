@@ -22,8 +22,11 @@ Namespace Civil3D
         Private ReadOnly commands As New Dictionary(Of String, MethodInfo)(StringComparer.OrdinalIgnoreCase)
         Private ReadOnly applications As New List(Of IExtensionApplication)
         Private ReadOnly pluginFolders As New List(Of String)
-        ''' <summary>True while Main reads standard input: a prompt then waits for its line.</summary>
+        ''' <summary>True while the command loop runs: a prompt then waits for its line.</summary>
         Private interactive As Boolean
+        ''' <summary>How many prompts wait for a line; while any does, the command loop takes none.</summary>
+        Private waitingPrompts As Integer
+        Private ReadOnly promptLock As New Object()
 
         <STAThread>
         Public Sub Main(args As String())
@@ -31,12 +34,14 @@ Namespace Civil3D
             For Each plugin In args.Skip(1)
                 Load(plugin)
             Next
-            interactive = True
             Dim ui As New Control()
             Dim handle = ui.Handle ' created on this (the UI) thread, so Invoke on ui runs here
             Dim reader As New Thread(AddressOf ReadInput) With {.IsBackground = True}
             reader.Start()
-            Dim dispatcher As New Thread(Sub() Dispatch(ui)) With {.IsBackground = True}
+            Dim dispatcher As New Thread(Sub()
+                                             Dispatch(ui)
+                                             ui.BeginInvoke(New MethodInvoker(AddressOf Application.ExitThread))
+                                         End Sub) With {.IsBackground = True}
             dispatcher.Start()
             Application.Run()
             For Each app In applications
@@ -53,7 +58,10 @@ Namespace Civil3D
 
         ''' <summary>Loads a plug-in: starts its extension applications and registers its commands.</summary>
         Public Sub Load(pluginPath As String)
-            If pluginFolders.Count = 0 Then AddHandler AppDomain.CurrentDomain.AssemblyResolve, AddressOf ResolveBesidePlugins
+            If pluginFolders.Count = 0 Then
+                AddHandler AppDomain.CurrentDomain.AssemblyResolve, AddressOf ResolveBesidePlugins
+                AddHandler Application.Idle, AddressOf WatchDialogs
+            End If
             pluginFolders.Add(IO.Path.GetDirectoryName(IO.Path.GetFullPath(pluginPath)))
             Dim plugin = Assembly.LoadFrom(pluginPath)
             For Each type In plugin.GetTypes()
@@ -113,18 +121,48 @@ Namespace Civil3D
         End Sub
 
         ''' <summary>
+        ''' Under Mono a form shown as a dialog with no owner (a message box over a plug-in's dialog, a dialog opened while
+        ''' the palette is active) takes the active form as its owner and keeps it after closing. When both are dropped,
+        ''' the finalizer of the owned form lays out its owner on the finalizer thread, with fonts that may be finalized
+        ''' already, and the process ends. So each dialog shown with an owner is released from it once closed.
+        ''' </summary>
+        Private Sub WatchDialogs(sender As Object, e As EventArgs)
+            For Each dialog In Application.OpenForms.Cast(Of Form)().Where(Function(f) f.Modal AndAlso f.Owner IsNot Nothing)
+                RemoveHandler dialog.HandleDestroyed, AddressOf ReleaseOwner
+                AddHandler dialog.HandleDestroyed, AddressOf ReleaseOwner
+            Next
+        End Sub
+
+        ''' <summary>Cuts the link when a closed dialog's window is destroyed, which Mono does after activating its owner again.</summary>
+        Private Sub ReleaseOwner(sender As Object, e As EventArgs)
+            Dim dialog = DirectCast(sender, Form)
+            RemoveHandler dialog.HandleDestroyed, AddressOf ReleaseOwner
+            dialog.Owner = Nothing
+        End Sub
+
+        ''' <summary>
         ''' Shows a prompt and returns the next typed line, Nothing when cancelled (empty line, end of input, or no line
-        ''' queued while no one reads standard input). While waiting, the UI stays responsive.
+        ''' queued while the command loop does not run). While waiting, the UI stays responsive and every typed line is
+        ''' the prompt's, whoever raised it (a command or a palette's button).
         ''' </summary>
         Friend Function Prompt(message As String) As String
             Console.Out.Write(message)
             Console.Out.Flush()
             Dim line As String = Nothing
             If interactive Then
-                Do Until Typed.TryTake(line, 50)
-                    If Typed.IsCompleted Then Exit Do
-                    Application.DoEvents()
-                Loop
+                SyncLock promptLock
+                    waitingPrompts += 1
+                End SyncLock
+                Try
+                    Do Until Typed.TryTake(line, 50)
+                        If Typed.IsCompleted Then Exit Do
+                        Application.DoEvents()
+                    Loop
+                Finally
+                    SyncLock promptLock
+                        waitingPrompts -= 1
+                    End SyncLock
+                End Try
             Else
                 Typed.TryTake(line)
             End If
@@ -148,13 +186,15 @@ Namespace Civil3D
             Typed.CompleteAdding()
         End Sub
 
-        ''' <summary>The command loop: each line runs on the UI thread, and the next prompt waits for it to finish.</summary>
-        Private Sub Dispatch(ui As Control)
+        ''' <summary>
+        ''' The command loop, until QUIT or the end of the input: each typed line that no prompt waits for runs as a command
+        ''' on the thread of ui (the UI thread), and the next "Comando:" waits for it to finish.
+        ''' </summary>
+        Public Sub Dispatch(ui As Control)
+            interactive = True
             Do
-                Console.Out.Write("Comando: ")
-                Console.Out.Flush()
-                Dim line As String = Nothing
-                If Not Typed.TryTake(line, Timeout.Infinite) Then
+                Dim line = NextCommand()
+                If line Is Nothing Then
                     Console.Out.WriteLine()
                     Exit Do
                 End If
@@ -162,8 +202,33 @@ Namespace Civil3D
                 If line.Trim().Equals("QUIT", StringComparison.OrdinalIgnoreCase) Then Exit Do
                 ui.Invoke(New MethodInvoker(Sub() Execute(line)))
             Loop
-            ui.BeginInvoke(New MethodInvoker(AddressOf Application.ExitThread))
+            interactive = False
         End Sub
+
+        ''' <summary>
+        ''' Shows "Comando:" and returns the next typed line that no prompt waits for, Nothing at the end of the input.
+        ''' "Comando:" is shown again once a prompt raised meanwhile (by a palette's button) has its line.
+        ''' </summary>
+        Private Function NextCommand() As String
+            Dim line As String = Nothing
+            Dim shown As Boolean = False
+            Do
+                SyncLock promptLock
+                    If waitingPrompts > 0 Then
+                        shown = False
+                    Else
+                        If Not shown Then
+                            Console.Out.Write("Comando: ")
+                            Console.Out.Flush()
+                            shown = True
+                        End If
+                        If Typed.TryTake(line) Then Return line
+                    End If
+                End SyncLock
+                If Typed.IsCompleted Then Return Nothing
+                Thread.Sleep(50)
+            Loop
+        End Function
 
     End Module
 
