@@ -185,6 +185,10 @@ Public Class VerificaNormativaTest
                         Assert.Equal("Raggio|450.0|Applica", Righe("dgEdit").Single())
                         CliccaCella("dgVerifiche", 1, 0)
                         Assert.Contains("DM 05.11.2001 (strade)", Di(Of RichTextBox)("RichTextBox1").Text)
+                        ' A click on the column header raises the event with row -1 (the stand-in's Mono grid does not
+                        ' raise it for headers, so the handler is called as Windows does); the help stays as it is.
+                        Invoca(Paletta(), "dgVerifiche_CellContentClick", Di(Of DataGridView)("dgVerifiche"), New DataGridViewCellEventArgs(0, -1))
+                        Assert.Contains("DM 05.11.2001 (strade)", Di(Of RichTextBox)("RichTextBox1").Text)
                     End Sub)
         Esegui(Sub() Clicca("6.2", doppio:=True))
         ' The arc of the spiral-curve-spiral, from (1484.564,2441.378) to (1576.054,2517.789).
@@ -202,6 +206,9 @@ Public Class VerificaNormativaTest
         Verifica("VerificaNormativa", "Cat. C (Extraurbana Secondaria)", "90")
         SulThreadUI(Sub()
                         Clicca("6.2")
+                        ' Text that is not a number is not applied.
+                        Di(Of DataGridView)("dgEdit").Rows(0).Cells(1).Value = "trecento"
+                        CliccaCella("dgEdit", 0, 2)
                         Di(Of DataGridView)("dgEdit").Rows(0).Cells(1).Value = "350"
                         CliccaCella("dgEdit", 0, 2)
                         Clicca("4")
@@ -219,6 +226,28 @@ Public Class VerificaNormativaTest
         Assert.Contains("[Lunghezza=120m, Raggio=350]", testo)
         Assert.Contains("       > Criterio ottico verificato: A = 190 compreso in tra 150 e 450", testo)
         SulThreadUI(Sub() Assert.Equal("OK", Di(Of TreeView)("TreeView1").Nodes("4").ImageKey))
+    End Sub
+
+    <Fact>
+    Public Sub Clotoidi_in_sequenza_A_confrontato_con_la_clotoide_seguente()
+        Apri("clotoidi-in-sequenza.xml")
+        Dim testo = Verifica("VerificaNormativa", "Cat. C (Extraurbana Secondaria)", "60")
+        ' The spiral out of the 320 m arc, then the outgoing spiral of the spiral-tangent-spiral, each against the
+        ' entering spiral of the spiral-curve-spiral that follows.
+        Assert.Contains("       > Campo di utilizzo clotoidi verificato: A1/A2 = 160/200 = 0.8 compreso tra 2/3 e 3/2", testo)
+        Assert.Contains("       > Campo di utilizzo clotoidi verificato: A1/A2 = 240/240 = 1 compreso tra 2/3 e 3/2", testo)
+        ' A station 5 cm past the first kilometre.
+        Assert.Contains("ID=7.3 Curva a raggio variabile, da progressiva 1+000.05 a 1+080.00", testo)
+    End Sub
+
+    <Fact>
+    Public Sub Zona_da_evitare_comprende_l_angolo_dell_ultimo_vertice()
+        Apri("strada.xml")
+        SulThreadUI(Sub()
+                        Dim tipo = AppDomain.CurrentDomain.GetAssemblies().Select(Function(a) a.GetType("VerificaNormativa.VerificaNormativa")).First(Function(t) t IsNot Nothing)
+                        ' (90,10) lies in the corner between the last two vertices, (100,53.18) and (100,0), and the first, (11.97,0).
+                        Assert.Equal(1, CInt(Invoca(Activator.CreateInstance(tipo), "InZonaEvitare", 90.0, 10.0)))
+                    End Sub)
     End Sub
 
 End Class

@@ -127,12 +127,13 @@ Public Class FormMostraRisultatiAnalisi
     End Sub
 
     Private Sub dgEdit_CellContentClick(sender As Object, e As DataGridViewCellEventArgs) Handles dgEdit.CellContentClick
-        ' Column 2 is the "Applica" button column; clicks on other cells do nothing.
-        If e.ColumnIndex = 2 Then
+        ' Column 2 is the "Applica" button column; clicks on other cells, or on its header, do
+        ' nothing.
+        If e.ColumnIndex = 2 And e.RowIndex >= 0 Then
             Dim verif As New VerificaNormativa
             Dim dato As String = dgEdit.Rows(e.RowIndex).Cells(1).Value
-            ' Only a non-empty, positive value is applied.
-            If dato <> "" Then
+            ' Only a numeric, positive value is applied.
+            If IsNumeric(dato) Then
                 If dato > 0 Then
                     ' The row label picks the edit: "Raggio" changes the radius and "A" the
                     ' clothoid parameter.
@@ -157,6 +158,8 @@ Public Class FormMostraRisultatiAnalisi
     End Sub
 
     Private Sub dgVerifiche_CellContentClick(sender As Object, e As DataGridViewCellEventArgs) Handles dgVerifiche.CellContentClick
+        ' A click on the column header (row -1) shows no help.
+        If e.RowIndex < 0 Then Exit Sub
         Dim col As String = dgVerifiche.Rows(e.RowIndex).Cells(0).Value
         Dim fName As System.IO.Stream = Nothing
 
@@ -203,6 +206,7 @@ Public Class FormMostraRisultatiAnalisi
         End Select
         If Not fName Is Nothing Then
             RichTextBox1.LoadFile(fName, RichTextBoxStreamType.RichText)
+            fName.Dispose()
         Else
             RichTextBox1.Text = " "
         End If

@@ -259,7 +259,7 @@ Partial Public Class VerificaNormativa
                 End If
 
                 If Aliobjs.Count > 1 Then
-                    Dim frmTracciato As New FormSelezioneTracciato
+                    Using frmTracciato As New FormSelezioneTracciato
                     For Each obj In Aliobjs
                         ' The field is only a loop variable here; it is set again after the user
                         ' picks an alignment.
@@ -291,6 +291,7 @@ Partial Public Class VerificaNormativa
                             Exit For
                         End If
                     Next
+                    End Using
                 Else
                     'solo un tracciato
                     m_Alignment = tr.GetObject(Aliobjs.Item(0), OpenMode.ForRead)

@@ -473,7 +473,9 @@ Partial Public Class VerificaNormativa
                                             ' nodes of the tree.
                                             If myPalette.TreeView1.Nodes.Find(l_indice + 1, False).Length() >= 1 Then
                                                 Select Case ent_next.EntityType
-                                                    Case AlignmentEntityType.Spiral
+                                                    ' A following spiral, or a shape that begins with
+                                                    ' its entering spiral, holds that spiral at Item(0).
+                                                    Case AlignmentEntityType.Spiral, AlignmentEntityType.SpiralCurveSpiral, AlignmentEntityType.SpiralLineSpiral, AlignmentEntityType.SpiralCurve
                                                         Dim ent_subent As AlignmentSubEntitySpiral = ent_next.Item(0)
                                                         Check_Uso_Clotoidi(nodoMaster, l_Ape, ent_subent.A, sw, de)
                                                     Case AlignmentEntityType.SpiralSpiralCurve
@@ -884,7 +886,9 @@ Partial Public Class VerificaNormativa
                                         If (ent_next.EntityType = AlignmentEntityType.Spiral Or ent_next.EntityType = AlignmentEntityType.SpiralCurveSpiral Or ent_next.EntityType = AlignmentEntityType.SpiralLineSpiral Or ent_next.EntityType = AlignmentEntityType.SpiralCurve Or ent_next.EntityType = AlignmentEntityType.Arc) And ent_next.SubEntityCount > 0 Then
                                             If myPalette.TreeView1.Nodes.Find(l_indice + 1, False).Length() >= 1 Then
                                                 Select Case ent_next.EntityType
-                                                    Case AlignmentEntityType.Spiral
+                                                    ' A following spiral, or a shape that begins with
+                                                    ' its entering spiral, holds that spiral at Item(0).
+                                                    Case AlignmentEntityType.Spiral, AlignmentEntityType.SpiralCurveSpiral, AlignmentEntityType.SpiralLineSpiral, AlignmentEntityType.SpiralCurve
                                                         Dim ent_subent As AlignmentSubEntitySpiral = ent_next.Item(0)
                                                         Check_Uso_Clotoidi(nodoMaster, sub_l_clot2.A, ent_subent.A, sw, de)
                                                     Case AlignmentEntityType.SpiralSpiralCurve

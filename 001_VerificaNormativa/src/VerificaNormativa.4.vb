@@ -16,12 +16,13 @@ Partial Public Class VerificaNormativa
         calcolaLunMin = 0.0
 
         ' l_min_vel must be ascending and match l_min entry for entry. A speed above the last
-        ' entry leaves the result at 0.
+        ' entry, or below the first, leaves the result at 0.
         For i As Integer = 0 To l_min_vel.Count - 1
             If speed = l_min_vel(i) Then
                 calcolaLunMin = l_min(i)
                 Exit For
             ElseIf speed < l_min_vel(i) Then
+                If i = 0 Then Exit For
                 Dim dv As Double = (l_min_vel(i) - l_min_vel(i - 1)) / 100
                 Dim perc As Double = dv * (speed - l_min_vel(i - 1))
                 calcolaLunMin = l_min(i - 1) + (l_min(i) - l_min(i - 1)) * perc

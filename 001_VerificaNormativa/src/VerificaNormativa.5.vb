@@ -14,7 +14,7 @@ Partial Public Class VerificaNormativa
 
     ''' <summary>
     ''' Shared across calls. myPalette and m_Alignment must be set before any check runs; otherwise
-    ''' the resulting exception is swallowed by the check's Try.
+    ''' the resulting exception is caught by the check's Try.
     ''' </summary>
     Private Shared h As String
 
@@ -24,8 +24,8 @@ Partial Public Class VerificaNormativa
 
         ' Starts as Nothing, so a failure before the node is added returns Nothing to the caller.
         Dim Nodo As TreeNode = Nothing
-        ' Any exception from here on is swallowed. The report and dati may then hold only part of
-        ' this entity's lines, and the node may exist without its check icons.
+        ' An exception from here on is written to the report as a system error and marks the node,
+        ' when it exists, as failed; the report and dati may hold only part of this entity's lines.
         Try
             Dim m_DesignSpeed, m_Length, m_Radius, m_RadiusMIN As Double
             ' Length is measured along the alignment as the difference of stations.
@@ -108,6 +108,8 @@ Partial Public Class VerificaNormativa
             End If
 
         Catch ex As Exception
+            writer.WriteLine("       > Errore di sistema - " & ex.Message)
+            If Nodo IsNot Nothing Then IconaNodoErrore(Nodo, "STOP")
         End Try
 
         Return Nodo
@@ -252,6 +254,8 @@ Partial Public Class VerificaNormativa
             End If
 
         Catch ex As Exception
+            writer.WriteLine("       > Errore di sistema - " & ex.Message)
+            If Nodo IsNot Nothing Then IconaNodoErrore(Nodo, "STOP")
         End Try
 
         Return Nodo

@@ -49,8 +49,6 @@ Partial Public Class VerificaNormativa
         Try
             Dim ed1 As Editor = Autodesk.AutoCAD.ApplicationServices.Core.Application.DocumentManager.MdiActiveDocument.Editor
             Dim db As Database = HostApplicationServices.WorkingDatabase
-            Dim trans As Transaction = db.TransactionManager.TopTransaction
-            Using trans
                 ' Only a tangent with an element on both sides can be an inflection tangent. The
                 ' first and last tangents go straight to the plain failure.
                 If i > 0 And i < m_Alignment.Entities.Count - 1 Then
@@ -60,7 +58,7 @@ Partial Public Class VerificaNormativa
                     'AlignmentEntityType.Arc = 258
                     'AlignmentEntityType.Spiral = 259
                     If ((prev_entity.EntityType = 259 Or (prev_entity.SubEntityCount > 1 And prev_entity(prev_entity.SubEntityCount - 1).SubEntityType = AlignmentSubEntityType.Spiral)) And
-                        (succ_entity.EntityType = 259 Or (succ_entity.SubEntityCount > 1 And succ_entity(succ_entity.SubEntityCount - 1).SubEntityType = AlignmentSubEntityType.Spiral))) Then
+                        (succ_entity.EntityType = 259 Or (succ_entity.SubEntityCount > 1 And succ_entity(0).SubEntityType = AlignmentSubEntityType.Spiral))) Then
                         Dim R1 As Double
                         Dim R2 As Double
                         Dim VV1 As SpiralDirectionType
@@ -85,7 +83,7 @@ Partial Public Class VerificaNormativa
                             R2 = subEnt.A
                             VV2 = subEnt.Direction
                         Else
-                            Dim subEnt As AlignmentSubEntitySpiral = CType(succ_entity(succ_entity.SubEntityCount - 1), AlignmentSubEntitySpiral)
+                            Dim subEnt As AlignmentSubEntitySpiral = CType(succ_entity(0), AlignmentSubEntitySpiral)
                             R2 = subEnt.A
                             VV2 = subEnt.Direction
                         End If
@@ -113,7 +111,6 @@ Partial Public Class VerificaNormativa
                         End If
                     End If
                 End If
-            End Using
             If ko = False Then
                 writer.WriteLine("**NO** > Lunghezza MIN del rettifilo non raggiunta (" & l_min & "m MIN a " & speed & "Km/h)")
                 NodoCorrente.ImageKey = "WARNING"

@@ -276,7 +276,8 @@ Partial Public Class VerificaNormativa
                 IconaNodoErrore(NodoCorrente, "STOP")
             End If
         Catch ex As Exception
-
+            writer.WriteLine("       > Errore di sistema - " & ex.Message)
+            IconaNodoErrore(NodoCorrente, "STOP")
         End Try
     End Sub
 

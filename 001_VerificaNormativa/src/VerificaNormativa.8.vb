@@ -151,8 +151,9 @@ Partial Public Class VerificaNormativa
                     oNodo = tree.Add(Convert.ToString(CDbl(pos) + 1), Convert.ToString(CDbl(pos) + 1) & "* - Verificare presenza di un flesso o di un falso ovale")
                     IconaNodo(oNodo, "BLUE_WARNING")
                     ScriviPuntoInizialeFinale(osCs.SpiralIn.StartPoint, osCs.SpiralOut.EndPoint, dati.progressive, writer)
-                ElseIf (osCs.SpiralIn.RadiusOut <= 1000000.0 Or osCs.SpiralOut.RadiusIn <= 1000000.0) _
+                ElseIf osCs.SubEntityCount = 2 And (osCs.SpiralIn.RadiusOut <= 1000000.0 Or osCs.SpiralOut.RadiusIn <= 1000000.0) _
                     And osCs.SpiralIn.SpiralDefinition = 256 And osCs.SpiralOut.SpiralDefinition = 256 Then
+                    ' Two spirals meeting at a finite radius with no arc between them.
                     writer.WriteLine("**NO** > Transizione senza cerchio")
                     oNodo = tree.Add(Convert.ToString(CDbl(pos) + 1), Convert.ToString(CDbl(pos) + 1) & "* - Transizione senza cerchio")
                     IconaNodo(oNodo, "WARNING")
@@ -267,7 +268,8 @@ Partial Public Class VerificaNormativa
 
                     Dim e0 As Object = Alignment.GetEntityByOrder(i - direction)
 
-                    If NextEntityIsASpiral(e0) < 1 Then
+                    ' On this side the neighbour must end with a spiral, the part touching the arc.
+                    If Not (e0.EntityType = AlignmentEntityType.Spiral Or (e0.SubEntityCount > 1 AndAlso e0(e0.SubEntityCount - 1).SubEntityType = AlignmentSubEntityType.Spiral)) Then
                         esito = MsgErrore2
                         GoTo esci
                     Else

@@ -260,34 +260,19 @@ Partial Public Class VerificaNormativa
       pt_Y = tmp
     End If
 
-    ' The ring here runs over rows 0 to i - 1 and wraps back to row 0 through Mod i.
-    For j = 0 To i - 1
+    ' The ring here runs over rows 0 to i and wraps back to row 0 through Mod (i + 1), as in
+    ' InZonaEvitare_v2.
+    For j = 0 To i
       p1x = PolygonZonaEvitare(j, 0) - pt_X
       p1y = PolygonZonaEvitare(j, 1) - pt_Y
-      p2x = PolygonZonaEvitare((j + 1) Mod i, 0) - pt_X
-      p2y = PolygonZonaEvitare((j + 1) Mod i, 1) - pt_Y
+      p2x = PolygonZonaEvitare((j + 1) Mod (i + 1), 0) - pt_X
+      p2y = PolygonZonaEvitare((j + 1) Mod (i + 1), 1) - pt_Y
 
-      ' A vertex coinciding exactly with the point returns 1 (inside) immediately.
-      If p1x = 0 Then
-        If p1y > 0 Then
-          angolotot = angolotot + System.Math.PI / 2
-        ElseIf p1y < 0 Then
-          angolotot = angolotot - System.Math.PI / 2
-        Else
-          InZonaEvitare = 1
-          Exit Function
-        End If
-      End If
-
-      If p2x = 0 Then
-        If p2y > 0 Then
-          angolotot = angolotot + System.Math.PI / 2
-        ElseIf p2y < 0 Then
-          angolotot = angolotot - System.Math.PI / 2
-        Else
-          InZonaEvitare = 1
-          Exit Function
-        End If
+      ' A vertex coinciding exactly with the point returns 1 (inside) immediately. Atan2 already
+      ' gives the angle of a vertex straight above or below the point.
+      If (p1x = 0 And p1y = 0) Or (p2x = 0 And p2y = 0) Then
+        InZonaEvitare = 1
+        Exit Function
       End If
 
       angolotot = angolotot + Angle2D(p1x, p1y, p2x, p2y)
@@ -404,8 +389,9 @@ Partial Public Class VerificaNormativa
 
     k = p / 1000
     ' InvariantCulture guarantees a "." separator, so the "0." prefix strip on the next line
-    ' also works under an Italian culture that writes "0,5".
-    parteDec = System.Math.Abs(k - System.Math.Truncate(k)).ToString(CultureInfo.InvariantCulture)
+    ' also works under an Italian culture that writes "0,5". The fixed-point format keeps a small
+    ' fraction such as 0.00005 out of exponent notation.
+    parteDec = System.Math.Abs(k - System.Math.Truncate(k)).ToString("0.###############", CultureInfo.InvariantCulture)
     ' The five padding zeros let the two Substring calls always find at least five digits. For
     ' example, fraction 0.5 becomes "500000", which reads as "500" metres and "00" centimetres.
     parteDec = parteDec.Replace("0.", "") + "00000"
