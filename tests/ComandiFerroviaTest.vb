@@ -127,6 +127,10 @@ Public Class ComandiFerroviaTest
         Assert.Equal("Tutte,Tratta 1,Tratta 2", tratte)
         Assert.DoesNotContain("Tratta 1,", Report())
         Assert.Contains("Tratta 2, da progressiva 1+800.00 a 3+530.00", Report())
+        ' The spiral into the 2500 m curve raises the cant by 115 mm over 180 m, at 180 km/h for rank A.
+        Dim spirale = MirafenTest.Blocco(Report(), "6.1")
+        Assert.StartsWith("ID=6.1 Curva a raggio variabile, da progressiva 2+150.00 a 2+330.00 [Lunghezza=180m, Raggio=2500m, Variazione sopraelevazione=115mm]", spirale)
+        Assert.Contains("Velocità sollevamento = 32mm/s", spirale)
     End Sub
 
     <Fact>
@@ -142,11 +146,19 @@ Public Class ComandiFerroviaTest
                    Invoca(albero, "OnNodeMouseClick", New TreeNodeMouseClickEventArgs(nodo, MouseButtons.Right, 1, 0, 0))
                    dettaglio = Palette(Of Label)("lblTipoEnt").Text & ": " & String.Join(" ", Palette(Of DataGridView)("dgProgressive").Rows.Cast(Of DataGridViewRow).
                        Take(3).Select(Function(r) r.Cells(0).Value & "=" & r.Cells(1).Value))
+                   ' The spiral into the first curve (entity 2): its radius is stored with its data.
+                   Invoca(albero, "OnNodeMouseClick", New TreeNodeMouseClickEventArgs(albero.Nodes.Cast(Of TreeNode).Single(Function(n) CStr(n.Tag) = "2"), MouseButtons.Right, 1, 0, 0))
+                   dettaglio &= " | " & String.Join(" ", Palette(Of DataGridView)("dgProgressive").Rows.Cast(Of DataGridViewRow).
+                       Where(Function(r) CStr(r.Cells(0).Value) = "Raggio").Select(Function(r) r.Cells(0).Value & "=" & r.Cells(1).Value))
                End Sub)
+        ' 100 mm of cant over the 100 m spiral at 188.8 km/h: 100·188.8 / (3.6·100) ≈ 52 mm/s.
+        Dim spirale = MirafenTest.Blocco(Report(), "2")
+        Assert.StartsWith("ID=2 Curva a raggio variabile, da progressiva 0+300.00 a 0+400.00 [Lunghezza=100m, Raggio=1000m, Variazione sopraelevazione=100mm]", spirale)
+        Assert.Contains("Velocità sollevamento = 52mm/s", spirale)
         Assert.Contains("ID=4.2 Rettifilo", Report())
         Assert.Contains("Rango P" & vbLf, Report())
         Assert.DoesNotContain("Rango A", Report())
-        Assert.Equal("4.2 - Rettifilo: Iniziale=0+900.00 Finale=1+000.00 P=188.8Km/h", dettaglio)
+        Assert.Equal("4.2 - Rettifilo: Iniziale=0+900.00 Finale=1+000.00 P=188.8Km/h | Raggio=1000m", dettaglio)
     End Sub
 
     <Fact>

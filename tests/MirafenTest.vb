@@ -22,6 +22,9 @@ Public Class MirafenTest
         Assert.Contains("Nome del tracciato: Ferrovia", testo)
         Assert.Contains("Raggio della curva OK (maggiore di 1631.6049m)", Blocco(testo, "3"))
         Assert.Contains("Contraccolpo Ψ OK (minore di 0.36m/s2)", Blocco(testo, "6.1"))
+        ' The cant rises 110 mm over 200 m (115 over 180 m) at 180 km/h: 110·180 / (3.6·200) = 27.5 mm/s.
+        Assert.Contains("Velocità sollevamento = 28mm/s", Blocco(testo, "2"))
+        Assert.Contains("Velocità sollevamento = 32mm/s", Blocco(testo, "6.1"))
         Assert.StartsWith("ID=7 Rettifilo, da progressiva 3+030.00 a 3+530.00 [Lunghezza=500m]", Blocco(testo, "7"))
         Assert.Equal("Dati Tracciato []|1 - Rettifilo [OK]|2 - Curva a raggio variabile [OK]|3 - Curva circolare [OK]|" &
                      "4 - Curva a raggio variabile [OK]|5 - Rettifilo [OK]|6.1 - Curva a raggio variabile [OK]|" &

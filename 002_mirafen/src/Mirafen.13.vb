@@ -14,10 +14,11 @@ Partial Public Class mirafen
 #Region "Verifica Clotoide"
     ''' <summary>
     ''' Checks one spiral (pos is zero-based and shown as pos + 1) and writes its results to the
-    ''' report, the tree and m_listaDati. Any exception ends the check silently: report lines and
-    ''' the tree node written before it stay, but no entry reaches m_listaDati.
+    ''' report, the tree and m_listaDati. Any exception ends the check: it is written to the report
+    ''' and marks the node STOP, and no entry reaches m_listaDati.
     ''' </summary>
     Private Sub verificaClotoide(pos As Integer, posIF As String, ByVal oC As AlignmentSpiral, ByVal nodi As TreeNodeCollection, writer As StreamWriter, Vmax As Double, Vmin As Double)
+        Dim cNodo As TreeNode = Nothing
         Try
 
             Dim Lunghezza As Double = oC.EndStation - oC.StartStation
@@ -29,7 +30,7 @@ Partial Public Class mirafen
 
             Dim datiIn As New datiEnt
             ' All three dictionaries use Add, which throws on a repeated key. A repeated label
-            ' below would therefore abort the check through the catch.
+            ' below would therefore end the check in the catch.
             datiIn.progressive = New Dictionary(Of String, String)
             datiIn.verifiche = New Dictionary(Of String, List(Of String))
             datiIn.editabili = New Dictionary(Of String, String)
@@ -37,8 +38,8 @@ Partial Public Class mirafen
             Dim ΔD As Double = 0.0
             Dim ΔI As Double = 0.0
             Dim C As Double = 0.0
-            ' m_Alignment must be set before this runs, or this line throws and the catch drops
-            ' the whole spiral. The 0.1 is the station tolerance for matching a critical station
+            ' m_Alignment must be set before this runs, or this line throws and the catch reports
+            ' the error. The 0.1 is the station tolerance for matching a critical station
             ' to each end of the spiral.
             Dim FirstCriticalStation As CANTCriticalStation = m_Alignment.CANTCriticalStaitons.GetCriticalStationAt(oC.StartStation, 0.1)
             Dim SecondCriticalStation As CANTCriticalStation = m_Alignment.CANTCriticalStaitons.GetCriticalStationAt(oC.EndStation, 0.1)
@@ -98,7 +99,7 @@ Partial Public Class mirafen
 
             ' The node key, its Tag and datiIn.pos all hold pos + 1, which links a tree node to
             ' its list entry.
-            Dim cNodo As TreeNode = nodi.Add(Convert.ToString(pos + 1), Convert.ToString(pos + 1) & " - Curva a raggio variabile")
+            cNodo = nodi.Add(Convert.ToString(pos + 1), Convert.ToString(pos + 1) & " - Curva a raggio variabile")
             cNodo.Tag = (pos + 1).ToString()
             ' The node starts as OK. Each failed check below switches it to the error icon, so the
             ' node must exist before any check runs.
@@ -129,9 +130,8 @@ Partial Public Class mirafen
             Dim ω As Double = (ΔD * Vmax / (5400 * Lunghezza))
             datiIn.progressive.Add("Rollio ω", Math.Round(ω, 4) & "rad/s")
             writer.WriteLine("       > Rollio ω = " & Math.Round(ω, 4) & "rad/s")
-            ' The same example gives 8000 / 360000 ≈ 0.022. Rounding to whole mm/s means small
-            ' values print as 0.
-            Dim u As Double = (ΔD * Vmax / (3600 * Lunghezza))
+            ' The same example gives 8000 / 360 ≈ 22 mm/s.
+            Dim u As Double = (ΔD * Vmax / (3.6 * Lunghezza))
             datiIn.progressive.Add("Velocità sollevamento", Math.Round(u, 0) & "mm/s")
             writer.WriteLine("       > Velocità sollevamento = " & Math.Round(u, 0) & "mm/s")
             ' A zero Lunghezza gives Infinity or NaN here and in the rates above, not an
@@ -158,9 +158,9 @@ Partial Public Class mirafen
             Else
                 rapporto_variazione_sopraelevazione = leggeXML(sPath, "VERIFICAFERROVIARIA", "Rapporto_variazione_sopraelevazione", "v500")
             End If
-            ' This fixed 2.25 mm/m feeds the "valore limite" length check. The file value read
+            ' This configured limit feeds the "valore limite" length check. The file value read
             ' below feeds the "valore raccomandato" one.
-            Dim pendenza_max_raccordo_raccomandata As Double = 2.25
+            Dim pendenza_max_raccordo_raccomandata As Double = leggeXML(sPath, "VERIFICAFERROVIARIA", "Pendenza_max_raccordo_sopraelevazione", "")
             Dim Pendenza_max_raccordo_sopraelevazione2 As Double = 0
             ' Speed bands: up to 75 reads v75, above 75 up to 100 reads v100, and anything higher
             ' reads v500.
@@ -237,7 +237,7 @@ Partial Public Class mirafen
                 datiIn.verifiche.Add("Rollio", New List(Of String) From {"KO", Math.Round(ω, 4) & "rad/s", "", Math.Round(rollio, 4) & "rad/s"})
                 IconaNodoErrore(cNodo, "STOP")
             End If
-            Dim pendenza As Double = 2.25
+            Dim pendenza As Double = pendenza_max_raccordo_raccomandata
             If P <= pendenza Then
                 writer.WriteLine("       > Pendenza del raccordo di sopraelevazione - valore limite OK (minore di " & Math.Round(pendenza, 0) & "mm/m)")
                 datiIn.verifiche.Add("Pendenza del raccordo di sopraelevazione - valore limite", New List(Of String) From {"OK", Math.Round(P, 0) & "mm/m", "", Math.Round(pendenza, 0) & "mm/m"})
@@ -280,6 +280,8 @@ Partial Public Class mirafen
             ' The entry is added only after every check has completed.
             m_listaDati.Add(datiIn)
         Catch ex As Exception
+            writer.WriteLine("       > Errore di sistema - " & ex.Message)
+            If cNodo IsNot Nothing Then IconaNodoErrore(cNodo, "STOP")
         End Try
     End Sub
 #End Region

@@ -24,9 +24,10 @@ Partial Public Class mirafen
     ''' subentity.
     ''' </summary>
     Private Sub verificaRanghiClotoide(pos As Integer, subentity As Integer, ByVal posIF As String, ByVal oC As Autodesk.Civil.DatabaseServices.AlignmentSubEntitySpiral, ByVal nodi As TreeNodeCollection, ByVal writer As StreamWriter, ByVal datiT As String, ByVal rangoSel As String)
-        ' Any exception is discarded. Report lines already written stay, the node keeps its
-        ' current icon, and no entry is stored for the rank being checked. A speed or
-        ' configuration value that CDbl cannot convert ends the check this way.
+        ' Any exception is written to the report and marks the node STOP, once it exists; no
+        ' entry is stored for the rank being checked. A speed or configuration value that CDbl
+        ' cannot convert ends the check this way.
+        Dim newNode1 As TreeNode = Nothing
         Try
             ' Ottengo il valore della sopraelevazione nelle 2 sezioni : iniziale e finale
 
@@ -42,6 +43,13 @@ Partial Public Class mirafen
             Dim varInsSopra As Double = 0
             Dim oldRaggio As Double = 0
 
+            ' Critical stations are matched to the spiral's start and end stations within a
+            ' tolerance of 0.1. The radius and cant change of the header are taken from them here;
+            ' the rank's check below computes the same values again.
+            Dim sezioneIniz As CANTCriticalStation = m_Alignment.CANTCriticalStaitons.GetCriticalStationAt(oC.StartStation, 0.1)
+            Dim sezioneFin As CANTCriticalStation = m_Alignment.CANTCriticalStaitons.GetCriticalStationAt(oC.EndStation, 0.1)
+            If Not sezioneIniz Is Nothing And Not sezioneFin Is Nothing Then varSopra = Math.Abs((sezioneIniz.AppliedCANT - sezioneFin.AppliedCANT)) * 1000 : oldRaggio = If(posIF = "i", oC.RadiusOut, oC.RadiusIn)
+
             writer.WriteLine()
 
             Dim valD As String
@@ -52,7 +60,7 @@ Partial Public Class mirafen
             writer.WriteLine("       > B = " + Math.Round(CDbl(c(1)), 2).ToString + "Km/h")
             writer.WriteLine("       > C = " + Math.Round(CDbl(c(2)), 2).ToString + "Km/h")
             writer.WriteLine("       > P = " + Math.Round(CDbl(c(3)), 2).ToString + "Km/h")
-            Dim newNode1 As TreeNode = nodi.Add(Convert.ToString(pos + 1) + "." + subentity.ToString, Convert.ToString(pos + 1) + "." + subentity.ToString + " - " + "Curva a raggio variabile")
+            newNode1 = nodi.Add(Convert.ToString(pos + 1) + "." + subentity.ToString, Convert.ToString(pos + 1) + "." + subentity.ToString + " - " + "Curva a raggio variabile")
             newNode1.Tag = (pos + 1).ToString + "." + subentity.ToString
             ' Starts as OK; any failed check below calls IconaNodoErrore on this node.
             IconaNodo(newNode1, "OK")
@@ -92,10 +100,6 @@ Partial Public Class mirafen
                     writer.WriteLine("Rango " + sel)
                     Dim velModello As Double = CDbl(c(index))
 
-                    ' Critical stations are matched to the spiral's start and end stations within
-                    ' a tolerance of 0.1.
-                    Dim sezioneIniz As CANTCriticalStation = m_Alignment.CANTCriticalStaitons.GetCriticalStationAt(oC.StartStation, 0.1)
-                    Dim sezioneFin As CANTCriticalStation = m_Alignment.CANTCriticalStaitons.GetCriticalStationAt(oC.EndStation, 0.1)
                     Dim somInsSopra As Double
                     Dim insufSopra As Double
 
@@ -174,7 +178,7 @@ Partial Public Class mirafen
                     datoEnt.progressive.Add("Rollio ω", Math.Round(rollio, 4).ToString + "rad/s")
                     writer.WriteLine("       > Rollio ω = " + Math.Round(rollio, 4).ToString + "rad/s")
 
-                    Dim velocitaSollev As Double = (varSopra * CDbl(c(index))) / (3600 * lunghezza)
+                    Dim velocitaSollev As Double = (varSopra * CDbl(c(index))) / (3.6 * lunghezza)
                     datoEnt.progressive.Add("Velocità sollevamento", Math.Round(velocitaSollev, 0).ToString + "mm/s")
                     writer.WriteLine("       > Velocità sollevamento = " + Math.Round(velocitaSollev, 0).ToString + "mm/s")
 
@@ -281,9 +285,9 @@ Partial Public Class mirafen
                         IconaNodoErrore(newNode1, "STOP")
                     End If
 
-                    ' This limit is fixed in code, not read from configuration. The report rounds
-                    ' it to 0 decimals and prints 2, while the comparison uses 2.25.
-                    Dim pendRaccSopr_LimSolle As Double = 2.25
+                    ' The configured limit of the length check above. The report rounds it to 0
+                    ' decimals and prints 2 for 2.25, while the comparison uses 2.25.
+                    Dim pendRaccSopr_LimSolle As Double = pendRaccSopr_Limite
                     If pendRacc <= pendRaccSopr_LimSolle Then
                         writer.WriteLine("       > Pendenza del raccordo di sopraelevazione - valore limite OK (minore di " + Math.Round(pendRaccSopr_LimSolle, 0).ToString + "mm/m)")
                         datoEnt.verifiche.Add("Pendenza del raccordo di sopraelevazione - valore limite", New List(Of String)({"OK", Math.Round(pendRacc, 0).ToString + "mm/m", "", Math.Round(pendRaccSopr_LimSolle, 0).ToString + "mm/m"}))
@@ -338,6 +342,8 @@ Partial Public Class mirafen
             Next
 
         Catch ex As System.Exception
+            writer.WriteLine("       > Errore di sistema - " & ex.Message)
+            If newNode1 IsNot Nothing Then IconaNodoErrore(newNode1, "STOP")
         End Try
     End Sub
 

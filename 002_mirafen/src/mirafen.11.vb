@@ -15,11 +15,12 @@ Partial Public Class mirafen
     ''' <summary>
     ''' Checks one variable-radius spiral against the configured limits. It writes the report block,
     ''' adds a tree node whose icon turns STOP on any failed check, and appends a datiEnt to
-    ''' m_listaDati. Any exception is swallowed by the empty Catch, so the report and tree may hold
-    ''' a partial entry while m_listaDati gets none.
+    ''' m_listaDati. Any exception is written to the report and marks the node STOP, while
+    ''' m_listaDati gets no entry.
     ''' </summary>
     Private Sub verificaClotoideM(ByVal pos As Integer, ByVal subentity As Integer, ByVal oC As AlignmentSubEntitySpiral, ByVal nodi As TreeNodeCollection, ByVal writer As StreamWriter, ByVal Vmax As Double, ByVal Vmin As Double)
         Dim legth As Double
+        Dim aNodo As TreeNode = Nothing
 
         Try
 
@@ -97,7 +98,7 @@ Partial Public Class mirafen
 
             ' The key and the tag both use the 1-based element index plus the subentity number,
             ' e.g. "3.2".
-            Dim aNodo As TreeNode = nodi.Add(Convert.ToString(pos + 1) & "." & subentity, Convert.ToString(pos + 1) & "." & subentity & " - Curva a raggio variabile")
+            aNodo = nodi.Add(Convert.ToString(pos + 1) & "." & subentity, Convert.ToString(pos + 1) & "." & subentity & " - Curva a raggio variabile")
             aNodo.Tag = (pos + 1).ToString & "." & subentity
             ' The node starts as OK. Each failed check below switches it to STOP, and nothing
             ' resets it.
@@ -142,9 +143,9 @@ Partial Public Class mirafen
             datoStazione.progressive.Add("Rollio ω", Math.Round(rollio, 4) & "rad/s")
             writer.WriteLine("       > Rollio ω = " & Math.Round(rollio, 4) & "rad/s")
 
-            ' This is dD/dt divided by 1000. For example, 55.6 becomes 0.0556, which rounds to 0
-            ' in the report.
-            Dim velSollev As Double = DeltaD * Vmax / (3600 * legth)
+            ' Cant change over the transit time, in mm/s. For example, ΔD=120, V=100, L=60 give
+            ' about 55.6.
+            Dim velSollev As Double = DeltaD * Vmax / (3.6 * legth)
             datoStazione.progressive.Add("Velocità sollevamento", Math.Round(velSollev, 0) & "mm/s")
             writer.WriteLine("       > Velocità sollevamento = " & Math.Round(velSollev, 0) & "mm/s")
 
@@ -175,7 +176,7 @@ Partial Public Class mirafen
             End If
 
             'pendenza massima del raccordo di sopraelevazione nel tratto
-            Dim pendVal As Double = 2.25
+            Dim pendVal As Double = leggeXML(strA, "VERIFICAFERROVIARIA", "Pendenza_max_raccordo_sopraelevazione", "")
 
             'pendenza massima del raccordo di sopraelevazione nel tratto
             Dim pend2 As Double = 0.0
@@ -215,7 +216,7 @@ Partial Public Class mirafen
                 IconaNodoErrore(aNodo, "STOP")
             End If
 
-            ' The limit is the fixed 2.25 mm/m, not a configured value. For example, ΔD=120 needs
+            ' The configured limit, 2.25 mm/m in the standard file. For example, ΔD=120 needs
             ' L ≥ 53.33 m.
             Dim Ldtval As Double = (DeltaD * (pendVal) ^ -1)
             If (legth >= Ldtval) Then
@@ -266,9 +267,9 @@ Partial Public Class mirafen
                 IconaNodoErrore(aNodo, "STOP")
             End If
 
-            ' This is the same 2.25 as pendVal. ΔD/L ≤ 2.25 is the same test as L ≥ ΔD/2.25 above,
-            ' so both give the same result.
-            Dim pendVal2 As Double = 2.25
+            ' This is the same limit as pendVal. ΔD/L ≤ limit is the same test as L ≥ ΔD/limit
+            ' above, so both give the same result.
+            Dim pendVal2 As Double = pendVal
 
             'pendenza del raccordo di sopraelevazione - valore limite
             If (pendenzaRacc <= pendVal2) Then
@@ -317,6 +318,8 @@ Partial Public Class mirafen
             ' The entry is added only when every step above completed without an exception.
             m_listaDati.Add(datoStazione)
         Catch ex As Exception
+            writer.WriteLine("       > Errore di sistema - " & ex.Message)
+            If aNodo IsNot Nothing Then IconaNodoErrore(aNodo, "STOP")
         End Try
     End Sub
 End Class

@@ -28,6 +28,7 @@ Partial Public Class mirafen
     ''' rangosel is checked; other ranks only advance the speed index.
     ''' </summary>
     Private Sub verificaRanghiClotoideM(ByVal pos As Integer, ByVal subentity As Integer, ByVal oC As AlignmentSubEntitySpiral, ByVal nodi As TreeNodeCollection, ByVal writer As StreamWriter, ByVal datiT As String, ByVal rangosel As String)
+        Dim nodoVERIFICA As TreeNode = Nothing
         Try
             ' Length comes from the stations, so it is measured along the alignment.
             Dim lungh As Double = oC.EndStation - oC.StartStation
@@ -49,6 +50,12 @@ Partial Public Class mirafen
 
             Dim R As Double = 0
 
+            ' The radius and cant change of the header come from the cant critical stations at the
+            ' spiral's ends; the rank's check below computes the same values again.
+            Dim CriticalStation1 As CANTCriticalStation = m_Alignment.CANTCriticalStaitons.GetCriticalStationAt(oC.StartStation, 0.1)
+            Dim CriticalStation2 As CANTCriticalStation = m_Alignment.CANTCriticalStaitons.GetCriticalStationAt(oC.EndStation, 0.1)
+            If CriticalStation1 IsNot Nothing And CriticalStation2 IsNot Nothing Then delta_D = Math.Abs(CriticalStation1.AppliedCANT - CriticalStation2.AppliedCANT) * 1000 : R = oC.RadiusOut
+
             writer.WriteLine()
             writer.WriteLine("ID=" & pos + 1 & "." & subentity & " " & "Curva a raggio variabile, da progressiva " & ScriviProgressiva(oC.StartStation) & " a " & ScriviProgressiva(oC.EndStation) & " [Lunghezza=" & Math.Round(lungh, 4) & "m, Raggio=" & Math.Round(R, 4) & "m, Variazione sopraelevazione=" & Math.Round(delta_D, 0) & "mm]")
 
@@ -59,7 +66,7 @@ Partial Public Class mirafen
 
             ' The node key and tag use the 1-based position, matching the ID written to the
             ' report.
-            Dim nodoVERIFICA As TreeNode = nodi.Add(Convert.ToString(pos + 1) & "." & subentity, Convert.ToString(pos + 1) & "." & subentity & " " & "- Curva a raggio variabile")
+            nodoVERIFICA = nodi.Add(Convert.ToString(pos + 1) & "." & subentity, Convert.ToString(pos + 1) & "." & subentity & " " & "- Curva a raggio variabile")
             nodoVERIFICA.Tag = (pos + 1).ToString() & "." & subentity
             ' The node starts OK; any failing check switches it to STOP, and nothing switches it
             ' back.
@@ -108,8 +115,6 @@ Partial Public Class mirafen
                     ' A cant critical station is looked up within 0.1 of each end station. If
                     ' either lookup returns Nothing, ΔD and ΔI keep their initial 0. Every minimum
                     ' length is then 0 and every kinematic value is 0, so all checks report OK.
-                    Dim CriticalStation1 As CANTCriticalStation = m_Alignment.CANTCriticalStaitons.GetCriticalStationAt(oC.StartStation, 0.1)
-                    Dim CriticalStation2 As CANTCriticalStation = m_Alignment.CANTCriticalStaitons.GetCriticalStationAt(oC.EndStation, 0.1)
                     If CriticalStation1 IsNot Nothing And CriticalStation2 IsNot Nothing Then
                         ' Cant is scaled by 1000 so ΔD is in mm, as it is labelled. Example: 0.160
                         ' at one end and 0 at the other gives ΔD = 160 mm.
@@ -161,7 +166,7 @@ Partial Public Class mirafen
                     writer.WriteLine("       > Rollio ω = " & Math.Round(omega, 4) & "rad/s")
 
                     '=====VELOCITA_SOLLEVAMENTO
-                    Dim delta_D_t As Double = delta_D * Cs_start / (3600 * lungh)
+                    Dim delta_D_t As Double = delta_D * Cs_start / (3.6 * lungh)
                     dati.progressive.Add("Velocità sollevamento", Math.Round(delta_D_t, 0) & "mm/s")
                     writer.WriteLine("       > Velocità sollevamento = " & Math.Round(delta_D_t, 0) & "mm/s")
 
@@ -269,7 +274,7 @@ Partial Public Class mirafen
                     End If
 
                     '=====VERIFICA PENDENZA RACCORDO
-                    Dim pendenza_raccordo_max As Double = 2.25 'pendenza del raccordo di sopraelevazione (valore limite) in [mm/m]
+                    Dim pendenza_raccordo_max As Double = pendenza_max_raccordo_sopr 'pendenza del raccordo di sopraelevazione (valore limite) in [mm/m]
 
                     If pendenza_raccordo <= pendenza_raccordo_max Then
                         writer.WriteLine("       > Pendenza del raccordo di sopraelevazione - valore limite OK (minore di " & Math.Round(pendenza_raccordo_max, 0) & "mm/m)")
@@ -324,6 +329,8 @@ Partial Public Class mirafen
             Next
 
         Catch ex As System.Exception
+            writer.WriteLine("       > Errore di sistema - " & ex.Message)
+            If nodoVERIFICA IsNot Nothing Then IconaNodoErrore(nodoVERIFICA, "STOP")
         End Try
 
     End Sub

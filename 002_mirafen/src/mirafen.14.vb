@@ -47,14 +47,15 @@ Partial Public Class mirafen
     ''' </summary>
     Private Sub verificaRanghiClotoide(pos As Integer, posIF As String, oC As AlignmentSpiral, nodi As System.Windows.Forms.TreeNodeCollection,
                                        writer As StreamWriter, datiT As String, rangoSel As String)
+        Dim nodo1 As System.Windows.Forms.TreeNode = Nothing
         Try
             Dim lP As Double = oC.EndStation - oC.StartStation
 
             Dim Rin As Double = oC.RadiusIn
             Dim Rout As Double = oC.RadiusOut
             ' datiT must hold at least four comma-separated numbers. With fewer, or with
-            ' non-numeric text, the exception ends the method in the empty Catch after part of the
-            ' report is written.
+            ' non-numeric text, the exception ends the method in the Catch, which writes it to the
+            ' report.
             Dim NomiParametri() As String = datiT.Split({","c}, StringSplitOptions.None)
 
             ' Selects the project whose settings leggeXML reads below.
@@ -63,6 +64,12 @@ Partial Public Class mirafen
             Dim DeltaD As Double = 0
             Dim Deltai As Double = 0
             Dim Rad As Double = 0
+
+            ' The radius and cant change of the header come from the cant critical stations at the
+            ' spiral's ends; the rank's check below computes the same values again.
+            Dim CC1 As CANTCriticalStation = m_Alignment.CANTCriticalStaitons.GetCriticalStationAt(oC.StartStation, 0.1)
+            Dim CC2 As CANTCriticalStation = m_Alignment.CANTCriticalStaitons.GetCriticalStationAt(oC.EndStation, 0.1)
+            If CC1 IsNot Nothing And CC2 IsNot Nothing Then DeltaD = Math.Abs(CC1.AppliedCANT - CC2.AppliedCANT) * 1000 : Rad = If(posIF = "i", oC.RadiusOut, oC.RadiusIn)
 
             writer.WriteLine()
             writer.WriteLine("ID=" & (pos + 1).ToString &
@@ -74,7 +81,7 @@ Partial Public Class mirafen
             writer.WriteLine("       > C = " & Math.Round(CDbl(NomiParametri(2)), 2).ToString & "Km/h")
             writer.WriteLine("       > P = " & Math.Round(CDbl(NomiParametri(3)), 2).ToString & "Km/h")
 
-            Dim nodo1 = nodi.Add((pos + 1).ToString, (pos + 1).ToString & " - Curva a raggio variabile")
+            nodo1 = nodi.Add((pos + 1).ToString, (pos + 1).ToString & " - Curva a raggio variabile")
             nodo1.Tag = (pos + 1).ToString
             IconaNodo(nodo1, "OK")
 
@@ -115,9 +122,6 @@ Partial Public Class mirafen
                     Dim V As Double = CDbl(NomiParametri(indice))
                     ' If either end has no cant critical station within 0.1, DeltaD and Deltai
                     ' stay 0, every required length below is 0 and the length checks pass.
-                    Dim CC1 As CANTCriticalStation = m_Alignment.CANTCriticalStaitons.GetCriticalStationAt(oC.StartStation, 0.1)
-                    Dim CC2 As CANTCriticalStation = m_Alignment.CANTCriticalStaitons.GetCriticalStationAt(oC.EndStation, 0.1)
-
                     ' Both branches compute Deltai the same way, with RadiusIn at the start and
                     ' RadiusOut at the end. posIF only picks which radius is reported as Rad.
                     If posIF = "i" Then
@@ -190,7 +194,7 @@ Partial Public Class mirafen
                     SingoloEL.progressive.Add("Rollio ω", Math.Round(Rollio, 4).ToString & "rad/s")
                     writer.WriteLine("       > Rollio ω = " & Math.Round(Rollio, 4).ToString & "rad/s")
 
-                    Dim velSoll As Double = (DeltaD * V) / (3600 * lP)
+                    Dim velSoll As Double = (DeltaD * V) / (3.6 * lP)
                     SingoloEL.progressive.Add("Velocità sollevamento", Math.Round(velSoll, 0).ToString & "mm/s")
                     writer.WriteLine("       > Velocità sollevamento = " & Math.Round(velSoll, 0).ToString & "mm/s")
 
@@ -287,9 +291,9 @@ Partial Public Class mirafen
                         IconaNodoErrore(nodo1, "STOP")
                     End If
 
-                    ' This limit is fixed in code, not read from the settings. It is printed
-                    ' rounded to whole mm/m, so the report shows 2 while the test uses 2.25.
-                    Dim pendRaccVerif As Double = 2.25
+                    ' The settings' limit of the length check above. It is printed rounded to
+                    ' whole mm/m, so the report shows 2 for 2.25 while the test uses 2.25.
+                    Dim pendRaccVerif As Double = pendenzaMaxSoprRacc
                     If Pendenza <= pendRaccVerif Then
                         writer.WriteLine("       > Pendenza del raccordo di sopraelevazione - valore limite OK (minore di " & Math.Round(pendRaccVerif, 0).ToString & "mm/m)")
                         SingoloEL.verifiche.Add("Pendenza del raccordo di sopraelevazione - valore limite", New List(Of String) From {"OK", Math.Round(Pendenza, 0).ToString & "mm/m", "", Math.Round(pendRaccVerif, 0).ToString & "mm/m"})
@@ -334,6 +338,8 @@ Partial Public Class mirafen
             Next
 
         Catch ex As System.Exception
+            writer.WriteLine("       > Errore di sistema - " & ex.Message)
+            If nodo1 IsNot Nothing Then IconaNodoErrore(nodo1, "STOP")
         End Try
     End Sub
 

@@ -30,9 +30,9 @@ Partial Public Class mirafen
     Private Sub verificaClotoide(pos As Integer, subentity As Integer, posIF As String,
                                         oC As AlignmentSubEntitySpiral,
                                         nodi As TreeNodeCollection, writer As StreamWriter, Vmax As Double, Vmin As Double)
-        ' Any exception is swallowed. Report lines and the tree node written before the failure
-        ' stay, but oDati is added only at the very end, so the stored results can miss a curve
-        ' that the tree and report show.
+        ' Any exception is written to the report and marks the node STOP. oDati is added only at
+        ' the very end, so the stored results then miss the curve that the tree and report show.
+        Dim currentNode As TreeNode = Nothing
         Try
             ' A zero-length spiral makes every per-length value below infinite or NaN, so those
             ' checks fail rather than throw.
@@ -42,7 +42,7 @@ Partial Public Class mirafen
             Dim strXmlFile As String = ReadObjectXDATA("NE")
             Dim oDati As New datiEnt()
             ' Each dictionary key is added once with a fixed string. A repeated Add would throw,
-            ' and the whole curve would be dropped by the catch.
+            ' and the catch would report the error.
             oDati.progressive = New Dictionary(Of String, String)
             oDati.verifiche = New Dictionary(Of String, List(Of String))
             oDati.editabili = New Dictionary(Of String, String)
@@ -116,7 +116,6 @@ Partial Public Class mirafen
 
 
             ' Creare nodo padre
-            Dim currentNode As TreeNode
             ' The node key, text prefix and Tag all use the 1-based id "pos+1.subentity". The node
             ' starts as OK, and any failed check below switches it to STOP.
             currentNode = nodi.Add(Convert.ToString(pos + 1) & "." & subentity, Convert.ToString(pos + 1) & "." & subentity & " - Curva a raggio variabile")
@@ -155,7 +154,7 @@ Partial Public Class mirafen
             Dim dRollio As Double = dVarSopraelevazione * Vmax / (5400 * lunghSpirale)
             oDati.progressive.Add("Rollio ω", CStr(Math.Round(dRollio, 4)) & "rad/s")
             writer.WriteLine("       > Rollio ω = " & CStr(Math.Round(dRollio, 4)) & "rad/s")
-            Dim dVsollevamento As Double = dVarSopraelevazione * Vmax / (3600 * lunghSpirale)
+            Dim dVsollevamento As Double = dVarSopraelevazione * Vmax / (3.6 * lunghSpirale)
             oDati.progressive.Add("Velocità sollevamento", CStr(Math.Round(dVsollevamento, 0)) & "mm/s")
             writer.WriteLine("       > Velocità sollevamento = " & CStr(Math.Round(dVsollevamento, 0)) & "mm/s")
             ' Example: ΔD=100 mm over L=80 m gives 1.25 mm/m. The report rounds this to 0
@@ -272,9 +271,9 @@ Partial Public Class mirafen
                 IconaNodoErrore(currentNode, "STOP")
             End If
 
-            ' This limit is fixed here rather than read from the XML. Math.Round(2.25, 0) prints
-            ' 2, while the comparison still uses 2.25.
-            Dim MaxPendenzadelraccordo As Double = 2.25
+            ' The configured limit of the length check above. Math.Round(2.25, 0) prints 2, while
+            ' the comparison still uses 2.25.
+            Dim MaxPendenzadelraccordo As Double = MaxRampenadelRard
             If dPendenzaRaccordo <= MaxPendenzadelraccordo Then
                 writer.WriteLine("       > Pendenza del raccordo di sopraelevazione - valore limite OK (minore di " & CStr(Math.Round(MaxPendenzadelraccordo, 0)) & "mm/m)")
                 oDati.verifiche.Add("Pendenza del raccordo di sopraelevazione - valore limite", New List(Of String) From {"OK", CStr(Math.Round(dPendenzaRaccordo, 0)) + "mm/m", "", CStr(Math.Round(MaxPendenzadelraccordo, 0)) + "mm/m"})
@@ -322,7 +321,8 @@ Partial Public Class mirafen
             m_listaDati.Add(oDati)
 
         Catch ex As Exception
-
+            writer.WriteLine("       > Errore di sistema - " & ex.Message)
+            If currentNode IsNot Nothing Then IconaNodoErrore(currentNode, "STOP")
         End Try
     End Sub
 End Class
