@@ -229,4 +229,28 @@ Public Class ComandiFerroviaTest
         Assert.Equal({"Selezione del tracciato annullata"}, Messaggi)
     End Sub
 
+    <Fact>
+    Public Sub VerificaSopraelevFerr_lascia_la_curva_senza_arco()
+        Dim disegno = Apri("sopraelevazione-senza-arco.xml")
+        Digita("VerificaSopraelevFerr")
+        ' The cant curve 400-790 matches no arc (400-800): no radius, so its cant stays as it is.
+        Assert.Equal({"Sopraelevazione verificata correttamente"}, Messaggi)
+        Assert.Equal("300=0 400=0.1 790=0.1 900=0", Sopraelevazioni(Salva(disegno)))
+    End Sub
+
+    <Fact>
+    Public Sub DefinizioneVelocita_scrive_le_formule_col_punto_decimale_in_italiano()
+        Apri("ferrovia.xml")
+        ' Commands run in the culture of the calling thread: here an Italian system, with its decimal comma.
+        Dim cultura = Threading.Thread.CurrentThread.CurrentCulture
+        Threading.Thread.CurrentThread.CurrentCulture = New Globalization.CultureInfo("it-IT")
+        Try
+            Digita("DefinizioneVelocita", AddressOf SalvaVelocita)
+        Finally
+            Threading.Thread.CurrentThread.CurrentCulture = cultura
+        End Try
+        Dim formule = String.Join("", fileSopraelevazione.Keys.Select(AddressOf File.ReadAllText))
+        Assert.Contains("(160 * 1258.67 / {r})", formule)
+    End Sub
+
 End Class

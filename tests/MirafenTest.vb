@@ -113,4 +113,11 @@ Public Class MirafenTest
         Assert.Contains("Pendenza MAX della livelletta NON verificata (maggiore di 12‰)", Blocco(testo, "5"))
     End Sub
 
+    <Fact>
+    Public Sub VerificaFerroviaria_scrive_le_progressive_negative()
+        Apri("sopraelevazione-senza-arco.xml")
+        Digita("VerificaFerroviaria")
+        Assert.StartsWith("ID=1 Rettifilo, da progressiva -0+050.00 a 0+300.00", Blocco(File.ReadAllText(planimetrico), "1"))
+    End Sub
+
 End Class

@@ -304,20 +304,20 @@ Partial Public Class mirafen
                                             ' A spiral with an arc on both sides is not checked
                                             ' here. A spiral that is not next to any arc is not
                                             ' checked either.
-                                            If Not (seg > 0 AndAlso seg < lastSeg - 1 AndAlso
-                                              CType(m_Alignment.Entities(seg - 1), AlignmentEntity).EntityType = AlignmentEntityType.Arc AndAlso
-                                              CType(m_Alignment.Entities(seg + 1), AlignmentEntity).EntityType = AlignmentEntityType.Arc) Then
+                                            If Not (seg > 0 AndAlso seg < lastSeg AndAlso
+                                              CType(m_Alignment.Entities.GetEntityByOrder(seg - 1), AlignmentEntity).EntityType = AlignmentEntityType.Arc AndAlso
+                                              CType(m_Alignment.Entities.GetEntityByOrder(seg + 1), AlignmentEntity).EntityType = AlignmentEntityType.Arc) Then
 
                                                 ' If the previous entity is an arc, the spiral is
                                                 ' checked as "f", meaning it comes after the curve.
                                                 ' Otherwise, if the next entity is an arc, it is
                                                 ' checked as "i". The next entity is only looked at
-                                                ' when seg < lastSeg - 1, so the second-to-last
-                                                ' entity is never tagged "i".
-                                                If seg > 0 AndAlso (CType(m_Alignment.Entities(seg - 1), AlignmentEntity).EntityType) = AlignmentEntityType.Arc Then
+                                                ' when seg < lastSeg, so the last entity is never
+                                                ' tagged "i".
+                                                If seg > 0 AndAlso (CType(m_Alignment.Entities.GetEntityByOrder(seg - 1), AlignmentEntity).EntityType) = AlignmentEntityType.Arc Then
                                                     verificaRanghiClotoide(CInt(seg), "f", ClotoideLegacy, myPalette.TreeView1.Nodes,
                                                                            txtfile, ver, rangoSel)
-                                                ElseIf seg < lastSeg - 1 AndAlso (CType(m_Alignment.Entities(seg + 1), AlignmentEntity).EntityType) = AlignmentEntityType.Arc Then
+                                                ElseIf seg < lastSeg AndAlso (CType(m_Alignment.Entities.GetEntityByOrder(seg + 1), AlignmentEntity).EntityType) = AlignmentEntityType.Arc Then
                                                     verificaRanghiClotoide(CInt(seg), "i", ClotoideLegacy, myPalette.TreeView1.Nodes,
                                                                            txtfile, ver, rangoSel)
                                                 End If

@@ -140,10 +140,10 @@ Partial Public Class mirafen
 											' checked as "f". Otherwise, one before an arc enters
 											' it and is checked as "i". When both hold, the
 											' previous-arc test wins.
-											If i > 0 AndAlso CType(m_Alignment.Entities(i - 1), AlignmentEntity).EntityType = AlignmentEntityType.Arc Then
+											If i > 0 AndAlso CType(m_Alignment.Entities.GetEntityByOrder(i - 1), AlignmentEntity).EntityType = AlignmentEntityType.Arc Then
 												Dim vmaxClotoide = calcolaVmax(aeSC, Vmaxstrada, coef, DI, "f", tipoTratta)
 												If vmaxClotoide < verificaCriteriRanghi Then verificaCriteriRanghi = vmaxClotoide
-											ElseIf i < lastSegment - 1 AndAlso CType(m_Alignment.Entities(i + 1), AlignmentEntity).EntityType = AlignmentEntityType.Arc Then
+											ElseIf i < lastSegment AndAlso CType(m_Alignment.Entities.GetEntityByOrder(i + 1), AlignmentEntity).EntityType = AlignmentEntityType.Arc Then
 												Dim vmaxClotoide = calcolaVmax(aeSC, Vmaxstrada, coef, DI, "i", tipoTratta)
 												If vmaxClotoide < verificaCriteriRanghi Then verificaCriteriRanghi = vmaxClotoide
 											End If
@@ -379,26 +379,27 @@ Partial Public Class mirafen
 					If crs1 IsNot Nothing And crs2 IsNot Nothing Then
 						' The cant difference is scaled by 1000, so 0.150 and 0.030 give 120.
 						Di1 = (crs1.AppliedCANT - crs2.AppliedCANT) * 1000
+						' One speed Vk for both ends: the highest that keeps the cant deficiency
+						' within dh_max on each finite radius (crs2 lies at the spiral's start,
+						' crs1 at its end).
+						Dim Vk As Double = Math.Min(Math.Sqrt((crs2.AppliedCANT * 1000 + dh_max) * (oC.RadiusIn / 11.8)), Math.Sqrt((crs1.AppliedCANT * 1000 + dh_max) * (oC.RadiusOut / 11.8)))
 						Dim dfI = oC.RadiusIn
 						Dim sfI As Double = 0
 						If Not Double.IsInfinity(dfI) Then
-							Dim SbarK As Double = crs1.AppliedCANT * 1000
-							' Algebraically 11.8·Vk²/R − SbarK equals dh_max, so sfI is dh_max
-							' whenever the entry radius is finite, and stays 0 on a straight
-							' (infinite radius) end.
-							Dim Vk As Double = Math.Sqrt((SbarK + dh_max) * (dfI / 11.8))
+							Dim SbarK As Double = crs2.AppliedCANT * 1000
+							' The cant deficiency at Vk; it stays 0 on a straight (infinite
+							' radius) end.
 							sfI = 11.8 * (Vk ^ 2 / dfI) - SbarK
 						End If
 						Dim dfF = oC.RadiusOut
 						Dim sfF As Double = 0
 						If Not Double.IsInfinity(dfF) Then
-							SbarUk = crs2.AppliedCANT * 1000
-							Dim Vk As Double = Math.Sqrt((SbarUk + dh_max) * (dfF / 11.8))
+							SbarUk = crs1.AppliedCANT * 1000
 							sfF = 11.8 * (Vk ^ 2 / dfF) - SbarUk
 						End If
-						' Because of that, Delta_i is about dh_max when exactly one end of the
-						' spiral is straight. It is about 0 when both radii are finite or no cant
-						' curve matches.
+						' So Delta_i is dh_max when exactly one end of the spiral is straight, the
+						' change of deficiency between the arcs when both radii are finite, and 0
+						' when no cant curve matches.
 						Delta_i = Math.Abs(sfI - sfF)
 					End If
 					Exit For
@@ -414,18 +415,17 @@ Partial Public Class mirafen
 
 					If crs1 IsNot Nothing And crs2 IsNot Nothing Then
 						Di1 = (crs1.AppliedCANT - crs2.AppliedCANT) * 1000
+						Dim Vk As Double = Math.Min(Math.Sqrt((crs1.AppliedCANT * 1000 + dh_max) * (oC.RadiusIn / 11.8)), Math.Sqrt((crs2.AppliedCANT * 1000 + dh_max) * (oC.RadiusOut / 11.8)))
 						Dim dfI = oC.RadiusIn
 						Dim sfI As Double = 0
 						If Not Double.IsInfinity(dfI) Then
 							Dim SbarK As Double = crs1.AppliedCANT * 1000
-							Dim Vk As Double = Math.Sqrt((SbarK + dh_max) * (dfI / 11.8))
 							sfI = 11.8 * (Vk ^ 2 / dfI) - SbarK
 						End If
 						Dim dfF = oC.RadiusOut
 						Dim sfF As Double = 0
 						If Not Double.IsInfinity(dfF) Then
 							SbarUk = crs2.AppliedCANT * 1000
-							Dim Vk As Double = Math.Sqrt((SbarUk + dh_max) * (dfF / 11.8))
 							sfF = 11.8 * (Vk ^ 2 / dfF) - SbarUk
 						End If
 						Delta_i = Math.Abs(sfI - sfF)

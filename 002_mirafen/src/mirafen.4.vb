@@ -36,26 +36,26 @@ Partial Public Class mirafen
                         ' Scaled by 1000 like s below, so coefCant has to be in the same scaled
                         ' units.
                         SpiralIn = (CSI.AppliedCANT - CSF.AppliedCANT) * 1000
+                        ' One speed for both ends: the highest that keeps the cant deficiency
+                        ' within coefCant on each finite radius (CSF lies at the spiral's start,
+                        ' CSI at its end); e.g. s=100, coefCant=92, R=1000 gives ≈127.56.
+                        Dim Vk As Double = Math.Min(Math.Sqrt((CSF.AppliedCANT * 1000 + coefCant) * (oC.RadiusIn / 11.8)), Math.Sqrt((CSI.AppliedCANT * 1000 + coefCant) * (oC.RadiusOut / 11.8)))
                         Dim R1 As Double = oC.RadiusIn
                         Dim V1 As Double = 0.0
                         If Not Double.IsInfinity(R1) Then
-                            Dim s As Double = CSI.AppliedCANT * 1000
-                            ' For any finite R1 the square root and the square cancel, so V1
-                            ' equals coefCant up to rounding; e.g. s=100, coefCant=92, R1=1000
-                            ' gives V1S≈127.56 and V1=92. An infinite radius leaves V1 at 0.
-                            Dim V1S As Double = Math.Sqrt((s + coefCant) * (R1 / 11.8))
-                            V1 = (11.8 * (Math.Pow(V1S, 2) / R1)) - s
+                            Dim s As Double = CSF.AppliedCANT * 1000
+                            ' The cant deficiency at that speed. An infinite radius leaves V1 at 0.
+                            V1 = (11.8 * (Math.Pow(Vk, 2) / R1)) - s
                         End If
                         Dim R2 As Double = oC.RadiusOut
                         Dim V2 As Double = 0.0
                         If Not Double.IsInfinity(R2) Then
-                            Dim s As Double = CSF.AppliedCANT * 1000
-                            Dim V2S As Double = Math.Sqrt((s + coefCant) * (R2 / 11.8))
-                            V2 = (11.8 * (Math.Pow(V2S, 2) / R2)) - s
+                            Dim s As Double = CSI.AppliedCANT * 1000
+                            V2 = (11.8 * (Math.Pow(Vk, 2) / R2)) - s
                         End If
 
-                        ' SpiralOut is therefore about coefCant when exactly one radius is
-                        ' infinite, and about 0 when both are finite.
+                        ' SpiralOut is coefCant when one radius is infinite, and the change of
+                        ' deficiency between the two arcs when both are finite.
                         SpiralOut = Math.Abs(V1 - V2)
 
                     End If
@@ -69,19 +69,18 @@ Partial Public Class mirafen
                     Dim CSF As CANTCriticalStation = (From x As CANTCriticalStation In oc1.CANTCriticalStations Where x.StationType = StationType.ECStart).FirstOrDefault()
                     If CSI IsNot Nothing And CSF IsNot Nothing Then
                         SpiralIn = (CSI.AppliedCANT - CSF.AppliedCANT) * 1000
+                        Dim Vk As Double = Math.Min(Math.Sqrt((CSI.AppliedCANT * 1000 + coefCant) * (oC.RadiusIn / 11.8)), Math.Sqrt((CSF.AppliedCANT * 1000 + coefCant) * (oC.RadiusOut / 11.8)))
                         Dim R1 As Double = oC.RadiusIn
                         Dim V1 As Double = 0.0
                         If Not Double.IsInfinity(R1) Then
                             Dim s As Double = CSI.AppliedCANT * 1000
-                            Dim V1S As Double = Math.Sqrt((s + coefCant) * (R1 / 11.8))
-                            V1 = (11.8 * (Math.Pow(V1S, 2) / R1)) - s
+                            V1 = (11.8 * (Math.Pow(Vk, 2) / R1)) - s
                         End If
                         Dim R2 As Double = oC.RadiusOut
                         Dim V2 As Double = 0.0
                         If Not Double.IsInfinity(R2) Then
                             Dim s As Double = CSF.AppliedCANT * 1000
-                            Dim V2S As Double = Math.Sqrt((s + coefCant) * (R2 / 11.8))
-                            V2 = (11.8 * (Math.Pow(V2S, 2) / R2)) - s
+                            V2 = (11.8 * (Math.Pow(Vk, 2) / R2)) - s
                         End If
 
                         SpiralOut = Math.Abs(V1 - V2)
@@ -138,20 +137,20 @@ Partial Public Class mirafen
         ' below get a zero divisor.
         If CSI IsNot Nothing And CSF IsNot Nothing Then
             SpiralIn = (CSI.AppliedCANT - CSF.AppliedCANT) * 1000
+            ' One speed for both arcs, the lower of their two maximum speeds.
+            Dim Vk As Double = Math.Min(Math.Sqrt((CSI.AppliedCANT * 1000 + coefCant) * (oC.RadiusIn / 11.8)), Math.Sqrt((CSF.AppliedCANT * 1000 + coefCant) * (oC.RadiusOut / 11.8)))
             Dim R1 As Double = oC.RadiusIn
             Dim V1 As Double = 0.0
             If Not Double.IsInfinity(R1) Then
                 Dim s As Double = CSI.AppliedCANT * 1000
-                Dim V1S As Double = Math.Sqrt((s + coefCant) * (R1 / 11.8))
-                V1 = (11.8 * (Math.Pow(V1S, 2) / R1)) - s
+                V1 = (11.8 * (Math.Pow(Vk, 2) / R1)) - s
             End If
 
             Dim R2 As Double = oC.RadiusOut
             Dim V2 As Double = 0.0
             If Not Double.IsInfinity(R2) Then
                 Dim s As Double = CSF.AppliedCANT * 1000
-                Dim V2S As Double = Math.Sqrt((s + coefCant) * (R2 / 11.8))
-                V2 = (11.8 * (Math.Pow(V2S, 2) / R2)) - s
+                V2 = (11.8 * (Math.Pow(Vk, 2) / R2)) - s
             End If
 
             SpiralOut = Math.Abs(V1 - V2)
@@ -229,9 +228,14 @@ Partial Public Class mirafen
                     If tipoNE <> "" Then
                         frmT.cmbNE.SelectedItem = tipoNE
                     End If
-                    frmT.txtNomeTracciato.Text = m_Alignment.Name
-                    frmT.txtPrgStart.Text = Math.Round(m_Alignment.StartingStation, 2).ToString
-                    frmT.txtPrgEnd.Text = Math.Round(m_Alignment.EndingStation, 2).ToString
+                    ' The alignment is read again in a transaction of its own, since the one of the
+                    ' choice has ended.
+                    Using tr As Transaction = m_Database.TransactionManager.StartTransaction
+                        m_Alignment = tr.GetObject(m_Alignment.ObjectId, OpenMode.ForRead)
+                        frmT.txtNomeTracciato.Text = m_Alignment.Name
+                        frmT.txtPrgStart.Text = Math.Round(m_Alignment.StartingStation, 2).ToString
+                        frmT.txtPrgEnd.Text = Math.Round(m_Alignment.EndingStation, 2).ToString
+                    End Using
                     ' 1 is DialogResult.OK.
                     If frmT.ShowDialog = 1 Then
                         ' NE is stored, and the check run, only when storing Traffico succeeded.

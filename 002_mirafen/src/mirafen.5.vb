@@ -131,8 +131,9 @@ Partial Public Class mirafen
                         Rcalc = arrayDatiT(1)
                         Dmax = arrayDatiT(2)
 
-                        ' Below 150 the curve is only checked, never changed.
-                        If Vp >= 150.0 Then
+                        ' Below 150 the curve is only checked, never changed, and so is a curve
+                        ' with no matching arc.
+                        If Vp >= 150.0 And raggio > 0 Then
                             ' The correction runs only when this section's Dmax or Rcalc differs
                             ' from the alignment-wide Dmax or Rmin by more than 0.1.
                             If Abs(Dmax - DmaxP) > 0.1 Or Abs(Rcalc - Rmin) > 0.1 Then
@@ -193,7 +194,7 @@ Partial Public Class mirafen
                                 Exit For
                             End If
                         Case AlignmentEntityType.SpiralCurveSpiral, AlignmentEntityType.SpiralCurve, AlignmentEntityType.CurveSpiral
-                            Dim scs As AlignmentSCS = CType(entity, AlignmentSCS)
+                            Dim scs As AlignmentCurve = CType(entity, AlignmentCurve)
                             ' Exit For here leaves only the sub-entity loop, so the scan of later
                             ' entities goes on and a later match would replace raggio.
                             For x As Integer = 0 To entity.SubEntityCount - 1
@@ -280,7 +281,11 @@ Partial Public Class mirafen
         Dim valore As String = ""
         Try
 
-            Dim rb As ResultBuffer = m_Alignment.GetXDataForApplication("C3DCKFERIT")
+            Dim rb As ResultBuffer
+            ' Read in a transaction of its own, since the caller's one may have ended.
+            Using acTrans As Transaction = Autodesk.AutoCAD.ApplicationServices.Core.Application.DocumentManager.MdiActiveDocument.Database.TransactionManager.StartTransaction
+                rb = CType(acTrans.GetObject(m_Alignment.ObjectId, OpenMode.ForRead), Alignment).GetXDataForApplication("C3DCKFERIT")
+            End Using
             If Not (rb Is Nothing) Then
                 Dim rbArray As TypedValue() = rb.AsArray()
                 Dim tvs As ResultBufferEnumerator = rb.GetEnumerator
@@ -423,10 +428,10 @@ Partial Public Class mirafen
     Public Function ScriviProgressiva(ByVal p As Double) As String
         Dim prog As String
         'progressiva al metro e non al centimetro
-        Dim ProgressivaMetri As Double = p / 1000
-        ' The "00000" padding guarantees five digits for the substrings. Example: p 2500 gives
-        ' fraction "5", then "500000", then "2+500.00". p 3000 gives "3+000.00".
-        Dim decimale As String = ((p - Math.Truncate(ProgressivaMetri) * 1000) / 1000).ToString.Replace("0.", "") & "00000"
+        Dim ProgressivaMetri As Double = Math.Round(p, 2) / 1000
+        ' The metres past the kilometre, rounded to the centimetre, as five digits. Example: p 2500
+        ' gives "50000", then "2+500.00". p 3000 gives "3+000.00", p -50 gives "-0+050.00".
+        Dim decimale As String = Math.Abs(Math.Round(p, 2) - Math.Truncate(ProgressivaMetri) * 1000).ToString("000.00", Globalization.CultureInfo.InvariantCulture).Replace(".", "")
 
         If p >= 0 Then
             prog = (Convert.ToString(Math.Abs(Math.Truncate(ProgressivaMetri))) & "+" & decimale.Substring(0, 3) + "." + decimale.Substring(3, 2))

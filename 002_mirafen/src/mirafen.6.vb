@@ -298,14 +298,19 @@ Partial Public Class mirafen
                 If NE <> "" Then
                     FormTratte.cmbNE.SelectedItem = NE
                 End If
-                FormTratte.txtNomeTracciato.Text = m_Alignment.Name
+                ' The alignment is read again in a transaction of its own, since the one of the
+                ' choice has ended.
+                Using myT = m_Database.TransactionManager.StartTransaction()
+                    m_Alignment = myT.GetObject(m_Alignment.ObjectId, OpenMode.ForRead)
+                    FormTratte.txtNomeTracciato.Text = m_Alignment.Name
 
-                FormTratte.txtPrgStart.Text = Round(m_Alignment.StartingStation, 2).ToString
-                FormTratte.txtPrgEnd.Text = Round(m_Alignment.EndingStation, 2).ToString
-                ' Alignments shorter than 2000 drawing units are handled as one single segment.
-                If m_Alignment.Length < 2000 Then
-                    FormTratte.trattaUnica = True
-                End If
+                    FormTratte.txtPrgStart.Text = Round(m_Alignment.StartingStation, 2).ToString
+                    FormTratte.txtPrgEnd.Text = Round(m_Alignment.EndingStation, 2).ToString
+                    ' Alignments shorter than 2000 drawing units are handled as one single segment.
+                    If m_Alignment.Length < 2000 Then
+                        FormTratte.trattaUnica = True
+                    End If
+                End Using
 
                 FormTratte.txtVmin.Text = ReadObjectXDATA("Vmin")
                 FormTratte.txtVmax.Text = ReadObjectXDATA("Vmax")
@@ -340,10 +345,13 @@ Partial Public Class mirafen
 
         ' If reading the speeds fails, the combo keeps only "Tutte".
         Try
-            Dim velocitaColl As Autodesk.Civil.DatabaseServices.DesignSpeedCollection = m_Alignment.DesignSpeeds
-            For Each velocita As Autodesk.Civil.DatabaseServices.DesignSpeed In velocitaColl
-                myPalette.ComboTratte.Items.Add("Tratta " & velocita.SpeedNumber.ToString)
-            Next
+            Using myT = m_Database.TransactionManager.StartTransaction()
+                m_Alignment = myT.GetObject(m_Alignment.ObjectId, OpenMode.ForRead)
+                Dim velocitaColl As Autodesk.Civil.DatabaseServices.DesignSpeedCollection = m_Alignment.DesignSpeeds
+                For Each velocita As Autodesk.Civil.DatabaseServices.DesignSpeed In velocitaColl
+                    myPalette.ComboTratte.Items.Add("Tratta " & velocita.SpeedNumber.ToString)
+                Next
+            End Using
         Catch ex As System.Exception
 
         End Try
@@ -423,33 +431,41 @@ Partial Public Class mirafen
                                   Rmin = Round(Rmin, 2)
                                   Dmax = Round(Dmax, 2)
 
-                                  ' The normativa defaults are used only when both rounded results are exactly zero.
-                                  If Rmin = 0 And Dmax = 0 Then
+                                  ' The normativa defaults are used when the rounded Rmin is zero, as with V equal to
+                                  ' Vmin, where Dmax divides by zero.
+                                  If Rmin = 0 Then
                                       Rmin = leggeXML(normativa, "DEFINIZIONEVEL", "Raggio_minimo", "")
                                       Dmax = leggeXML(normativa, "DEFINIZIONEVEL", "Dmax_massimo", "")
                                   End If
                               End Sub
 
-                ' Each section's "Vp,Rcalc,Dmax", read by VerificaSopraelevFerr.
-                For Each tratta As DesignSpeed In m_Alignment.DesignSpeeds
-                    calcola(tratta.Value)
-                    WriteObjectXDATA("Dati" & tratta.SpeedNumber, tratta.Value & "," & Rmin & "," & Dmax)
-                Next
+                ' Each section's "Vp,Rcalc,Dmax", read by VerificaSopraelevFerr. The speeds are read
+                ' in an open transaction, committed with the writes made inside it.
+                Using myT = m_Database.TransactionManager.StartTransaction()
+                    m_Alignment = myT.GetObject(m_Alignment.ObjectId, OpenMode.ForRead)
+                    For Each tratta As DesignSpeed In m_Alignment.DesignSpeeds
+                        calcola(tratta.Value)
+                        WriteObjectXDATA("Dati" & tratta.SpeedNumber, tratta.Value & "," & Rmin & "," & Dmax)
+                    Next
+                    myT.Commit()
+                End Using
                 calcola(Vmax)
                 WriteObjectXDATA("Rmin", Rmin)
                 WriteObjectXDATA("Dmax", Dmax)
 
 
                 'SCRITTURA SUL CAMPO DELLE VELOCITA DELLE VARIE FORMULE
+                ' The numbers go into the formulas with a decimal point, whatever the culture.
+                Dim n = Function(x As Double) x.ToString(Globalization.CultureInfo.InvariantCulture)
                 'Omotachica
-                scriveXML("Circolazione omotachica", "(11.8*" & Vmax & "*" & Vmax & "/{r})-" & Imax)
+                scriveXML("Circolazione omotachica", "(11.8*" & n(Vmax) & "*" & n(Vmax) & "/{r})-" & n(Imax))
                 ' The limits are baked into each formula as text at save time, and {r} is left as
                 ' the radius placeholder. Any change to the limits needs this method to run again.
                 ' Under the RFI rule, Vmax up to 150 uses 7.5·V²/r, and higher speeds use
                 ' Dmax·Rmin/r.
-                scriveXML("Circolazione eterotachica - normativa RFI", "IF(" & Vmax & "<=150,(7.5 * (" & Vmax & " * " & Vmax & ")/{r}),(" & Dmax & " * " & Rmin & " / {r}))")
-                scriveXML("Circolazione eterotachica - Velocità massima con insufficienza di sopraelevazione", "(11.8*" & Vmax & "*" & Vmax & "/{r})-" & Imax)
-                scriveXML("Circolazione eterotachica - Velocità minima con eccesso di sopraelevazione", "(11.8*" & Vmin & "*" & Vmin & "/{r})+" & Emax)
+                scriveXML("Circolazione eterotachica - normativa RFI", "IF(" & n(Vmax) & "<=150,(7.5 * (" & n(Vmax) & " * " & n(Vmax) & ")/{r}),(" & n(Dmax) & " * " & n(Rmin) & " / {r}))")
+                scriveXML("Circolazione eterotachica - Velocità massima con insufficienza di sopraelevazione", "(11.8*" & n(Vmax) & "*" & n(Vmax) & "/{r})-" & n(Imax))
+                scriveXML("Circolazione eterotachica - Velocità minima con eccesso di sopraelevazione", "(11.8*" & n(Vmin) & "*" & n(Vmin) & "/{r})+" & n(Emax))
 
                 MsgBox("Dati salvati correttamente", MsgBoxStyle.Information + MsgBoxStyle.OkOnly, "Definizione velocità")
             Catch ex As System.Exception

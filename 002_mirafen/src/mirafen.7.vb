@@ -176,7 +176,7 @@ Partial Public Class mirafen
 
                             Case AlignmentEntityType.SpiralCurveSpiral, AlignmentEntityType.SpiralCurve, AlignmentEntityType.CurveSpiral
                                 ' identifica gli estremi della progressiva
-                                Dim sc As Autodesk.Civil.DatabaseServices.AlignmentSCS = CType(MioAllineamento, Autodesk.Civil.DatabaseServices.AlignmentSCS)
+                                Dim sc As Autodesk.Civil.DatabaseServices.AlignmentCurve = CType(MioAllineamento, Autodesk.Civil.DatabaseServices.AlignmentCurve)
 
                                 ' cerca la velocita
                                 Dim TempIniziale As Integer = 0
@@ -274,9 +274,9 @@ Partial Public Class mirafen
                                 End If
 
                             Case AlignmentEntityType.SpiralLineSpiral, AlignmentEntityType.SpiralLine, AlignmentEntityType.LineSpiral
-                                Dim sts As Autodesk.Civil.DatabaseServices.AlignmentSTS = Nothing
+                                Dim sts As Autodesk.Civil.DatabaseServices.AlignmentCurve = Nothing
                                 ' identifica gli estremi della progressiva
-                                sts = CType(MioAllineamento, Autodesk.Civil.DatabaseServices.AlignmentSTS)
+                                sts = CType(MioAllineamento, Autodesk.Civil.DatabaseServices.AlignmentCurve)
                                 ' cerca la velocita
                                 Dim TempIniziale As Integer = 0
                                 Dim TempFinale As Integer = 0
@@ -362,8 +362,8 @@ Partial Public Class mirafen
 
     End Sub
     ''' <summary>
-    ''' Replaces every design-speed segment with the grid rows and rewrites their XDATA. All errors
-    ''' are swallowed, so a failure gives no message.
+    ''' Replaces every design-speed segment with the grid rows and rewrites their XDATA. A failure
+    ''' is shown in a message, and the speeds are then not committed.
     ''' </summary>
     Sub scriveTratte(lstDati As DataGridView)
         Dim ed As Editor = acApp.DocumentManager.MdiActiveDocument.Editor
@@ -373,6 +373,7 @@ Partial Public Class mirafen
         Try
             ' punta al tracciato selezionato dal disegno usando code  AutoCAD 2025
             Using Tr As Transaction = db.TransactionManager.StartTransaction()
+                m_Alignment = Tr.GetObject(m_Alignment.ObjectId, OpenMode.ForWrite)
                 ' controlla i dati immessi vs tratte velocità
                 DesignSpeedSDC = m_Alignment.DesignSpeeds
                 Dim addedSpeed As Autodesk.Civil.DatabaseServices.DesignSpeed
@@ -394,22 +395,22 @@ Partial Public Class mirafen
                         WriteObjectXDATA("Tratta" & addedSpeed.SpeedNumber.ToString, xdataString)
                     End If
                 Next
+                'toglie le eventuali tratte ulteriori, non codificate
+                Dim i As Integer = DesignSpeedSDC.Last.SpeedNumber + 1
+                While DeleteObjectXDATA("Tratta" & i.ToString) = True
+                    i += 1
+                End While
+                i = DesignSpeedSDC.Last.SpeedNumber + 1
+                ' The "Dati" keys are cleared by the same rule, from the same starting number.
+                While DeleteObjectXDATA("Dati" & i.ToString) = True
+                    i += 1
+                End While
                 Tr.Commit()
 
             End Using
-            'toglie le eventuali tratte ulteriori, non codificate
-            Dim i As Integer = DesignSpeedSDC.Last.SpeedNumber + 1
-            While DeleteObjectXDATA("Tratta" & i.ToString) = True
-                i += 1
-            End While
-            i = DesignSpeedSDC.Last.SpeedNumber + 1
-            ' The "Dati" keys are cleared by the same rule, from the same starting number.
-            While DeleteObjectXDATA("Dati" & i.ToString) = True
-                i += 1
-            End While
 
         Catch ex As Exception
-
+            MsgBox("Errore di sistema - " & ex.Message, MsgBoxStyle.Critical, "Verifica ranghi")
         End Try
 
 

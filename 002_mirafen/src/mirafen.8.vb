@@ -200,18 +200,18 @@ Partial Public Class mirafen
                                 End Try
 
                                 'prova se è clotoide di flesso (tra due curve)
-                                If (indice > 0) AndAlso (indice < (conta_entita - 1)) AndAlso m_Alignment.Entities.Item(indice - 1).EntityType = AlignmentEntityType.Arc AndAlso m_Alignment.Entities.Item(indice + 1).EntityType = AlignmentEntityType.Arc Then
+                                If (indice > 0) AndAlso (indice < conta_entita) AndAlso m_Alignment.Entities.GetEntityByOrder(indice - 1).EntityType = AlignmentEntityType.Arc AndAlso m_Alignment.Entities.GetEntityByOrder(indice + 1).EntityType = AlignmentEntityType.Arc Then
                                     'clotoide di flesso: non analizzata
                                 Else
                                     'prova se è clotoide di uscita (preceduta da una curva)
-                                    If (indice > 0) AndAlso (m_Alignment.Entities.Item(indice - 1).EntityType = AlignmentEntityType.Arc) Then
+                                    If (indice > 0) AndAlso (m_Alignment.Entities.GetEntityByOrder(indice - 1).EntityType = AlignmentEntityType.Arc) Then
                                         ' The exit case is tested before the entry case. A spiral
                                         ' preceded by an arc is therefore always treated as an
                                         ' exit ("f"), even if an arc also follows it. A spiral
                                         ' with no neighbouring arc gets no check at all.
                                         verificaClotoide(indice, "f", clotoide, myPalette.TreeView1.Nodes, writer, vmaxTracciato, vminTracciato)
                                         'prova se è clotoide di entrata (seguita da una curva)
-                                    ElseIf (indice < conta_entita) AndAlso (m_Alignment.Entities.Item(indice + 1).EntityType = AlignmentEntityType.Arc) Then
+                                    ElseIf (indice < conta_entita) AndAlso (m_Alignment.Entities.GetEntityByOrder(indice + 1).EntityType = AlignmentEntityType.Arc) Then
                                         ' The indice + 1 lookup relies on indice < conta_entita,
                                         ' where conta_entita is the last valid index (Count - 1).
                                         verificaClotoide(indice, "i", clotoide, myPalette.TreeView1.Nodes, writer, vmaxTracciato, vminTracciato)

@@ -211,21 +211,26 @@ Partial Public Class mirafen
                     If tipoStrada <> "" Then fForm.cmbTipo.SelectedItem = tipoStrada
                     If numeroEstremi <> "" Then fForm.cmbNE.SelectedItem = numeroEstremi
 
-                    fForm.txtNomeTracciato.Text = m_Alignment.Name
+                    ' The alignment is read again in a transaction of its own, since the one of the
+                    ' choice has ended.
+                    Using m_Tx As Transaction = m_Database.TransactionManager.StartTransaction()
+                        m_Alignment = m_Tx.GetObject(m_Alignment.ObjectId, OpenMode.ForRead)
+                        fForm.txtNomeTracciato.Text = m_Alignment.Name
 
-                    fForm.txtPrgStart.Text = Math.Round(m_Alignment.StartingStation, 2).ToString
-                    fForm.txtPrgEnd.Text = Math.Round(m_Alignment.EndingStation, 2).ToString
+                        fForm.txtPrgStart.Text = Math.Round(m_Alignment.StartingStation, 2).ToString
+                        fForm.txtPrgEnd.Text = Math.Round(m_Alignment.EndingStation, 2).ToString
 
-                    fForm.txtVmin.Text = VMin_Extraurb
-                    fForm.txtVmax.Text = VMax_Extraurb
+                        fForm.txtVmin.Text = VMin_Extraurb
+                        fForm.txtVmax.Text = VMax_Extraurb
 
-                    ' trattaUnica
-                    If m_Alignment.Length < 2000 Then
-                        fForm.trattaUnica = True
-                    End If
+                        ' trattaUnica
+                        If m_Alignment.Length < 2000 Then
+                            fForm.trattaUnica = True
+                        End If
 
 
-                    leggeTratte(fForm.lstTratte)
+                        leggeTratte(fForm.lstTratte)
+                    End Using
 
 
                     ' The stored values and sections are written only on OK. Cancelling leaves the
