@@ -239,18 +239,23 @@ Public Class ComandiFerroviaTest
     End Sub
 
     <Fact>
-    Public Sub DefinizioneVelocita_scrive_le_formule_col_punto_decimale_in_italiano()
-        Apri("ferrovia.xml")
+    Public Sub DefinizioneVelocita_e_VerificaSopraelevFerr_in_italiano_usano_il_punto_decimale()
+        Dim disegno = Apri("ferrovia.xml")
         ' Commands run in the culture of the calling thread: here an Italian system, with its decimal comma.
         Dim cultura = Threading.Thread.CurrentThread.CurrentCulture
         Threading.Thread.CurrentThread.CurrentCulture = New Globalization.CultureInfo("it-IT")
         Try
             Digita("DefinizioneVelocita", AddressOf SalvaVelocita)
+            Digita("VerificaSopraelevFerr")
         Finally
             Threading.Thread.CurrentThread.CurrentCulture = cultura
         End Try
         Dim formule = String.Join("", fileSopraelevazione.Keys.Select(AddressOf File.ReadAllText))
         Assert.Contains("(160 * 1258.67 / {r})", formule)
+        ' Section 1 (Dati1=160,876.57,160): 160 · 876.57 / 2000 / 1000, as in any other culture.
+        Dim salvato = Salva(disegno)
+        Assert.Contains("Dati1=160,876.57,160", XData(salvato))
+        Assert.StartsWith("600=0 800=0.070126 1250=0.070126", Sopraelevazioni(salvato))
     End Sub
 
 End Class

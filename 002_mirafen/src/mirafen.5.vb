@@ -127,9 +127,10 @@ Partial Public Class mirafen
                         Dim Rcalc As Double
                         'dati di progetto
                         arrayDatiT = ReadObjectXDATA("Dati" & tratta.ToString).Split(",")
-                        Vp = arrayDatiT(0)
-                        Rcalc = arrayDatiT(1)
-                        Dmax = arrayDatiT(2)
+                        ' Written with a decimal point, which Val reads in any culture.
+                        Vp = Val(arrayDatiT(0))
+                        Rcalc = Val(arrayDatiT(1))
+                        Dmax = Val(arrayDatiT(2))
 
                         ' Below 150 the curve is only checked, never changed, and so is a curve
                         ' with no matching arc.

@@ -439,13 +439,16 @@ Partial Public Class mirafen
                                   End If
                               End Sub
 
+                ' The numbers go into the section data and the formulas with a decimal point, whatever
+                ' the culture.
+                Dim n = Function(x As Double) x.ToString(Globalization.CultureInfo.InvariantCulture)
                 ' Each section's "Vp,Rcalc,Dmax", read by VerificaSopraelevFerr. The speeds are read
                 ' in an open transaction, committed with the writes made inside it.
                 Using myT = m_Database.TransactionManager.StartTransaction()
                     m_Alignment = myT.GetObject(m_Alignment.ObjectId, OpenMode.ForRead)
                     For Each tratta As DesignSpeed In m_Alignment.DesignSpeeds
                         calcola(tratta.Value)
-                        WriteObjectXDATA("Dati" & tratta.SpeedNumber, tratta.Value & "," & Rmin & "," & Dmax)
+                        WriteObjectXDATA("Dati" & tratta.SpeedNumber, n(tratta.Value) & "," & n(Rmin) & "," & n(Dmax))
                     Next
                     myT.Commit()
                 End Using
@@ -455,8 +458,6 @@ Partial Public Class mirafen
 
 
                 'SCRITTURA SUL CAMPO DELLE VELOCITA DELLE VARIE FORMULE
-                ' The numbers go into the formulas with a decimal point, whatever the culture.
-                Dim n = Function(x As Double) x.ToString(Globalization.CultureInfo.InvariantCulture)
                 'Omotachica
                 scriveXML("Circolazione omotachica", "(11.8*" & n(Vmax) & "*" & n(Vmax) & "/{r})-" & n(Imax))
                 ' The limits are baked into each formula as text at save time, and {r} is left as
