@@ -241,4 +241,33 @@ Public Class ComandiFerroviaTest
         Assert.Equal({"Selezione del tracciato annullata"}, Messaggi)
     End Sub
 
+    <Fact>
+    Public Sub VerificaSopraelevFerr_lascia_la_curva_senza_arco()
+        Dim disegno = Apri("sopraelevazione-senza-arco.xml")
+        Digita("VerificaSopraelevFerr")
+        ' The cant curve 400-790 matches no arc (400-800): no radius, so its cant stays as it is.
+        Assert.Equal({"Sopraelevazione verificata correttamente"}, Messaggi)
+        Assert.Equal("300=0 400=0.1 790=0.1 900=0", Sopraelevazioni(Salva(disegno)))
+    End Sub
+
+    <Fact>
+    Public Sub DefinizioneVelocita_e_VerificaSopraelevFerr_in_italiano_usano_il_punto_decimale()
+        Dim disegno = Apri("ferrovia.xml")
+        ' Commands run in the culture of the calling thread: here an Italian system, with its decimal comma.
+        Dim cultura = Threading.Thread.CurrentThread.CurrentCulture
+        Threading.Thread.CurrentThread.CurrentCulture = New Globalization.CultureInfo("it-IT")
+        Try
+            Digita("DefinizioneVelocita", AddressOf SalvaVelocita)
+            Digita("VerificaSopraelevFerr")
+        Finally
+            Threading.Thread.CurrentThread.CurrentCulture = cultura
+        End Try
+        Dim formule = String.Join("", fileSopraelevazione.Keys.Select(AddressOf File.ReadAllText))
+        Assert.Contains("(160 * 1258.67 / {r})", formule)
+        ' Section 1 (Dati1=160,876.57,160): 160 · 876.57 / 2000 / 1000, as in any other culture.
+        Dim salvato = Salva(disegno)
+        Assert.Contains("Dati1=160,876.57,160", XData(salvato))
+        Assert.StartsWith("600=0 800=0.070126 1250=0.070126", Sopraelevazioni(salvato))
+    End Sub
+
 End Class
