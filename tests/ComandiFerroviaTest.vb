@@ -229,4 +229,29 @@ Public Class ComandiFerroviaTest
         Assert.Equal({"Selezione del tracciato annullata"}, Messaggi)
     End Sub
 
+    <Fact>
+    Public Sub VerificaRanghi_una_velocita_non_numerica_non_resta_nella_griglia()
+        Apri("ferrovia-corta.xml")
+        Dim celle As String = Nothing
+        Digita("VerificaRanghi", Sub(f)
+                                     ' Answered once this answer returns, as the message boxes then show.
+                                     f.BeginInvoke(New MethodInvoker(Sub()
+                                                                         ' Text typed in the empty cells of a new section.
+                                                                         Dim griglia = CType(f.Controls.Find("lstTratte", True).Single(), DataGridView)
+                                                                         Dim riga = griglia.Rows.Add()
+                                                                         For Each colonna In {1, 2}
+                                                                             griglia.CurrentCell = griglia.Rows(riga).Cells(colonna)
+                                                                             griglia.BeginEdit(True)
+                                                                             griglia.EditingControl.Text = "abc"
+                                                                             griglia.EndEdit()
+                                                                         Next
+                                                                         celle = String.Join(",", griglia.Rows(riga).Cells.Cast(Of DataGridViewCell).Select(Function(c) CStr(c.Value)))
+                                                                         f.Close()
+                                                                     End Sub))
+                                 End Sub)
+        ' Both cells are cleared.
+        Assert.Equal({"Velocità non numerica", "Velocità non numerica per il rango A"}, Messaggi)
+        Assert.Equal(",,,,,", celle)
+    End Sub
+
 End Class

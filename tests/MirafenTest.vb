@@ -51,12 +51,12 @@ Public Class MirafenTest
         Dim testo = File.ReadAllText(planimetrico)
         ' A 50 m tangent at 180 km/h needs 180 / 2 = 90 m.
         Assert.Contains("Lunghezza MIN del rettifilo NON verificata (minore di 90m a 180Km/h)", Blocco(testo, "3"))
-        ' Radius 1200 with 170 mm of cant: the radius, the cant and the cant deficiency fail.
+        ' Radius 1200 with 170 mm of cant: the radius, the cant, the cant deficiency and the excess over Emax 70 mm fail.
         Dim curva = Blocco(testo, "2.4")
         Assert.Contains("Raggio della curva NON verificato (minore di 1631.6049m)", curva)
         Assert.Contains("Sopraeleveazione massima NON verificata (maggiore di 160mm)", curva)
         Assert.Contains("Insufficienza di sopraelevazione NON verificata (maggiore di 92mm)", curva)
-        Assert.Contains("Eccesso sopraeleveazione massimo OK (minore di 110mm)", curva)
+        Assert.Contains("Eccesso sopraeleveazione massimo NON verificata (maggiore di 70mm)", curva)
         ' The 50 m spiral between the two arcs raises the cant by 70 mm: 1.4 mm/m is within the limit
         ' of 2.25, not within the recommended 1, and its jerk is too high.
         Dim spirale = Blocco(testo, "2.3")
@@ -111,6 +111,30 @@ Public Class MirafenTest
         Assert.Contains("Compatibilità planoaltimetrica OK", Blocco(testo, "2"))
         ' 20 per mille against 12 for mixed traffic.
         Assert.Contains("Pendenza MAX della livelletta NON verificata (maggiore di 12‰)", Blocco(testo, "5"))
+    End Sub
+
+    <Fact>
+    Public Sub VerificaRanghi_eccesso_di_sopraelevazione_alla_velocita_minima()
+        Apri("ferrovia-corta.xml")
+        Digita("VerificaRanghi", Sub(f) Premi(f, "btVerifica"))
+        Dim testo = File.ReadAllText(Path.Combine(Path.GetTempPath(), "Verifica_Ranghi.txt"))
+        ' Rank A runs at 144 km/h, but the excess is that of the slowest trains: 100 mm - 11.8 x 100² / 1000 = -18 mm.
+        Assert.Contains("> Eccesso di sopraelevazione = -18mm", Blocco(testo, "3"))
+        Assert.Contains("> Accelerazione ipercompensata= -0.1176m/s2", Blocco(testo, "3"))
+    End Sub
+
+    <Fact>
+    Public Sub VerificaRanghi_scrive_nel_report_l_errore_di_una_velocita_mancante()
+        Apri("ferrovia.xml")
+        Digita("VerificaRanghi", Sub(f)
+                                     ' Rank C's speed of the second section left empty.
+                                     CType(f.Controls.Find("lstTratte", True).Single(), DataGridView).Rows(1).Cells(4).Value = Nothing
+                                     Premi(f, "btVerifica")
+                                 End Sub)
+        Dim testo = File.ReadAllText(Path.Combine(Path.GetTempPath(), "Verifica_Ranghi.txt"))
+        For Each id In {"6.2", "7"}
+            Assert.Contains("       > Errore di sistema - ", Blocco(testo, id))
+        Next
     End Sub
 
 End Class

@@ -66,8 +66,8 @@ Public Class PaletteTest
         Assert.Contains(vbLf & "Raggio della curva;1200m;1631.6049m|", griglie)
         Assert.Contains(vbLf & "Raggio;1200.0;Applica" & vbLf & "2.3 - Curva a raggio variabile", griglie)
         ' Maximum limits go in the Max column (the fourth), for arcs and spirals, whole or parts of a compound shape.
-        Assert.Contains("|Eccesso sopraeleveazione massimo;51mm;;110mm|", griglie)
-        Assert.Contains("|Eccesso sopraeleveazione massimo;72mm;;110mm|", griglie)
+        Assert.Contains("|Eccesso sopraeleveazione massimo;51mm;;70mm|", griglie)
+        Assert.Contains("|Eccesso sopraeleveazione massimo;72mm;;70mm|", griglie)
         Assert.Contains("|Contraccolpo;0.1326m/s2;;0.36m/s2" & vbLf & "Lunghezza;200.0;Applica", griglie)
         Assert.Contains("|Contraccolpo;0.3754m/s2;;0.36m/s2" & vbLf & "Lunghezza;50.0;Applica", griglie)
         Assert.Contains("|Contraccolpo;0.2979m/s2;;0.36m/s2" & vbLf & "Lunghezza;100.0;Applica", griglie)
@@ -199,6 +199,28 @@ Public Class PaletteTest
                         Assert.Equal("2.2 - Curva circolare", Controllo(Of Label)("lblTipoEnt").Text)
                         Assert.Equal("Raggio;2000.0;Applica", Griglia("dgEdit"))
                     End Sub)
+    End Sub
+
+    <Fact>
+    Public Sub Ranghi_il_raggio_minimo_mostra_il_limite_verificato()
+        Apri("ferrovia.xml")
+        Digita("VerificaRanghi", Sub(f) Premi(f, "btVerifica"))
+        Esegui(Sub() Clic("3"))
+        ' Rank A at 160 km/h: 11.8 x (160² - 100²) / (70 + 92) = 1136.2963 m, as the report prints.
+        Assert.Contains("Raggio della curva OK (maggiore di 1136.2963m)", MirafenTest.Blocco(File.ReadAllText(Path.Combine(Path.GetTempPath(), "Verifica_Ranghi.txt")), "3"))
+        SulThreadUI(Sub() Assert.StartsWith("Raggio minimo;2000m;1136.2963m|", Griglia("dgVerifiche")))
+    End Sub
+
+    <Fact>
+    Public Sub Applica_ignora_un_valore_non_numerico()
+        Dim disegno = Apri("ferrovia.xml")
+        Digita("VerificaFerroviaria")
+        Esegui(Sub()
+                   Clic("6.2")
+                   Applica("abc")
+               End Sub)
+        Assert.Empty(Messaggi)
+        Assert.Equal("2500", Salva(disegno).Root.Element("Alignment").Element("SpiralCurveSpiral").Element("Arc").@radius)
     End Sub
 
 End Class

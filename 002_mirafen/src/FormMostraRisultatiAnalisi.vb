@@ -182,9 +182,9 @@ Public Class FormMostraRisultatiAnalisi
         If e.ColumnIndex = 2 Then
             Dim cmd As New mirafen
             Dim newValore As String = dgEdit.Rows(e.RowIndex).Cells(1).Value
-            ' The empty check must come first, because AndAlso skips the numeric comparison, which
-            ' would fail on "".
-            If (newValore <> "" AndAlso newValore > 0) Then
+            ' The empty and numeric checks must come first, because AndAlso skips the numeric
+            ' comparison, which would fail on "" or other text.
+            If (newValore <> "" AndAlso IsNumeric(newValore) AndAlso newValore > 0) Then
                 If (tipoReport = "F" Or tipoReport = "R") Then
                     ' Row labels must equal the keys in editabili.
                     If dgEdit.Rows(e.RowIndex).Cells(0).Value = "Raggio" Then
@@ -196,7 +196,7 @@ Public Class FormMostraRisultatiAnalisi
                     If dgEdit.Rows(e.RowIndex).Cells(0).Value = "Raggio" Then
                         Dim de As mirafen.datiEnt = listadati.Find(Function(x) x.pos = selPos)
                         ' Altimetric edits address the entity by id, not by position.
-                        cmd.modificaRaggioAltimetria(de.id, newValore)
+                        If de IsNot Nothing Then cmd.modificaRaggioAltimetria(de.id, newValore)
                     End If
                 End If
                 ' Rebuilds editabili from the grid so the next right click shows the applied

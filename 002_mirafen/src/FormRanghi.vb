@@ -29,6 +29,12 @@
         Dim NE As String = klass.ReadObjectXDATA("NE")
         If e.ColumnIndex = 1 Then 'velocità
             If lstTratte.Rows(e.RowIndex).Cells(1).Value Is Nothing Then Return
+            ' A cell left without a number is cleared.
+            If Not IsNumeric(lstTratte.Rows(e.RowIndex).Cells(1).Value) Then
+                lstTratte.Rows(e.RowIndex).Cells(1).Value = Nothing
+                MsgBox("Velocità non numerica", MsgBoxStyle.Exclamation, "Verifica ranghi")
+                Return
+            End If
             Dim vel As Double = lstTratte.Rows(e.RowIndex).Cells(1).Value
             ' Returns before Shown, and when both the old and new speed are 0. Otherwise ranks are
             ' recomputed. Example: speed 100 with an A coefficient of 0.9 gives Vel A 90.
@@ -53,7 +59,13 @@
                 Case 5
                     rango = "P"
             End Select
-            ' An emptied cell converts to 0 and so is never capped.
+            ' A cell left without a number is cleared; a cleared cell converts to 0 and so is
+            ' never capped.
+            If Not IsNumeric(lstTratte.Rows(e.RowIndex).Cells(e.ColumnIndex).Value) AndAlso lstTratte.Rows(e.RowIndex).Cells(e.ColumnIndex).Value IsNot Nothing Then
+                lstTratte.Rows(e.RowIndex).Cells(e.ColumnIndex).Value = Nothing
+                MsgBox("Velocità non numerica per il rango " & rango, MsgBoxStyle.Exclamation, "Verifica ranghi")
+                Return
+            End If
             Dim vel As Double = lstTratte.Rows(e.RowIndex).Cells(e.ColumnIndex).Value
             Dim velMax As Double = klass.leggeXML(NE, "VERIFICARANGHI", "Velocità_massima_ranghi", rango)
             If vel > velMax Then

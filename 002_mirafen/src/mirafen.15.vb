@@ -97,6 +97,7 @@ Partial Public Class mirafen
     '   VERIFICA ELEMENTO TIPO CURVA CIRCOLARE
     '================================================================================
     Private Sub verificaCurva(pos As Integer, subentity As Integer, oC As AlignmentSubEntityArc, nodi As TreeNodeCollection, writer As StreamWriter, Vmax As Double, Vmin As Double)
+        Dim node As TreeNode = Nothing
         Try
             Dim lunghezza As Double = oC.EndStation - oC.StartStation
             Dim raggio As Double = oC.Radius
@@ -128,7 +129,7 @@ Partial Public Class mirafen
                             "m, Sopraelevazione=" & Math.Round(sopraelevazione, 0) & "mm]")
             writer.WriteLine("       > VMax = " & Math.Round(Vmax, 2) & "Km/h")
             writer.WriteLine("       > VMin = " & Math.Round(Vmin, 2) & "Km/h")
-            Dim node As TreeNode = nodi.Add(Convert.ToString(pos + 1) & "." & subentity,
+            node = nodi.Add(Convert.ToString(pos + 1) & "." & subentity,
                 Convert.ToString(pos + 1) & "." & subentity & " - Curva circolare")
             ' The tag is the 1-based element order, a dot, then the sub-entity number.
             ' modificaLunghezza parses this form back.
@@ -284,7 +285,7 @@ Partial Public Class mirafen
             '------------------------------------
             ' VERIFICA ECCESSO SOPRAELEVAZIONE MASSIMA
             '------------------------------------
-            Dim eccAmax As Double = 110
+            Dim eccAmax As Double = EAmax
             If eccessoSopraelevazione <= eccAmax Then
                 writer.WriteLine("       > Eccesso sopraeleveazione massimo OK (minore di " & eccAmax & "mm)")
                 dato.verifiche.Add("Eccesso sopraeleveazione massimo", New List(Of String) From {"OK", Math.Round(eccessoSopraelevazione, 0) & "mm", "", Math.Round(eccAmax, 0) & "mm"})
@@ -306,10 +307,11 @@ Partial Public Class mirafen
                 IconaNodoErrore(node, "STOP")
             End If
             ' The entry is added only after every check. An exception anywhere above is
-            ' swallowed, leaving the node and the report lines already written but no entry in
-            ' m_listaDati.
+            ' written to the report and marks the node, with no entry in m_listaDati.
             m_listaDati.Add(dato)
         Catch ex As Exception
+            writer.WriteLine("       > Errore di sistema - " & ex.Message)
+            If node IsNot Nothing Then IconaNodoErrore(node, "STOP")
         End Try
     End Sub
 End Class

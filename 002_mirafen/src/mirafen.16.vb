@@ -39,11 +39,12 @@ Partial Public Class mirafen
 
     ''' <summary>
     ''' Checks one circular arc for the category rangoSel only. m_listaDati, nomiRanghi and
-    ''' m_Alignment must be set before the call. Any exception is swallowed by the empty Catch,
-    ''' which can leave the report and the tree node half written with nothing added to m_listaDati.
+    ''' m_Alignment must be set before the call. Any exception is written to the report and marks the
+    ''' tree node, if already added, with nothing added to m_listaDati.
     ''' </summary>
     Private Sub verificaRanghiCurva(pos As Integer, subentity As Integer, oC As AlignmentSubEntityArc, nodi As TreeNodeCollection, writer As StreamWriter, datiT As String, rangoSel As String)
 
+        Dim tn As TreeNode = Nothing
         Try
             Dim lunghezza As Double = oC.EndStation - oC.StartStation
             Dim raggioC As Double = oC.Radius
@@ -74,7 +75,7 @@ Partial Public Class mirafen
             writer.WriteLine("       > B = " & Math.Round(CDbl(vTempi(1)), 2) & "Km/h")
             writer.WriteLine("       > C = " & Math.Round(CDbl(vTempi(2)), 2) & "Km/h")
             writer.WriteLine("       > P = " & Math.Round(CDbl(vTempi(3)), 2) & "Km/h")
-            Dim tn As TreeNode = nodi.Add(Convert.ToString(pos + 1) & "." & subentity, Convert.ToString(pos + 1) & "." & subentity & " - Curva circolare")
+            tn = nodi.Add(Convert.ToString(pos + 1) & "." & subentity, Convert.ToString(pos + 1) & "." & subentity & " - Curva circolare")
             tn.Tag = (pos + 1).ToString & "." & subentity
             ' The node starts as OK, and each failing check below switches it to STOP; nothing
             ' below switches it back.
@@ -107,10 +108,9 @@ Partial Public Class mirafen
 
                     writer.WriteLine("Rango " & rango)
                     Dim VC As Double = vTempi(j)
-                    ' VCC is always equal to VC, so the excess below is exactly the negative of
-                    ' the deficiency. The overcompensated acceleration is likewise about the
-                    ' negative of the uncompensated one.
-                    Dim VCC As Double = VC
+                    ' The excess and the overcompensated acceleration are those of the slowest
+                    ' trains, at the minimum speed.
+                    Dim VCC As Double = Vmin
                     Dim ISDX As Double = leggeXML(NE, "VERIFICARANGHI", "Insufficienza_sopraelevazione_ranghi", rango)
                     writer.WriteLine("Parametri Cinematici")
                     ' SOPRAELEVAZIONE
@@ -252,8 +252,9 @@ Partial Public Class mirafen
                 ' the category's position in nomiRanghi.
                 j = j + 1
             Next
-        Catch ex As Exception
-
+        Catch ex As System.Exception
+            writer.WriteLine("       > Errore di sistema - " & ex.Message)
+            If tn IsNot Nothing Then IconaNodoErrore(tn, "STOP")
         End Try
 
     End Sub

@@ -22,6 +22,7 @@ Partial Public Class mirafen
     ''' datiEnt.pos all use pos + 1.
     ''' </summary>
     Private Sub verificaCurva(pos As Integer, oC As AlignmentArc, nodi As TreeNodeCollection, writer As StreamWriter, Vmax As Double, Vmin As Double)
+        Dim nodoCurva As TreeNode = Nothing
         Try
             ' Length is measured along the alignment as the station difference, not as a chord.
             Dim lunghezza As Double = oC.EndStation - oC.StartStation
@@ -54,7 +55,7 @@ Partial Public Class mirafen
             writer.WriteLine("ID=" & pos + 1 & " Curva circolare, da progressiva " & ScriviProgressiva(oC.StartStation) & " a " & ScriviProgressiva(oC.EndStation) & " [Lunghezza=" & Math.Round(lunghezza, 4) & "m, Raggio=" & Math.Round(oC.Radius, 4) & "m, Sopraelevazione=" & Math.Round(sopraeleveazioneCurva, 0) & "mm]")
             writer.WriteLine("       > Vmax = " & Math.Round(Vmax, 2) & "Km/h")
             writer.WriteLine("       > VMin = " & Math.Round(Vmin, 2) & "Km/h")
-            Dim nodoCurva As TreeNode = nodi.Add(Convert.ToString(pos + 1), Convert.ToString(pos + 1) & " - Curva circolare")
+            nodoCurva = nodi.Add(Convert.ToString(pos + 1), Convert.ToString(pos + 1) & " - Curva circolare")
             nodoCurva.Tag = CStr((pos + 1).ToString)
             ' The node starts as OK. Any failing check below switches it to STOP, so the order of
             ' checks does not change the final icon.
@@ -185,7 +186,7 @@ Partial Public Class mirafen
                 IconaNodoErrore(nodoCurva, "STOP")
             End If
 
-            Dim excessoDiSopraelevazioneMAX As Double = 110
+            Dim excessoDiSopraelevazioneMAX As Double = Emax
             If excessoDiSopraelevazio <= excessoDiSopraelevazioneMAX Then
                 writer.WriteLine("       > Eccesso sopraeleveazione massimo OK (minore di " & excessoDiSopraelevazioneMAX & "mm)")
                 nuovaCurva.verifiche.Add("Eccesso sopraeleveazione massimo", New List(Of String) From {"OK", Math.Round(excessoDiSopraelevazio, 0) & "mm", "", Math.Round(excessoDiSopraelevazioneMAX, 0) & "mm"})
@@ -205,14 +206,14 @@ Partial Public Class mirafen
                 IconaNodoErrore(nodoCurva, "STOP")
             End If
             ' The curve is only added after every check has run. An exception anywhere above
-            ' leaves it out of m_listaDati, while the report lines and tree node written so far
-            ' stay.
+            ' leaves it out of m_listaDati; the error is written to the report and marks the tree
+            ' node.
             m_listaDati.Add(nuovaCurva)
 
 
-        Catch ex As Exception
-
-
+        Catch ex As System.Exception
+            writer.WriteLine("       > Errore di sistema - " & ex.Message)
+            If nodoCurva IsNot Nothing Then IconaNodoErrore(nodoCurva, "STOP")
         End Try
 
     End Sub

@@ -30,6 +30,7 @@ Partial Public Class mirafen
     ''' rangoSel matches one of nomiRanghi.
     ''' </summary>
     Private Sub verificaRanghiCurva(ByVal pos As Integer, ByVal oC As AlignmentArc, ByVal nodi As TreeNodeCollection, ByVal writer As StreamWriter, datiT As String, rangoSel As String)
+        Dim nodoalignment As TreeNode = Nothing
         Try
             Dim Arc_Lunghezza, Arc_Raggio, A, B, C, P, sopraelevazione As Double
             Dim chiaveArchivio As String
@@ -66,7 +67,7 @@ Partial Public Class mirafen
             writer.WriteLine("       > C = " & Math.Round(CDbl(values(2)), 2) & "Km/h")
             writer.WriteLine("       > P = " & Math.Round(CDbl(values(3)), 2) & "Km/h")
 
-            Dim nodoalignment As TreeNode = nodi.Add(Convert.ToString(pos + 1), Convert.ToString(pos + 1) & " - Curva circolare")
+            nodoalignment = nodi.Add(Convert.ToString(pos + 1), Convert.ToString(pos + 1) & " - Curva circolare")
             ' The tag holds the 1-based position as text, the same value used as the node key.
             nodoalignment.Tag = (pos + 1).ToString 'Aggiunge il tag con la posizione
             'Aggiunge Icona nodo
@@ -107,9 +108,8 @@ Partial Public Class mirafen
                     Dim vi, vf, Vd As Double
 
                     vi = CDbl(values(cont))
-                    ' With vf equal to vi, the cant excess is exactly the negative of the cant
-                    ' deficiency.
-                    vf = vi
+                    ' The cant excess is that of the slowest trains, at the minimum speed.
+                    vf = Vmin
                     Vd = vi
                     'Legge i dati di verifica
                     Dim Gamma_max As Double 'Insufficienza di sopraelevazione massima
@@ -168,10 +168,10 @@ Partial Public Class mirafen
                     Else
                         If Arc_Raggio >= R_min_assoluto_1 Then
                             writer.WriteLine("       > Raggio della curva OK (maggiore di " & Math.Round(R_min_assoluto_1, 4) & "m)")
-                            oTemp.verifiche.Add("Raggio minimo", New List(Of String) From {"OK", Math.Round(Arc_Raggio, 4) & "m", Math.Round(R_min_ottimale, 4) & "m"})
+                            oTemp.verifiche.Add("Raggio minimo", New List(Of String) From {"OK", Math.Round(Arc_Raggio, 4) & "m", Math.Round(R_min_assoluto_1, 4) & "m"})
                         Else
                             writer.WriteLine("       > Raggio della curva NON verificato (minore di " & Math.Round(R_min_assoluto_1, 4) & "m)")
-                            oTemp.verifiche.Add("Raggio minimo", New List(Of String) From {"KO", Math.Round(Arc_Raggio, 4) & "m", Math.Round(R_min_ottimale, 4) & "m"})
+                            oTemp.verifiche.Add("Raggio minimo", New List(Of String) From {"KO", Math.Round(Arc_Raggio, 4) & "m", Math.Round(R_min_assoluto_1, 4) & "m"})
                             IconaNodoErrore(nodoalignment, "STOP")
                         End If
                     End If
@@ -278,8 +278,8 @@ Partial Public Class mirafen
 
 
         Catch ex As System.Exception
-
-
+            writer.WriteLine("       > Errore di sistema - " & ex.Message)
+            If nodoalignment IsNot Nothing Then IconaNodoErrore(nodoalignment, "STOP")
         End Try
     End Sub
 

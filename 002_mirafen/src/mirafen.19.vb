@@ -28,9 +28,10 @@ Partial Public Class mirafen
     ''' m_Alignment and m_listaDati must be set before the call.
     ''' </summary>
     Private Sub verificaAltimetricaCurva(pos As Integer, oC As ProfileCircular, nodi As TreeNodeCollection, writer As StreamWriter, Vmax As Double, Vmin As Double)
-        ' Any exception drops the whole element: nothing reaches m_listaDati, yet the tree node
-        ' and report lines already written stay. CDbl on a missing or non-numeric setting, or a
-        ' repeated dictionary key, ends up here.
+        ' Any exception drops the whole element: nothing reaches m_listaDati, and the error is
+        ' written to the report and marks the tree node. CDbl on a missing or non-numeric setting,
+        ' or a repeated dictionary key, ends up here.
+        Dim node As TreeNode = Nothing
         Try
 
             'recupero le proprietà generali necessarie ai calcoli
@@ -63,7 +64,6 @@ Partial Public Class mirafen
             writer.WriteLine("       > Vmax = " & Math.Round(Vmax, 2) & "Km/h")
             writer.WriteLine("       > Vmin = " & Math.Round(Vmin, 2) & "Km/h")
             'Scrivo sul treeview
-            Dim node As TreeNode
             node = nodi.Add(Convert.ToString(pos + 1), Convert.ToString(pos + 1) & " - " & "Raccordo altimetrico circolare")
             node.Tag = pos + 1
             ' The node starts as OK; each failing check below passes it to IconaNodoErrore.
@@ -140,10 +140,11 @@ Partial Public Class mirafen
 
             'verifico compatibilità planoaltimetrica (art.5.4.3 D.M. 05-11-2001 n.6792)
             Dim compatibile As Boolean = True
-            ' The plan alignment is sampled every 1 m of station from the start; the end station
-            ' is tested only when the length is a whole number of metres, so a plan element
-            ' shorter than 1 m can fall between samples.
-            For i = oC.StartStation To oC.EndStation Step 1
+            ' The plan alignment is sampled every 1 m of station from the start, the last step
+            ' cut back to the end station, so a plan element shorter than 1 m can fall between
+            ' samples.
+            For k = oC.StartStation To oC.EndStation + 0.999 Step 1
+                Dim i As Double = Math.Min(k, oC.EndStation)
                 Dim en As AlignmentEntity = m_Alignment.Entities.EntityAtStation(i)
                 'se l'elemento non è circolare
                 If en.EntityType = 258 Or
@@ -191,8 +192,9 @@ Partial Public Class mirafen
             'Aggiungo l'elemento alla lista dei dati
             m_listaDati.Add(ent)
 
-        Catch ex As Exception
-
+        Catch ex As System.Exception
+            writer.WriteLine("       > Errore di sistema - " & ex.Message)
+            If node IsNot Nothing Then IconaNodoErrore(node, "STOP")
         End Try
 
     End Sub
@@ -201,6 +203,7 @@ Partial Public Class mirafen
     ''' from K.
     ''' </summary>
     Private Sub verificaAltimetricaParabola(pos As Integer, oC As ProfileParabolaAsymmetric, nodi As TreeNodeCollection, writer As StreamWriter, Vmax As Double, Vmin As Double)
+        Dim node As TreeNode = Nothing
         Try
 
             'recupero le proprietà generali necessarie ai calcoli
@@ -232,7 +235,6 @@ Partial Public Class mirafen
             writer.WriteLine("       > Vmax = " & Math.Round(Vmax, 2) & "Km/h")
             writer.WriteLine("       > Vmin = " & Math.Round(Vmin, 2) & "Km/h")
             'Scrivo sul treeview
-            Dim node As TreeNode
             node = nodi.Add(Convert.ToString(pos + 1), Convert.ToString(pos + 1) & " - " & "Raccordo altimetrico parabolico")
             node.Tag = pos + 1
             IconaNodo(node, "OK")
@@ -294,7 +296,8 @@ Partial Public Class mirafen
 
             'verifico compatibilità planoaltimetrica (art.5.4.3 D.M. 05-11-2001 n.6792)
             Dim compatibile As Boolean = True
-            For i = oC.StartStation To oC.EndStation Step 1
+            For k = oC.StartStation To oC.EndStation + 0.999 Step 1
+                Dim i As Double = Math.Min(k, oC.EndStation)
                 Dim en As AlignmentEntity = m_Alignment.Entities.EntityAtStation(i)
                 'se l'elemento non è circolare
                 If en.EntityType = 258 Or
@@ -335,8 +338,9 @@ Partial Public Class mirafen
             'Aggiungo l'elemento alla lista dei dati
             m_listaDati.Add(ent)
 
-        Catch ex As Exception
-
+        Catch ex As System.Exception
+            writer.WriteLine("       > Errore di sistema - " & ex.Message)
+            If node IsNot Nothing Then IconaNodoErrore(node, "STOP")
         End Try
 
     End Sub

@@ -14,8 +14,9 @@ Partial Public Class mirafen
 
     'Verifica raccordo Altimetrico Parabolico
     Private Sub verificaAltimetricaParabola2(ByVal pos As Integer, ByVal oC As ProfileParabolaSymmetric, ByVal nodi As TreeNodeCollection, ByVal writer As IO.StreamWriter, ByVal Vmax As Double, ByVal Vmin As Double)
-        ' Any exception lands in the empty Catch. Whatever was already written to the report and
-        ' added to the tree stays, but the datiEnt is never added to m_listaDati.
+        ' Any exception is written to the report and marks the tree node, but the datiEnt is never
+        ' added to m_listaDati.
+        Dim n As TreeNode = Nothing
         Try
 
             'recupera pk iniziale e finale parabola
@@ -54,7 +55,7 @@ Partial Public Class mirafen
             writer.WriteLine("       > Vmin = " & Math.Round(Vmin, 2) & "Km/h")
 
             'Aggiunge il nodo nell'ActiveXTreeView
-            Dim n = nodi.Add(Convert.ToString(pos + 1), Convert.ToString(pos + 1) & " - Raccordo altimetrico parabolico")
+            n = nodi.Add(Convert.ToString(pos + 1), Convert.ToString(pos + 1) & " - Raccordo altimetrico parabolico")
             ' The Tag is an Integer here, a String in verificaRettifilo and the entity id string
             ' for unsupported elements, so readers of Tag must handle all three.
             n.Tag = pos + 1 'Conterrà il ritorno progressiva iniziale dello sviluppo
@@ -159,10 +160,11 @@ Partial Public Class mirafen
             '-----------------------------------------------------------------------------
             Dim ver4 As Boolean = True 'Flag confronto planoaltimetrico
             'Confrontarza raccordo parabola con sviluppi planimetrici
-            For i = oC.StartStation To oC.EndStation
-                ' The loop steps one station unit from StartStation, so only StartStation + k is
-                ' sampled. For example, 100.5 to 103.2 checks 100.5, 101.5 and 102.5, and any plan
-                ' change between samples or in the last fractional metre is not seen.
+            For k = oC.StartStation To oC.EndStation + 0.999
+                ' The loop steps one station unit from StartStation, and the last step is cut back
+                ' to EndStation. For example, 100.5 to 103.2 checks 100.5, 101.5, 102.5 and 103.2;
+                ' a plan change shorter than a unit between samples is not seen.
+                Dim i As Double = Math.Min(k, oC.EndStation)
                 Dim ent As AlignmentEntity = m_Alignment.Entities.EntityAtStation(i)
                 ' Any plan entity with a curved part at a sampled station fails compatibility
                 ' outright. Mixed entities that contain a straight part are inspected per
@@ -200,11 +202,14 @@ Partial Public Class mirafen
             m_listaDati.Add(dati)
 
         Catch ex As System.Exception
+            writer.WriteLine("       > Errore di sistema - " & ex.Message)
+            If n IsNot Nothing Then IconaNodoErrore(n, "STOP")
         End Try
     End Sub
 
     'contrassegna il rettifilo dei tangenti su treview e txt degli errori
     Private Sub verificaAltimetricaRettifilo(ByVal pos As Integer, ByVal oLine As ProfileTangent, ByVal nodi As TreeNodeCollection, ByVal writer As IO.StreamWriter, ByVal Vmax As Double, ByVal Vmin As Double)
+        Dim n As TreeNode = Nothing
         Try
 
             'recupera pk iniziale e finale elemento
@@ -233,7 +238,7 @@ Partial Public Class mirafen
             writer.WriteLine("       > Pendenza = " & Math.Round(pendenza, 2) & "‰")
 
             'Aggiunge il nodo nell'ActiveXTreeView
-            Dim n = nodi.Add(Convert.ToString(pos + 1), Convert.ToString(pos + 1) & " - Livelletta")
+            n = nodi.Add(Convert.ToString(pos + 1), Convert.ToString(pos + 1) & " - Livelletta")
             n.Tag = pos + 1 'Conterrà il ritorno progressiva iniziale dello sviluppo
             IconaNodo(n, "OK")
 
@@ -295,6 +300,8 @@ Partial Public Class mirafen
 
 
         Catch ex As System.Exception
+            writer.WriteLine("       > Errore di sistema - " & ex.Message)
+            If n IsNot Nothing Then IconaNodoErrore(n, "STOP")
         End Try
     End Sub
 
@@ -370,6 +377,7 @@ Partial Public Class mirafen
 
     'contrassegna il rettifilo dei tangenti su treeview e txt degli errori
     Private Sub verificaRettifilo(ByVal pos As Integer, ByVal oLine As AlignmentLine, ByVal nodi As TreeNodeCollection, ByVal writer As IO.StreamWriter, ByVal Vmax As Double, ByVal Vmin As Double)
+        Dim n As TreeNode = Nothing
         Try
 
             'recupera pk iniziale e finale elemento
@@ -388,7 +396,7 @@ Partial Public Class mirafen
             writer.WriteLine("       > VMin = " & Math.Round(Vmin, 2) & "Km/h")
 
             'Aggiunge il nodo nella treeview
-            Dim n = nodi.Add(Convert.ToString(pos + 1), Convert.ToString(pos + 1) & " - Rettifilo")
+            n = nodi.Add(Convert.ToString(pos + 1), Convert.ToString(pos + 1) & " - Rettifilo")
             ' Stored as a String here, unlike the Integer Tag set by the profile checks.
             n.Tag = (pos + 1).ToString 'Conterrà il ritorno progressiva iniziale dello sviluppo
             IconaNodo(n, "OK")
@@ -437,6 +445,8 @@ Partial Public Class mirafen
 
 
         Catch ex As System.Exception
+            writer.WriteLine("       > Errore di sistema - " & ex.Message)
+            If n IsNot Nothing Then IconaNodoErrore(n, "STOP")
         End Try
     End Sub
 

@@ -28,11 +28,12 @@ Partial Public Class mirafen
     ''' one datiEnt to m_listaDati.
     ''' </summary>
     Private Sub verificaRettifilo(ByVal pos As Integer, ByVal subentity As Integer, ByVal oLine As AlignmentSubEntityLine, ByVal nodi As TreeNodeCollection, ByVal writer As System.IO.StreamWriter, ByVal Vmax As Double, ByVal Vmin As Double)
+        Dim nodo As TreeNode = Nothing
         Try
             ' The length is the station difference along the alignment.
             Dim lunghezza As Double = oLine.EndStation - oLine.StartStation
-            ' Any exception, including one from reading XML, is swallowed. The node already added
-            ' keeps its OK icon, and no datiEnt is added for this line.
+            ' Any exception, including one from reading XML, is written to the report and marks
+            ' the node, and no datiEnt is added for this line.
             Dim NE As String = ReadObjectXDATA("NE")
             Dim dati As New datiEnt
             dati.progressive = New Dictionary(Of String, String)
@@ -42,7 +43,7 @@ Partial Public Class mirafen
 
             writer.WriteLine("       > Vmax = " & Math.Round(Vmax, 2) & "Km/h")
             writer.WriteLine("       > VMin = " & Math.Round(Vmin, 2) & "Km/h")
-            Dim nodo As TreeNode = nodi.Add(Convert.ToString(pos + 1) & "." & subentity, Convert.ToString(pos + 1) & "." & subentity & " - Rettifilo")
+            nodo = nodi.Add(Convert.ToString(pos + 1) & "." & subentity, Convert.ToString(pos + 1) & "." & subentity & " - Rettifilo")
             ' & binds looser than +, so pos + 1 is added first. pos 2 with subentity 1 gives
             ' "3.1".
             nodo.Tag = pos + 1 & "." & subentity
@@ -85,7 +86,9 @@ Partial Public Class mirafen
                 IconaNodoErrore(nodo, "STOP")
             End If
             m_listaDati.Add(dati)
-        Catch ex As Exception
+        Catch ex As System.Exception
+            writer.WriteLine("       > Errore di sistema - " & ex.Message)
+            If nodo IsNot Nothing Then IconaNodoErrore(nodo, "STOP")
         End Try
     End Sub
 
@@ -94,6 +97,7 @@ Partial Public Class mirafen
     ''' the speed for that rango taken from datiT.
     ''' </summary>
     Private Sub verificaRanghiRettifilo(ByVal pos As Integer, ByVal oLine As AlignmentLine, ByVal nodi As TreeNodeCollection, ByVal writer As System.IO.StreamWriter, ByVal datiT As String, ByVal rangoSel As String)
+        Dim nodo As TreeNode = Nothing
         Try
             Dim lunghezza As Double = oLine.EndStation - oLine.StartStation
             ' vel must hold at least four comma-separated speeds. Entry i is paired with
@@ -110,7 +114,7 @@ Partial Public Class mirafen
             writer.WriteLine("       > B = " & Math.Round(CDbl(vel(1)), 2) & "Km/h")
             writer.WriteLine("       > C = " & Math.Round(CDbl(vel(2)), 2) & "Km/h")
             writer.WriteLine("       > P = " & Math.Round(CDbl(vel(3)), 2) & "Km/h")
-            Dim nodo As TreeNode = nodi.Add(Convert.ToString(pos + 1), Convert.ToString(pos + 1) & " - Rettifilo")
+            nodo = nodi.Add(Convert.ToString(pos + 1), Convert.ToString(pos + 1) & " - Rettifilo")
             nodo.Tag = (pos + 1).ToString
             IconaNodo(nodo, "OK")
 
@@ -162,10 +166,13 @@ Partial Public Class mirafen
                 End If
                 i += 1
             Next
-        Catch ex As Exception
+        Catch ex As System.Exception
+            writer.WriteLine("       > Errore di sistema - " & ex.Message)
+            If nodo IsNot Nothing Then IconaNodoErrore(nodo, "STOP")
         End Try
     End Sub
     Private Sub verificaRanghiRettifilo(ByVal pos As Integer, ByVal subentity As Integer, ByVal oLine As AlignmentSubEntityLine, ByVal nodi As TreeNodeCollection, ByVal writer As System.IO.StreamWriter, ByVal datiT As String, ByVal rangoSel As String)
+        Dim nodo As TreeNode = Nothing
         Try
             Dim lunghezza As Double = oLine.EndStation - oLine.StartStation
             ' vel must hold at least four comma-separated speeds. Entry i is paired with
@@ -179,7 +186,7 @@ Partial Public Class mirafen
             writer.WriteLine("       > B = " & Math.Round(CDbl(vel(1)), 2) & "Km/h")
             writer.WriteLine("       > C = " & Math.Round(CDbl(vel(2)), 2) & "Km/h")
             writer.WriteLine("       > P = " & Math.Round(CDbl(vel(3)), 2) & "Km/h")
-            Dim nodo As TreeNode = nodi.Add(Convert.ToString(pos + 1) & "." & subentity, Convert.ToString(pos + 1) & "." & subentity & " - Rettifilo")
+            nodo = nodi.Add(Convert.ToString(pos + 1) & "." & subentity, Convert.ToString(pos + 1) & "." & subentity & " - Rettifilo")
             nodo.Tag = pos + 1 & "." & subentity
             IconaNodo(nodo, "OK")
 
@@ -230,7 +237,9 @@ Partial Public Class mirafen
                 End If
                 i += 1
             Next
-        Catch ex As Exception
+        Catch ex As System.Exception
+            writer.WriteLine("       > Errore di sistema - " & ex.Message)
+            If nodo IsNot Nothing Then IconaNodoErrore(nodo, "STOP")
         End Try
     End Sub
     ''' <summary>
