@@ -107,7 +107,7 @@ Partial Public Class VerificaNormativa
                 IconaNodoErrore(Nodo, "STOP")
             End If
 
-        Catch ex As Exception
+        Catch ex As System.Exception
             writer.WriteLine("       > Errore di sistema - " & ex.Message)
             If Nodo IsNot Nothing Then IconaNodoErrore(Nodo, "STOP")
         End Try
@@ -253,7 +253,7 @@ Partial Public Class VerificaNormativa
                 IconaNodoErrore(Nodo, "STOP")
             End If
 
-        Catch ex As Exception
+        Catch ex As System.Exception
             writer.WriteLine("       > Errore di sistema - " & ex.Message)
             If Nodo IsNot Nothing Then IconaNodoErrore(Nodo, "STOP")
         End Try

@@ -275,7 +275,7 @@ Partial Public Class VerificaNormativa
                 dati.verifiche.Add("Lunghezza minima rettifilo", New List(Of String)({"KO", Math.Round(l, 4) & "m", Math.Round(lMin, 4) & "m"}))
                 IconaNodoErrore(NodoCorrente, "STOP")
             End If
-        Catch ex As Exception
+        Catch ex As System.Exception
             writer.WriteLine("       > Errore di sistema - " & ex.Message)
             IconaNodoErrore(NodoCorrente, "STOP")
         End Try

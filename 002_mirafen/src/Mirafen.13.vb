@@ -279,7 +279,7 @@ Partial Public Class mirafen
             End If
             ' The entry is added only after every check has completed.
             m_listaDati.Add(datiIn)
-        Catch ex As Exception
+        Catch ex As System.Exception
             writer.WriteLine("       > Errore di sistema - " & ex.Message)
             If cNodo IsNot Nothing Then IconaNodoErrore(cNodo, "STOP")
         End Try

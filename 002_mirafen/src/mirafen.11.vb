@@ -317,7 +317,7 @@ Partial Public Class mirafen
 
             ' The entry is added only when every step above completed without an exception.
             m_listaDati.Add(datoStazione)
-        Catch ex As Exception
+        Catch ex As System.Exception
             writer.WriteLine("       > Errore di sistema - " & ex.Message)
             If aNodo IsNot Nothing Then IconaNodoErrore(aNodo, "STOP")
         End Try

@@ -320,7 +320,7 @@ Partial Public Class mirafen
             ' Reached only when every step above succeeded.
             m_listaDati.Add(oDati)
 
-        Catch ex As Exception
+        Catch ex As System.Exception
             writer.WriteLine("       > Errore di sistema - " & ex.Message)
             If currentNode IsNot Nothing Then IconaNodoErrore(currentNode, "STOP")
         End Try
