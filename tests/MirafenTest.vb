@@ -142,7 +142,7 @@ Public Class MirafenTest
                                      Premi(f, "btVerifica")
                                  End Sub)
         Dim testo = File.ReadAllText(Path.Combine(Path.GetTempPath(), "Verifica_Ranghi.txt"))
-        For Each id In {"6.2", "7"}
+        For Each id In {"6.1", "6.2", "7"}
             Assert.Contains("       > Errore di sistema - ", Blocco(testo, id))
         Next
     End Sub
