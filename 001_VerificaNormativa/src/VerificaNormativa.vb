@@ -14,7 +14,6 @@ Imports Autodesk.Civil
 Imports Autodesk.Civil.ApplicationServices
 Imports Autodesk.Civil.DatabaseServices
 Imports Autodesk.Civil.Settings
-Imports AeccDbMgd
 Imports System.Reflection
 Imports System.Drawing.Drawing2D
 Imports System.Windows.Forms.VisualStyles.VisualStyleElement.Rebar
