@@ -1,5 +1,6 @@
 Imports System.Windows.Forms
 Imports System.Drawing
+Imports Autodesk.Civil
 Imports Autodesk.Civil.DatabaseServices
 
 
@@ -12,10 +13,10 @@ Partial Public Class VerificaNormativa
         Try
             If oSTS.SubEntityCount = 3 Then
                 ' Both inner spiral ends must exceed a radius of 1,000,000 and both spirals must
-                ' have definition 256. Only then is the entity flagged for a possible inflection
+                ' be clothoids. Only then is the entity flagged for a possible inflection
                 ' or false oval.
                 If oSTS.SpiralIn.RadiusOut > 1000000.0 And oSTS.SpiralOut.RadiusIn > 1000000.0 _
-                    And oSTS.SpiralIn.SpiralDefinition = 256 And oSTS.SpiralOut.SpiralDefinition = 256 Then
+                    And oSTS.SpiralIn.SpiralDefinition = SpiralType.Clothoid And oSTS.SpiralOut.SpiralDefinition = SpiralType.Clothoid Then
                     writer.WriteLine(" ????? > Verificare presenza di un flesso o di un falso ovale")
                     Dim oNodo As TreeNode = tree.Add(Convert.ToString(i + 1), Convert.ToString(i + 1) & "* - Verificare presenza di un flesso o di un falso ovale")
                     IconaNodo(oNodo, "BLUE_WARNING")
@@ -89,7 +90,7 @@ Partial Public Class VerificaNormativa
         If osTs.SubEntityCount >= 2 Then
             Try
                 If osTs.SpiralIn.RadiusOut > 1000000.0 And osTs.SpiralOut.RadiusIn > 1000000.0 _
-                And osTs.SpiralIn.SpiralDefinition = 256 And osTs.SpiralOut.SpiralDefinition = 256 Then
+                And osTs.SpiralIn.SpiralDefinition = SpiralType.Clothoid And osTs.SpiralOut.SpiralDefinition = SpiralType.Clothoid Then
                     writer.WriteLine(" ????? > Verificare presenza di un flesso o di un falso ovale")
                     ' pos must parse as a number under CDbl. The node key is pos+1 without
                     ' subelement, and the "*" marks this as a flag rather than a measured element.
@@ -146,13 +147,13 @@ Partial Public Class VerificaNormativa
         If osCs.SubEntityCount >= 2 Then
             Try
                 If osCs.SpiralIn.RadiusOut > 1000000.0 And osCs.SpiralOut.RadiusIn > 1000000.0 _
-                And osCs.SpiralIn.SpiralDefinition = 256 And osCs.SpiralOut.SpiralDefinition = 256 Then
+                And osCs.SpiralIn.SpiralDefinition = SpiralType.Clothoid And osCs.SpiralOut.SpiralDefinition = SpiralType.Clothoid Then
                     writer.WriteLine(" ????? > Verificare presenza di un flesso o di un falso ovale")
                     oNodo = tree.Add(Convert.ToString(CDbl(pos) + 1), Convert.ToString(CDbl(pos) + 1) & "* - Verificare presenza di un flesso o di un falso ovale")
                     IconaNodo(oNodo, "BLUE_WARNING")
                     ScriviPuntoInizialeFinale(osCs.SpiralIn.StartPoint, osCs.SpiralOut.EndPoint, dati.progressive, writer)
                 ElseIf osCs.SubEntityCount = 2 And (osCs.SpiralIn.RadiusOut <= 1000000.0 Or osCs.SpiralOut.RadiusIn <= 1000000.0) _
-                    And osCs.SpiralIn.SpiralDefinition = 256 And osCs.SpiralOut.SpiralDefinition = 256 Then
+                    And osCs.SpiralIn.SpiralDefinition = SpiralType.Clothoid And osCs.SpiralOut.SpiralDefinition = SpiralType.Clothoid Then
                     ' Two spirals meeting at a finite radius with no arc between them.
                     writer.WriteLine("**NO** > Transizione senza cerchio")
                     oNodo = tree.Add(Convert.ToString(CDbl(pos) + 1), Convert.ToString(CDbl(pos) + 1) & "* - Transizione senza cerchio")

@@ -54,19 +54,16 @@ Partial Public Class VerificaNormativa
                 If i > 0 And i < m_Alignment.Entities.Count - 1 Then
                     Dim prev_entity As AlignmentEntity = m_Alignment.Entities.GetEntityByOrder(i - 1)
                     Dim succ_entity As AlignmentEntity = m_Alignment.Entities.GetEntityByOrder(i + 1)
-                    'AlignmentEntityType.Line = 257
-                    'AlignmentEntityType.Arc = 258
-                    'AlignmentEntityType.Spiral = 259
-                    If ((prev_entity.EntityType = 259 Or (prev_entity.SubEntityCount > 1 And prev_entity(prev_entity.SubEntityCount - 1).SubEntityType = AlignmentSubEntityType.Spiral)) And
-                        (succ_entity.EntityType = 259 Or (succ_entity.SubEntityCount > 1 And succ_entity(0).SubEntityType = AlignmentSubEntityType.Spiral))) Then
+                    If ((prev_entity.EntityType = AlignmentEntityType.Spiral Or (prev_entity.SubEntityCount > 1 And prev_entity(prev_entity.SubEntityCount - 1).SubEntityType = AlignmentSubEntityType.Spiral)) And
+                        (succ_entity.EntityType = AlignmentEntityType.Spiral Or (succ_entity.SubEntityCount > 1 And succ_entity(0).SubEntityType = AlignmentSubEntityType.Spiral))) Then
                         Dim R1 As Double
                         Dim R2 As Double
                         Dim VV1 As SpiralDirectionType
                         Dim VV2 As SpiralDirectionType
                         ' The previous element counts as a spiral when it is a standalone spiral
-                        ' (259) or a composite whose last sub-entity is a spiral. A is read from
+                        ' or a composite whose last sub-entity is a spiral. A is read from
                         ' whichever of the two it is.
-                        If prev_entity.EntityType = 259 Then
+                        If prev_entity.EntityType = AlignmentEntityType.Spiral Then
                             Dim subEnt As AlignmentSpiral = CType(prev_entity, AlignmentSpiral)
                             ' R1 and R2 receive the clothoid parameter A, not a radius, so the
                             ' limit below is (A1+A2)/12.5. For example, A1=250 and A2=375 allow an
@@ -78,7 +75,7 @@ Partial Public Class VerificaNormativa
                             R1 = subEnt.A
                             VV1 = subEnt.Direction
                         End If
-                        If succ_entity.EntityType = 259 Then
+                        If succ_entity.EntityType = AlignmentEntityType.Spiral Then
                             Dim subEnt As AlignmentSpiral = CType(succ_entity, AlignmentSpiral)
                             R2 = subEnt.A
                             VV2 = subEnt.Direction
@@ -206,12 +203,12 @@ Partial Public Class VerificaNormativa
                     If (pos > 0) Then
 
                         Dim prev_entity As AlignmentEntity = m_Alignment.Entities.GetEntityByOrder(pos - 1)
-                        ' 258 is a simple arc. For 260 and 264 the entity is read as AlignmentSCS
+                        ' Arc means a simple arc. For SpiralCurveSpiral and SpiralCurve the entity is read as AlignmentSCS
                         ' and the radius of its central arc is used.
-                        If (prev_entity.EntityType = 258) Then
+                        If (prev_entity.EntityType = AlignmentEntityType.Arc) Then
                             Dim rettilineo As AlignmentArc = CType(prev_entity, AlignmentArc)
                             raggio_min_prev = rettilineo.Radius
-                        ElseIf (prev_entity.EntityType = 260 Or prev_entity.EntityType = 264) Then
+                        ElseIf (prev_entity.EntityType = AlignmentEntityType.SpiralCurveSpiral Or prev_entity.EntityType = AlignmentEntityType.SpiralCurve) Then
                             Dim rettilineo As AlignmentSCS = CType(prev_entity, AlignmentSCS)
                             raggio_min_prev = rettilineo.Arc.Radius
                         Else
@@ -220,7 +217,7 @@ Partial Public Class VerificaNormativa
                             ' infinity.
                             If (pos - 1 > 0) Then
                                 prev_entity = m_Alignment.Entities.GetEntityByOrder(pos - 2)
-                                If (prev_entity.EntityType = 258) Then
+                                If (prev_entity.EntityType = AlignmentEntityType.Arc) Then
                                     Dim rettilineo As AlignmentArc = CType(prev_entity, AlignmentArc)
                                     raggio_min_prev = rettilineo.Radius
                                 End If
@@ -232,16 +229,16 @@ Partial Public Class VerificaNormativa
 
                     If (pos < num_elem) Then
                         Dim succ_entity As AlignmentEntity = m_Alignment.Entities.GetEntityByOrder(pos + 1)
-                        If (succ_entity.EntityType = 258) Then
+                        If (succ_entity.EntityType = AlignmentEntityType.Arc) Then
                             Dim rettilineo As AlignmentArc = CType(succ_entity, AlignmentArc)
                             raggio_min_succ = rettilineo.Radius
-                        ElseIf (succ_entity.EntityType = 260 Or succ_entity.EntityType = 264) Then
+                        ElseIf (succ_entity.EntityType = AlignmentEntityType.SpiralCurveSpiral Or succ_entity.EntityType = AlignmentEntityType.SpiralCurve) Then
                             Dim rettilineo As AlignmentSCS = CType(succ_entity, AlignmentSCS)
                             raggio_min_succ = rettilineo.Arc.Radius
                         Else
                             If (pos + 1 < num_elem) Then
                                 succ_entity = m_Alignment.Entities.GetEntityByOrder(pos + 2)
-                                If (succ_entity.EntityType = 258) Then
+                                If (succ_entity.EntityType = AlignmentEntityType.Arc) Then
                                     Dim rettilineo As AlignmentArc = CType(succ_entity, AlignmentArc)
                                     raggio_min_succ = rettilineo.Radius
                                 End If

@@ -95,16 +95,16 @@ Partial Public Class VerificaNormativa
             Try
                 If pos > 0 Then
                     Dim el As AlignmentEntity = m_Alignment.Entities.GetEntityByOrder(pos - 1)
-                    If el.EntityType = 258 Then      'AlignmentArc
+                    If el.EntityType = AlignmentEntityType.Arc Then      'AlignmentArc
                         r1 = DirectCast(el, AlignmentArc).Radius
-                    ElseIf el.EntityType = 260 Or el.EntityType = 264 Then  'AlignmentSCS o AlignmentSCC
+                    ElseIf el.EntityType = AlignmentEntityType.SpiralCurveSpiral Or el.EntityType = AlignmentEntityType.SpiralCurve Then  'AlignmentSCS o AlignmentSCC
                         Dim arco As AlignmentSubEntityArc = DirectCast(el, AlignmentSCS).Arc
                         r1 = arco.Radius
                     ElseIf pos - 1 > 0 Then       'Se non l'ho trovato e sono al secondo elemento, posso provare a vedere il precedente e vedere,se è presente, un rettilineo. Continuo quindi a togliere 1.
                         ' Only a plain arc two positions back supplies r1. Anything else leaves r1
                         ' infinite.
                         el = m_Alignment.Entities.GetEntityByOrder(pos - 2)
-                        If el.EntityType = 258 Then      '258 AlignmentArc 
+                        If el.EntityType = AlignmentEntityType.Arc Then      'AlignmentArc 
                             r1 = DirectCast(el, AlignmentArc).Radius
                         End If
                     End If
@@ -115,16 +115,16 @@ Partial Public Class VerificaNormativa
                 'raggio successivo
                 If pos < num_elem Then
                     Dim el As AlignmentEntity = m_Alignment.Entities.GetEntityByOrder(pos + 1)
-                    If el.EntityType = 258 Then
+                    If el.EntityType = AlignmentEntityType.Arc Then
                         r2 = DirectCast(el, AlignmentArc).Radius
-                    ElseIf el.EntityType = 260 Or el.EntityType = 264 Then
+                    ElseIf el.EntityType = AlignmentEntityType.SpiralCurveSpiral Or el.EntityType = AlignmentEntityType.SpiralCurve Then
                         Dim arco As AlignmentSubEntityArc = DirectCast(el, AlignmentSCS).Arc
                         r2 = arco.Radius
                     ElseIf pos + 1 < num_elem Then
                         ' As for r1, only a plain arc two positions ahead supplies r2. Once pos
                         ' reaches num_elem no following entity is read and r2 stays infinite.
                         el = m_Alignment.Entities.GetEntityByOrder(pos + 2)
-                        If el.EntityType = 258 Then      '258 AlignmentArc
+                        If el.EntityType = AlignmentEntityType.Arc Then      'AlignmentArc
                             r2 = DirectCast(el, AlignmentArc).Radius
                         End If
                     End If
@@ -209,17 +209,17 @@ Partial Public Class VerificaNormativa
                     Dim er1 As AlignmentEntity = m_Alignment.Entities.GetEntityByOrder(i - 1)
                     Dim er2 As AlignmentEntity = m_Alignment.Entities.GetEntityByOrder(i + 1)
                     ' The preceding entity counts as a spiral if it is a standalone spiral or if
-                    ' its last subentity has type 2, the part adjoining the straight; the following
+                    ' its last subentity is a spiral, the part adjoining the straight; the following
                     ' entity likewise by its first subentity.
-                    r1 = (er1.EntityType = 259 Or (er1.SubEntityCount > 1 And er1(er1.SubEntityCount - 1).SubEntityType = 2))
-                    r2 = (er2.EntityType = 259 Or (er2.SubEntityCount > 1 And er2(0).SubEntityType = 2))
+                    r1 = (er1.EntityType = AlignmentEntityType.Spiral Or (er1.SubEntityCount > 1 And er1(er1.SubEntityCount - 1).SubEntityType = AlignmentSubEntityType.Spiral))
+                    r2 = (er2.EntityType = AlignmentEntityType.Spiral Or (er2.SubEntityCount > 1 And er2(0).SubEntityType = AlignmentSubEntityType.Spiral))
                     If r1 And r2 Then                                     'Se gli elementi h+ 1 e h -1 sono delle spirali / reverse
 
                         Dim A1 As Double
                         Dim A2 As Double
                         Dim SpiralDirection1 As SpiralDirectionType
                         Dim SpiralDirection2 As SpiralDirectionType
-                        If er1.EntityType = 259 Then
+                        If er1.EntityType = AlignmentEntityType.Spiral Then
                             Dim t As AlignmentSpiral = er1
                             A1 = t.A
                             SpiralDirection1 = t.Direction
@@ -231,7 +231,7 @@ Partial Public Class VerificaNormativa
                             SpiralDirection1 = t.Direction
                         End If
 
-                        If er2.EntityType = 259 Then
+                        If er2.EntityType = AlignmentEntityType.Spiral Then
                             Dim t As AlignmentSpiral = er2
                             A2 = t.A
                             SpiralDirection2 = t.Direction
