@@ -112,12 +112,12 @@ Partial Public Class VerificaNormativa
 
         Dim myTree As TreeNode
         Select Case tiponodo
-            ' Codes 5, 1 and 2 have fixed texts; any other value gets the generic message.
-            Case 5
+            ' These three codes have fixed texts; any other value gets the generic message.
+            Case N_Rettilineo_Connesso_direttamente_a_Curva
                 myTree = NodoCorrente.Nodes.Add("Rettilineo connesso direttamente ad una curva circolare senza raccordo a raggio variabile")
-            Case 1
+            Case N_Rettilineo_No_Curva_Prec
                 myTree = NodoCorrente.Nodes.Add("Non riesco a ricavare il raggio della curva precedente")
-            Case 2
+            Case N_Rettilineo_No_Curva_Succ
                 myTree = NodoCorrente.Nodes.Add("Non riesco a ricavare il raggio della curva successiva")
             Case Else
                 myTree = NodoCorrente.Nodes.Add("Errore non specificato (AggiungiNodoErrore)")

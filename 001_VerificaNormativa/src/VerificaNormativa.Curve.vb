@@ -74,7 +74,7 @@ Partial Public Class VerificaNormativa
             ' Widening and adjacent-entity checks run before the length and radius checks, so
             ' their report lines come first for this entity.
             Verifica_Allargamento(pos, "", oArc.Radius, Nodo, writer, dati)
-            Check_Adjacent_Entity(pos, m_Alignment.Entities, 1, Nodo, writer, dati)
+            Check_Adjacent_Entity(pos, m_Alignment.Entities, Entita_Succ, Nodo, writer, dati)
 
             'VERIFICA LUNGHEZZA MINIMA DELLA CURVA
             If (m_Length >= m_DesignSpeed * (2.5 / 3.6)) Then
@@ -224,7 +224,7 @@ Partial Public Class VerificaNormativa
             dati.editabili.Add("Raggio", m_Radius.ToString("0.0"))
 
             Verifica_Allargamento(pos, "", oArc.Radius, Nodo, writer, dati)
-            Check_Adjacent_Entity(pos, m_Alignment.Entities, 1, Nodo, writer, dati)
+            Check_Adjacent_Entity(pos, m_Alignment.Entities, Entita_Succ, Nodo, writer, dati)
 
             'VERIFICA LUNGHEZZA MINIMA DELLA CURVA
             If (m_Length >= speed * (2.5 / 3.6)) Then

@@ -255,7 +255,7 @@ Partial Public Class VerificaNormativa
 
                     ' Any result below 1 fails, so an unsupported compound neighbour (-1) is
                     ' treated the same as a neighbour that doesn't start with a spiral (0).
-                    If NextEntityIsASpiral(e2) < 1 Then
+                    If NextEntityIsASpiral(e2) < TrovataSpirale Then
                         esito = MsgErrore2
                     Else
                         ' One neighbour starting with a spiral is enough; the opposite side is
@@ -319,7 +319,7 @@ esci:
                 Case Is = AlignmentEntityType.Arc, AlignmentEntityType.Line
                     ' For an Arc or Line neighbour NextEntityIsASpiral returns 0, so this branch
                     ' always reports. The message depends on whether the current entity is a line.
-                    If NextEntityIsASpiral(adjacentEntity) < 1 Then
+                    If NextEntityIsASpiral(adjacentEntity) < TrovataSpirale Then
                         If currentEntityType = AlignmentEntityType.Line Then
                             esito = MsgErrore
                         Else
@@ -329,7 +329,7 @@ esci:
                         Return True
                     End If
                 Case Else
-                    If NextEntityIsASpiral(adjacentEntity) < 1 Then
+                    If NextEntityIsASpiral(adjacentEntity) < TrovataSpirale Then
                         esito = "Segmento non seguito da una curva a raggio variabile (" &
                             DecodeEntityType(currentEntityType) & "-> " & DecodeEntityType(adjacentEntityType) & ")"
                     Else
@@ -405,34 +405,34 @@ esci:
     Private Function NextEntityIsASpiral(ByVal Entity As AlignmentEntity) As Integer
         Select Case Entity.EntityType
             Case Is = AlignmentEntityType.Spiral
-                Return 1
+                Return TrovataSpirale
             Case Is = AlignmentEntityType.SpiralSpiral
-                Return 1
+                Return TrovataSpirale
             Case Is = AlignmentEntityType.SpiralSpiralCurve, AlignmentEntityType.SpiralSpiralCurveSpiralSpiral
-                Return 1
+                Return TrovataSpirale
             Case Is = AlignmentEntityType.SpiralLineSpiral, AlignmentEntityType.SpiralLine
                 Try
                     ' The cast is there only to confirm the entity can be read as an STS. If it
                     ' can't, the result is -1 rather than 1.
                     Dim spiraleIniziale As AlignmentSubEntitySpiral = CType(Entity, AlignmentSTS).SpiralIn
-                    Return 1
+                    Return TrovataSpirale
                 Catch ex As System.Exception
                     ScriviMsgRigaComando("Entità ID=" & Entity.EntityId & " di tipo non supportato")
-                    Return -1
+                    Return NonSoCosaHoTrovato
                 End Try
             Case Is = AlignmentEntityType.SpiralCurveSpiral, AlignmentEntityType.SpiralCurve
                 Try
                     Dim spiraleIniziale As AlignmentSubEntitySpiral = CType(Entity, AlignmentSCS).SpiralIn
-                    Return 1
+                    Return TrovataSpirale
                 Catch ex As System.Exception
                     ScriviMsgRigaComando("Entità ID=" & Entity.EntityId & " di tipo non supportato")
-                    Return -1
+                    Return NonSoCosaHoTrovato
                 End Try
             Case Is = AlignmentEntityType.SpiralCurveSpiralSpiralCurveSpiral, AlignmentEntityType.SpiralCurveSpiralCurveSpiral
                 ScriviMsgRigaComando("Entità ID=" & Entity.EntityId & " di tipo non supportato")
-                Return -1
+                Return NonSoCosaHoTrovato
             Case Else
-                Return 0
+                Return NonTrovataSpirale
         End Select
     End Function
 #End Region

@@ -164,7 +164,7 @@ Partial Public Class VerificaNormativa
             If tipoCalcolo <> "C" Then
 
                 'VERIFICO CHE L'ALLINEAMENTO SUCCESSIVO SIA O UN RAGGIO DI FLESSO OPPURE UN RAGGIO TALE DA POTER PERMETTERE RETTIFILO MINIMO
-                Check_Adjacent_Entity(pos, m_Alignment.Entities, 1, nodo1, writer, dati)
+                Check_Adjacent_Entity(pos, m_Alignment.Entities, Entita_Succ, nodo1, writer, dati)
 
                 '3) INSERISCO IL RISULTATO DELLE VERIFICHE
                 Dim rr As Double = calcolaLunMin(speed)

@@ -51,7 +51,7 @@ Partial Public Class VerificaNormativa
             ScriviPuntoInizialeFinale(startPoint, endPoint, dati.progressive, writer)
 
             'verifica che sia preceduto e seguito da curve / spirali
-            Dim checkStep1 As Object = Check_Adjacent_Entity(pos, m_Alignment.Entities, 1, TreeRettifilo, writer, dati)
+            Dim checkStep1 As Object = Check_Adjacent_Entity(pos, m_Alignment.Entities, Entita_Succ, TreeRettifilo, writer, dati)
 
             'Verifica lunghezza minima in funzione della velocità
             Dim lMin As Double = calcolaLunMin(speed)
