@@ -42,7 +42,7 @@ Public Class FormMostraRisultatiAnalisi
     End Sub
 
     Private Sub ButtonOpenReport_Click(sender As Object, e As EventArgs) Handles ButtonOpenReport.Click
-        Dim myProcess As System.Diagnostics.Process = System.Diagnostics.Process.Start("Notepad.Exe", VerificaNormativa.ReportFileName())
+        System.Diagnostics.Process.Start("Notepad.Exe", VerificaNormativa.ReportFileName())
     End Sub
 
     Private Sub ButtonRefreshReport_Click(sender As Object, e As EventArgs) Handles ButtonRefreshReport.Click

@@ -1040,9 +1040,7 @@ Partial Public Class VerificaNormativa
                                 ' element's record.
                                 m_Alignment_lunghezza = l_curva.EndStation - l_curva.StartStation
                                 de.progressive.Add("Lunghezza", Math.Round(m_Alignment_lunghezza, 3) & "m")
-                                Dim l_puntoIniziale As Point2d = l_curva.StartPoint
-                                Dim l_puntoFinale As Point2d = l_curva.EndPoint
-                                ScriviPuntoInizialeFinale(l_puntoIniziale, l_puntoFinale, de.progressive, sw)
+                                ScriviPuntoInizialeFinale(l_curva.StartPoint, l_curva.EndPoint, de.progressive, sw)
 
                                 m_listaDati.Add(de)
 

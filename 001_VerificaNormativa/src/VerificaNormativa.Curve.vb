@@ -324,20 +324,12 @@ Partial Public Class VerificaNormativa
     End Sub
 
     ''' <summary>
-    ''' Copies the spiral's A, end radii, stations and end points into locals and hands them to
-    ''' Verifica_Clotoide_Output, which both spiral overloads share.
+    ''' Hands the spiral's A, end radii, stations and end points to Verifica_Clotoide_Output,
+    ''' which both spiral overloads share.
     ''' </summary>
     Private Function Verifica_Clotoide(pos As Integer, subelement As String, oSPiral As AlignmentSpiral, Tree As TreeNodeCollection, writer As StreamWriter, speed As Double, dati As datiEnt) As TreeNode
 
-        Dim mm_a As Double = oSPiral.A
-        Dim mm_rIn As Double = oSPiral.RadiusIn
-        Dim mm_rOut As Double = oSPiral.RadiusOut
-        Dim mmEndStation As Double = oSPiral.EndStation
-        Dim mmStartStation As Double = oSPiral.StartStation
-        Dim mStartPt As Point2d = oSPiral.StartPoint
-        Dim mEndPt As Point2d = oSPiral.EndPoint
-
-        Return Verifica_Clotoide_Output(pos, subelement, mmStartStation, mmEndStation, mm_a, mm_rIn, mm_rOut, speed, mStartPt, mEndPt,
+        Return Verifica_Clotoide_Output(pos, subelement, oSPiral.StartStation, oSPiral.EndStation, oSPiral.A, oSPiral.RadiusIn, oSPiral.RadiusOut, speed, oSPiral.StartPoint, oSPiral.EndPoint,
                                         Tree, writer, dati)
 
     End Function
@@ -348,15 +340,7 @@ Partial Public Class VerificaNormativa
     ''' </summary>
     Private Function Verifica_Clotoide(i As Integer, subelement As String, oSPiral As AlignmentSubEntitySpiral, HighestDesignSpeed As Double, Tree As TreeNodeCollection, writer As StreamWriter, ByRef dati As datiEnt) As TreeNode
 
-        Dim mm_a As Double = oSPiral.A
-        Dim mm_rIn As Double = oSPiral.RadiusIn
-        Dim mm_rOut As Double = oSPiral.RadiusOut
-        Dim mmEndStation As Double = oSPiral.EndStation
-        Dim mmStartStation As Double = oSPiral.StartStation
-        Dim mStartPt As Point2d = oSPiral.StartPoint
-        Dim mEndPt As Point2d = oSPiral.EndPoint
-
-        Return Verifica_Clotoide_Output(i, subelement, mmStartStation, mmEndStation, mm_a, mm_rIn, mm_rOut, HighestDesignSpeed, mStartPt, mEndPt, Tree, writer, dati)
+        Return Verifica_Clotoide_Output(i, subelement, oSPiral.StartStation, oSPiral.EndStation, oSPiral.A, oSPiral.RadiusIn, oSPiral.RadiusOut, HighestDesignSpeed, oSPiral.StartPoint, oSPiral.EndPoint, Tree, writer, dati)
 
     End Function
 

@@ -156,10 +156,7 @@ Partial Public Class VerificaNormativa
             dati.progressive.Add("Velocità", Math.Round(speed, 2) & "Km/h")
             dati.progressive.Add("Lunghezza", Math.Round(l, 3) & "m")
 
-            Dim inizio As Point2d = oLine.StartPoint
-            Dim fine As Point2d = oLine.EndPoint
-
-            ScriviPuntoInizialeFinale(inizio, fine, dati.progressive, writer)
+            ScriviPuntoInizialeFinale(oLine.StartPoint, oLine.EndPoint, dati.progressive, writer)
 
             If tipoCalcolo <> "C" Then
 

@@ -46,12 +46,10 @@ Partial Public Class VerificaNormativa
             dati.progressive.Add("Velocità", Math.Round(speed, 2) & "Km/h")
             dati.progressive.Add("Lunghezza", Math.Round(lunghezza, 3) & "m")
 
-            Dim startPoint As Point2d = oLine.StartPoint
-            Dim endPoint As Point2d = oLine.EndPoint
-            ScriviPuntoInizialeFinale(startPoint, endPoint, dati.progressive, writer)
+            ScriviPuntoInizialeFinale(oLine.StartPoint, oLine.EndPoint, dati.progressive, writer)
 
             'verifica che sia preceduto e seguito da curve / spirali
-            Dim checkStep1 As Object = Check_Adjacent_Entity(pos, m_Alignment.Entities, Entita_Succ, TreeRettifilo, writer, dati)
+            Check_Adjacent_Entity(pos, m_Alignment.Entities, Entita_Succ, TreeRettifilo, writer, dati)
 
             'Verifica lunghezza minima in funzione della velocità
             Dim lMin As Double = calcolaLunMin(speed)
@@ -286,8 +284,7 @@ Partial Public Class VerificaNormativa
     ''' The node starts OK and the checks may switch its icon. The node is returned to the caller.
     ''' </summary>
     Private Function Verifica_Clotoide_Output(ByVal pos As Integer, ByVal subelement As String, ByVal StartStation As Double, ByVal EndStation As Double, ByVal A As Double,
-                                              ByVal Rin As Double, ByVal Rout As Double, ByVal SegSpeed As Double, ByVal StartPoint As Point2d, ByVal EndPoint As Point2d, ByVal Tree As TreeNodeCollection, ByVal writer As System.IO.StreamWriter, ByVal dati As datiEnt) As TreeNode
-        Dim speed As Double = SegSpeed
+                                              ByVal Rin As Double, ByVal Rout As Double, ByVal speed As Double, ByVal StartPoint As Point2d, ByVal EndPoint As Point2d, ByVal Tree As TreeNodeCollection, ByVal writer As System.IO.StreamWriter, ByVal dati As datiEnt) As TreeNode
 
         Dim lunghezza As Double = EndStation - StartStation
         writer.WriteLine()

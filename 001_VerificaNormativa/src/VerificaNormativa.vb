@@ -384,7 +384,6 @@ Partial Public Class VerificaNormativa
 
     Dim k As Double
     Dim parteDec As String
-    Dim tmp As String
 
     k = p / 1000
     ' InvariantCulture guarantees a "." separator, so the "0." prefix strip on the next line
@@ -398,13 +397,10 @@ Partial Public Class VerificaNormativa
     ' Both branches use the absolute kilometre value, so the sign appears only once, as the
     ' leading "-".
     If p >= 0 Then
-      tmp = System.Convert.ToString(System.Math.Abs(System.Math.Truncate(k))) + "+" + parteDec.Substring(0, 3) + "." + parteDec.Substring(3, 2)
+      Return System.Convert.ToString(System.Math.Abs(System.Math.Truncate(k))) + "+" + parteDec.Substring(0, 3) + "." + parteDec.Substring(3, 2)
     Else
-      tmp = "-" + System.Convert.ToString(System.Math.Abs(System.Math.Truncate(k))) + "+" + parteDec.Substring(0, 3) + "." + parteDec.Substring(3, 2)
+      Return "-" + System.Convert.ToString(System.Math.Abs(System.Math.Truncate(k))) + "+" + parteDec.Substring(0, 3) + "." + parteDec.Substring(3, 2)
     End If
-
-
-    Return tmp
 
   End Function
 
