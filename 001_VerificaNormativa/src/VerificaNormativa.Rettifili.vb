@@ -84,11 +84,11 @@ Partial Public Class VerificaNormativa
                             R2 = subEnt.A
                             VV2 = subEnt.Direction
                         End If
-                        'Adesso è stato implementato quanto segue: se R1 e R2 sono rettorotorarie, sono curve di transizione e non vanno verificate
+                        'Se R1 e R2 sono rettorotorarie, sono curve di transizione e non vanno verificate
                         If VV1 <> VV2 Then
 
-                            '12.24	(x) PAG 586 📌		Se R1 e R2 ≥ 1000m Rettifilo di flesso può = l max di Rettifilo											
-                            '12.25	(x)	👎	STRUTT	Siano R1 e R2 i raggi delle curve collegate e L la lunghezza del rettilineo. Se: 			 R1 ≥ 1000	m e R2 ≥ 1000 m	allora è ammesso L ≤ (A1+A2)/12.5, con A1,A2 parametri delle clotoidi				
+                            'PAG 586: Se R1 e R2 ≥ 1000m Rettifilo di flesso può = l max di Rettifilo
+                            'Siano R1 e R2 i raggi delle curve collegate e L la lunghezza del rettilineo. Se: R1 ≥ 1000 m e R2 ≥ 1000 m allora è ammesso L ≤ (A1+A2)/12.5, con A1,A2 parametri delle clotoidi
                             Dim L_rettifilo_flesso_max = (R1 + R2) / 12.5
                             If l <= L_rettifilo_flesso_max Then
                                 writer.WriteLine("       > rettilineo di flesso massimo consentito ((A1+A2)/12,5)")
@@ -133,22 +133,22 @@ Partial Public Class VerificaNormativa
 
             'WRITE RESULTS
 
-            '1h) SCRIVO SUL FILE:
+            'SCRIVO SUL FILE:
             writer.WriteLine()
             writer.WriteLine("ID=" & pos + 1 & " Rettifilo, da progressiva " & ScriviProgressiva(oLine.StartStation) & " a " & ScriviProgressiva(oLine.EndStation) & " [Lunghezza=" & Math.Round(l, 3) & "m]")
             writer.WriteLine("       > Velocità = " & Math.Round(speed, 2) & ", Velocità massima = " & oLine.HighestDesignSpeed & "Km/h")
             Dim nodo1 As TreeNode
 
-            '1a) SCRIVO SU TREEVIEW:
+            'SCRIVO SU TREEVIEW:
             nodo1 = myPalette.TreeView1.Nodes.Add(Convert.ToString(pos + 1), Convert.ToString(pos + 1) & " - Rettifilo")
             ' The tag, the node key and dati.pos all carry the same 1-based ID.
             nodo1.Tag = (pos + 1).ToString
-            '2) SISTEMO ICONA (INIZIALMENTE IMPOSTO OK, POI CAMBIERO' SE C'E' UN WARNING O UN ERRORE) 
+            'SISTEMO ICONA (INIZIALMENTE IMPOSTO OK, POI CAMBIERO' SE C'E' UN WARNING O UN ERRORE) 
             If tipoCalcolo <> "C" Then
                 IconaNodo(nodo1, "OK")
             End If
 
-            '1d) SCRIVO PER REPORT WORD:
+            'SCRIVO PER REPORT WORD:
             dati.pos = (pos + 1).ToString()
             dati.tipo = "Rettifilo"
             dati.progressive.Add("Iniziale", ScriviProgressiva(oLine.StartStation))
@@ -163,7 +163,7 @@ Partial Public Class VerificaNormativa
                 'VERIFICO CHE L'ALLINEAMENTO SUCCESSIVO SIA O UN RAGGIO DI FLESSO OPPURE UN RAGGIO TALE DA POTER PERMETTERE RETTIFILO MINIMO
                 Check_Adjacent_Entity(pos, m_Alignment.Entities, Entita_Succ, nodo1, writer, dati)
 
-                '3) INSERISCO IL RISULTATO DELLE VERIFICHE
+                'INSERISCO IL RISULTATO DELLE VERIFICHE
                 Dim rr As Double = calcolaLunMin(speed)
                 ' Outside 40–140 km/h the minimum-length check reports KO whatever the length. rr
                 ' is still recorded in the report data for reference.
@@ -192,7 +192,7 @@ Partial Public Class VerificaNormativa
                 End If
 
 
-                '4a) CERCO LE CURVE PRECEDENTE E SUCCESSIVA E LE CONFRONTO COL RETTIFILO:
+                'CERCO LE CURVE PRECEDENTE E SUCCESSIVA E LE CONFRONTO COL RETTIFILO:
                 Dim raggio_min_prev = Double.PositiveInfinity
                 Dim raggio_min_succ = Double.PositiveInfinity
                 Dim raggio_min As Double
@@ -269,7 +269,7 @@ Partial Public Class VerificaNormativa
                 End If
 
 
-                '4b)AGGIUNGO CHECK: il raggio delle curve adiacenti (se non flessi) DEVE essere superiore alla lunghezza del rettifilo CHE LI COLLEGA
+                'AGGIUNGO CHECK: il raggio delle curve adiacenti (se non flessi) DEVE essere superiore alla lunghezza del rettifilo CHE LI COLLEGA
                 If (raggio_min < 1000000) Then
                     ' Under 300 m the smaller adjacent radius must exceed the tangent length; for
                     ' example, L=250 needs R>250. From 300 m up it must be at least 400 m.
