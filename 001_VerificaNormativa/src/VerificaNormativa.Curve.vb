@@ -327,9 +327,9 @@ Partial Public Class VerificaNormativa
     ''' Hands the spiral's A, end radii, stations and end points to Verifica_Clotoide_Output,
     ''' which both spiral overloads share.
     ''' </summary>
-    Private Function Verifica_Clotoide(pos As Integer, subelement As String, oSPiral As AlignmentSpiral, Tree As TreeNodeCollection, writer As StreamWriter, speed As Double, dati As datiEnt) As TreeNode
+    Private Function Verifica_Clotoide(pos As Integer, subelement As String, oSpiral As AlignmentSpiral, Tree As TreeNodeCollection, writer As StreamWriter, speed As Double, dati As datiEnt) As TreeNode
 
-        Return Verifica_Clotoide_Output(pos, subelement, oSPiral.StartStation, oSPiral.EndStation, oSPiral.A, oSPiral.RadiusIn, oSPiral.RadiusOut, speed, oSPiral.StartPoint, oSPiral.EndPoint,
+        Return Verifica_Clotoide_Output(pos, subelement, oSpiral.StartStation, oSpiral.EndStation, oSpiral.A, oSpiral.RadiusIn, oSpiral.RadiusOut, speed, oSpiral.StartPoint, oSpiral.EndPoint,
                                         Tree, writer, dati)
 
     End Function
@@ -338,9 +338,9 @@ Partial Public Class VerificaNormativa
     ''' Sub-entity overload. Its argument order differs from the entity overload: the speed comes
     ''' before Tree.
     ''' </summary>
-    Private Function Verifica_Clotoide(i As Integer, subelement As String, oSPiral As AlignmentSubEntitySpiral, HighestDesignSpeed As Double, Tree As TreeNodeCollection, writer As StreamWriter, ByRef dati As datiEnt) As TreeNode
+    Private Function Verifica_Clotoide(pos As Integer, subelement As String, oSpiral As AlignmentSubEntitySpiral, HighestDesignSpeed As Double, Tree As TreeNodeCollection, writer As StreamWriter, ByRef dati As datiEnt) As TreeNode
 
-        Return Verifica_Clotoide_Output(i, subelement, oSPiral.StartStation, oSPiral.EndStation, oSPiral.A, oSPiral.RadiusIn, oSPiral.RadiusOut, HighestDesignSpeed, oSPiral.StartPoint, oSPiral.EndPoint, Tree, writer, dati)
+        Return Verifica_Clotoide_Output(pos, subelement, oSpiral.StartStation, oSpiral.EndStation, oSpiral.A, oSpiral.RadiusIn, oSpiral.RadiusOut, HighestDesignSpeed, oSpiral.StartPoint, oSpiral.EndPoint, Tree, writer, dati)
 
     End Function
 

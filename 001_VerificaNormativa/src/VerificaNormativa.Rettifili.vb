@@ -45,7 +45,7 @@ Partial Public Class VerificaNormativa
     ''' (A1+A2)/12.5. Every other case gets the minimum-length failure.
     ''' </summary>
     Private Sub Verifica_Rettifilo_Output(i As Integer, l As Double, NodoCorrente As TreeNode, l_min As Integer, speed As Double, writer As StreamWriter)
-        Dim ko = False
+        Dim uscita = False
         Try
             Dim ed1 As Editor = Autodesk.AutoCAD.ApplicationServices.Core.Application.DocumentManager.MdiActiveDocument.Editor
             Dim db As Database = HostApplicationServices.WorkingDatabase
@@ -56,40 +56,40 @@ Partial Public Class VerificaNormativa
                     Dim succ_entity As AlignmentEntity = m_Alignment.Entities.GetEntityByOrder(i + 1)
                     If ((prev_entity.EntityType = AlignmentEntityType.Spiral Or (prev_entity.SubEntityCount > 1 And prev_entity(prev_entity.SubEntityCount - 1).SubEntityType = AlignmentSubEntityType.Spiral)) And
                         (succ_entity.EntityType = AlignmentEntityType.Spiral Or (succ_entity.SubEntityCount > 1 And succ_entity(0).SubEntityType = AlignmentSubEntityType.Spiral))) Then
-                        Dim R1 As Double
-                        Dim R2 As Double
-                        Dim VV1 As SpiralDirectionType
-                        Dim VV2 As SpiralDirectionType
+                        Dim A1 As Double
+                        Dim A2 As Double
+                        Dim SpiralDirection1 As SpiralDirectionType
+                        Dim SpiralDirection2 As SpiralDirectionType
                         ' The previous element counts as a spiral when it is a standalone spiral
                         ' or a composite whose last sub-entity is a spiral. A is read from
                         ' whichever of the two it is.
                         If prev_entity.EntityType = AlignmentEntityType.Spiral Then
                             Dim subEnt As AlignmentSpiral = CType(prev_entity, AlignmentSpiral)
-                            ' R1 and R2 receive the clothoid parameter A, not a radius, so the
+                            ' A1 and A2 receive the clothoid parameter A of each spiral, so the
                             ' limit below is (A1+A2)/12.5. For example, A1=250 and A2=375 allow an
                             ' inflection tangent of up to 50 m.
-                            R1 = subEnt.A
-                            VV1 = subEnt.Direction
+                            A1 = subEnt.A
+                            SpiralDirection1 = subEnt.Direction
                         Else
                             Dim subEnt As AlignmentSubEntitySpiral = CType(prev_entity(prev_entity.SubEntityCount - 1), AlignmentSubEntitySpiral)
-                            R1 = subEnt.A
-                            VV1 = subEnt.Direction
+                            A1 = subEnt.A
+                            SpiralDirection1 = subEnt.Direction
                         End If
                         If succ_entity.EntityType = AlignmentEntityType.Spiral Then
                             Dim subEnt As AlignmentSpiral = CType(succ_entity, AlignmentSpiral)
-                            R2 = subEnt.A
-                            VV2 = subEnt.Direction
+                            A2 = subEnt.A
+                            SpiralDirection2 = subEnt.Direction
                         Else
                             Dim subEnt As AlignmentSubEntitySpiral = CType(succ_entity(0), AlignmentSubEntitySpiral)
-                            R2 = subEnt.A
-                            VV2 = subEnt.Direction
+                            A2 = subEnt.A
+                            SpiralDirection2 = subEnt.Direction
                         End If
                         'Se R1 e R2 sono rettorotorarie, sono curve di transizione e non vanno verificate
-                        If VV1 <> VV2 Then
+                        If SpiralDirection1 <> SpiralDirection2 Then
 
                             'PAG 586: Se R1 e R2 ≥ 1000m Rettifilo di flesso può = l max di Rettifilo
                             'Siano R1 e R2 i raggi delle curve collegate e L la lunghezza del rettilineo. Se: R1 ≥ 1000 m e R2 ≥ 1000 m allora è ammesso L ≤ (A1+A2)/12.5, con A1,A2 parametri delle clotoidi
-                            Dim L_rettifilo_flesso_max = (R1 + R2) / 12.5
+                            Dim L_rettifilo_flesso_max = (A1 + A2) / 12.5
                             If l <= L_rettifilo_flesso_max Then
                                 writer.WriteLine("       > rettilineo di flesso massimo consentito ((A1+A2)/12,5)")
                                 IconaNodo(NodoCorrente, "OK")
@@ -104,11 +104,11 @@ Partial Public Class VerificaNormativa
                             End If
                             ' Whether the inflection limit passed or failed, this stops the
                             ' generic minimum-length failure from also being written below.
-                            ko = True
+                            uscita = True
                         End If
                     End If
                 End If
-            If ko = False Then
+            If uscita = False Then
                 writer.WriteLine("**NO** > Lunghezza MIN del rettifilo non raggiunta (" & l_min & "m MIN a " & speed & "Km/h)")
                 NodoCorrente.ImageKey = "WARNING"
                 NodoCorrente.SelectedImageKey = "WARNING"
@@ -137,15 +137,15 @@ Partial Public Class VerificaNormativa
             writer.WriteLine()
             writer.WriteLine("ID=" & pos + 1 & " Rettifilo, da progressiva " & ScriviProgressiva(oLine.StartStation) & " a " & ScriviProgressiva(oLine.EndStation) & " [Lunghezza=" & Math.Round(l, 3) & "m]")
             writer.WriteLine("       > Velocità = " & Math.Round(speed, 2) & ", Velocità massima = " & oLine.HighestDesignSpeed & "Km/h")
-            Dim nodo1 As TreeNode
+            Dim nodoRettifilo As TreeNode
 
             'SCRIVO SU TREEVIEW:
-            nodo1 = myPalette.TreeView1.Nodes.Add(Convert.ToString(pos + 1), Convert.ToString(pos + 1) & " - Rettifilo")
+            nodoRettifilo = myPalette.TreeView1.Nodes.Add(Convert.ToString(pos + 1), Convert.ToString(pos + 1) & " - Rettifilo")
             ' The tag, the node key and dati.pos all carry the same 1-based ID.
-            nodo1.Tag = (pos + 1).ToString
+            nodoRettifilo.Tag = (pos + 1).ToString
             'SISTEMO ICONA (INIZIALMENTE IMPOSTO OK, POI CAMBIERO' SE C'E' UN WARNING O UN ERRORE) 
             If tipoCalcolo <> "C" Then
-                IconaNodo(nodo1, "OK")
+                IconaNodo(nodoRettifilo, "OK")
             End If
 
             'SCRIVO PER REPORT WORD:
@@ -161,34 +161,34 @@ Partial Public Class VerificaNormativa
             If tipoCalcolo <> "C" Then
 
                 'VERIFICO CHE L'ALLINEAMENTO SUCCESSIVO SIA O UN RAGGIO DI FLESSO OPPURE UN RAGGIO TALE DA POTER PERMETTERE RETTIFILO MINIMO
-                Check_Adjacent_Entity(pos, m_Alignment.Entities, Entita_Succ, nodo1, writer, dati)
+                Check_Adjacent_Entity(pos, m_Alignment.Entities, Entita_Succ, nodoRettifilo, writer, dati)
 
                 'INSERISCO IL RISULTATO DELLE VERIFICHE
-                Dim rr As Double = calcolaLunMin(speed)
-                ' Outside 40–140 km/h the minimum-length check reports KO whatever the length. rr
+                Dim lMin As Double = calcolaLunMin(speed)
+                ' Outside 40–140 km/h the minimum-length check reports KO whatever the length. lMin
                 ' is still recorded in the report data for reference.
                 If (speed >= 40 And speed <= 140) Then
-                    If (l >= rr) Then
-                        writer.WriteLine("       > Lunghezza MIN del rettifilo OK (maggiore di " & rr & "m a " & speed & "Km/h)")
-                        dati.verifiche.Add("Lunghezza minima rettifilo", New List(Of String) From {"OK", Math.Round(l, 4) & "m", Math.Round(rr, 4) & "m"})
+                    If (l >= lMin) Then
+                        writer.WriteLine("       > Lunghezza MIN del rettifilo OK (maggiore di " & lMin & "m a " & speed & "Km/h)")
+                        dati.verifiche.Add("Lunghezza minima rettifilo", New List(Of String) From {"OK", Math.Round(l, 4) & "m", Math.Round(lMin, 4) & "m"})
                     Else
-                        Verifica_Rettifilo_Output(pos, l, nodo1, CInt(rr), speed, writer, dati)
+                        Verifica_Rettifilo_Output(pos, l, nodoRettifilo, CInt(lMin), speed, writer, dati)
                     End If
                 Else
                     writer.WriteLine("**NO** > La velocità di progetto è " & speed & "Km/h e non compresa tra 40 e 140 Km/h")
-                    dati.verifiche.Add("Lunghezza minima rettifilo: velocità di progetto è " & speed & "Km/h e non compresa tra 40 e 140 Km/h", New List(Of String) From {"KO", Math.Round(l, 4) & "m", Math.Round(rr, 4) & "m"})
-                    IconaNodoErrore(nodo1, "STOP")
+                    dati.verifiche.Add("Lunghezza minima rettifilo: velocità di progetto è " & speed & "Km/h e non compresa tra 40 e 140 Km/h", New List(Of String) From {"KO", Math.Round(l, 4) & "m", Math.Round(lMin, 4) & "m"})
+                    IconaNodoErrore(nodoRettifilo, "STOP")
                 End If
                 ' The maximum length is 22·V with V in km/h; for example, 80 km/h allows 1760 m.
                 ' This check runs even when the speed is outside 40–140.
-                Dim rr2 As Double = 22 * speed
-                If (l <= rr2) Then
-                    writer.WriteLine("       > Lunghezza MAX del rettifilo OK (minore di 22*V=" & rr2 & "m con V=" & speed & "Km/h)")
-                    dati.verifiche.Add("Lunghezza massima rettifilo", New List(Of String) From {"OK", Math.Round(l, 4) & "m", "", Math.Round(rr2, 4) & "m"})
+                Dim lMax As Double = 22 * speed
+                If (l <= lMax) Then
+                    writer.WriteLine("       > Lunghezza MAX del rettifilo OK (minore di 22*V=" & lMax & "m con V=" & speed & "Km/h)")
+                    dati.verifiche.Add("Lunghezza massima rettifilo", New List(Of String) From {"OK", Math.Round(l, 4) & "m", "", Math.Round(lMax, 4) & "m"})
                 Else
-                    writer.WriteLine("**NO** > Lunghezza MAX del rettifilo superata (" & rr2 & "m MAX a " & speed & "Km/h)")
-                    dati.verifiche.Add("Lunghezza massima rettifilo", New List(Of String) From {"KO", Math.Round(l, 4) & "m", "", Math.Round(rr2, 4) & "m"})
-                    IconaNodoErrore(nodo1, "STOP")
+                    writer.WriteLine("**NO** > Lunghezza MAX del rettifilo superata (" & lMax & "m MAX a " & speed & "Km/h)")
+                    dati.verifiche.Add("Lunghezza massima rettifilo", New List(Of String) From {"KO", Math.Round(l, 4) & "m", "", Math.Round(lMax, 4) & "m"})
+                    IconaNodoErrore(nodoRettifilo, "STOP")
                 End If
 
 
@@ -203,11 +203,11 @@ Partial Public Class VerificaNormativa
                         ' Arc means a simple arc. For SpiralCurveSpiral and SpiralCurve the entity is read as AlignmentSCS
                         ' and the radius of its central arc is used.
                         If (prev_entity.EntityType = AlignmentEntityType.Arc) Then
-                            Dim rettilineo As AlignmentArc = CType(prev_entity, AlignmentArc)
-                            raggio_min_prev = rettilineo.Radius
+                            Dim arco As AlignmentArc = CType(prev_entity, AlignmentArc)
+                            raggio_min_prev = arco.Radius
                         ElseIf (prev_entity.EntityType = AlignmentEntityType.SpiralCurveSpiral Or prev_entity.EntityType = AlignmentEntityType.SpiralCurve) Then
-                            Dim rettilineo As AlignmentSCS = CType(prev_entity, AlignmentSCS)
-                            raggio_min_prev = rettilineo.Arc.Radius
+                            Dim scs As AlignmentSCS = CType(prev_entity, AlignmentSCS)
+                            raggio_min_prev = scs.Arc.Radius
                         Else
                             ' When the neighbour is neither, the element two places back is tried.
                             ' Only a simple arc there gives a radius; otherwise this side stays at
@@ -215,8 +215,8 @@ Partial Public Class VerificaNormativa
                             If (pos - 1 > 0) Then
                                 prev_entity = m_Alignment.Entities.GetEntityByOrder(pos - 2)
                                 If (prev_entity.EntityType = AlignmentEntityType.Arc) Then
-                                    Dim rettilineo As AlignmentArc = CType(prev_entity, AlignmentArc)
-                                    raggio_min_prev = rettilineo.Radius
+                                    Dim arco As AlignmentArc = CType(prev_entity, AlignmentArc)
+                                    raggio_min_prev = arco.Radius
                                 End If
                             End If
                         End If
@@ -227,17 +227,17 @@ Partial Public Class VerificaNormativa
                     If (pos < num_elem) Then
                         Dim succ_entity As AlignmentEntity = m_Alignment.Entities.GetEntityByOrder(pos + 1)
                         If (succ_entity.EntityType = AlignmentEntityType.Arc) Then
-                            Dim rettilineo As AlignmentArc = CType(succ_entity, AlignmentArc)
-                            raggio_min_succ = rettilineo.Radius
+                            Dim arco As AlignmentArc = CType(succ_entity, AlignmentArc)
+                            raggio_min_succ = arco.Radius
                         ElseIf (succ_entity.EntityType = AlignmentEntityType.SpiralCurveSpiral Or succ_entity.EntityType = AlignmentEntityType.SpiralCurve) Then
-                            Dim rettilineo As AlignmentSCS = CType(succ_entity, AlignmentSCS)
-                            raggio_min_succ = rettilineo.Arc.Radius
+                            Dim scs As AlignmentSCS = CType(succ_entity, AlignmentSCS)
+                            raggio_min_succ = scs.Arc.Radius
                         Else
                             If (pos + 1 < num_elem) Then
                                 succ_entity = m_Alignment.Entities.GetEntityByOrder(pos + 2)
                                 If (succ_entity.EntityType = AlignmentEntityType.Arc) Then
-                                    Dim rettilineo As AlignmentArc = CType(succ_entity, AlignmentArc)
-                                    raggio_min_succ = rettilineo.Radius
+                                    Dim arco As AlignmentArc = CType(succ_entity, AlignmentArc)
+                                    raggio_min_succ = arco.Radius
                                 End If
                             End If
                         End If
@@ -280,7 +280,7 @@ Partial Public Class VerificaNormativa
                         Else
                             writer.WriteLine("**NO** > MIN(R1,R2) delle due curve collegate *NON* è maggiore della lunghezza del rettifilo (R=" & Math.Round(raggio_min, 3) & " <= L=" & Math.Round(l, 3) & ")")
                             dati.verifiche.Add("Relazione rettifilo <-> curve: raggio minimo", New List(Of String) From {"KO", Math.Round(raggio_min, 3) & "m", Math.Round(l, 3) & "m"})
-                            IconaNodoErrore(nodo1, "STOP")
+                            IconaNodoErrore(nodoRettifilo, "STOP")
                         End If
                     ElseIf raggio_min >= 400 Then
                         writer.WriteLine("       > MIN(R1,R2) delle due curve collegate maggiore di 400m per rettilineo di lunghezza maggiore di 300m (R=" & Math.Round(raggio_min, 3) & ", L=" & Math.Round(l, 3) & ")")
@@ -288,12 +288,12 @@ Partial Public Class VerificaNormativa
                     Else
                         writer.WriteLine("**NO** > MIN(R1,R2) delle due curve collegate minore di 400m per rettilineo di lunghezza maggiore di 300m  (R=" & Math.Round(raggio_min, 3) & ", L=" & Math.Round(l, 3) & ")")
                         dati.verifiche.Add("Relazione rettifilo <-> curve: raggio minimo", New List(Of String) From {"KO", Math.Round(raggio_min, 3) & "m", "400m"})
-                        IconaNodoErrore(nodo1, "STOP")
+                        IconaNodoErrore(nodoRettifilo, "STOP")
                     End If
                 Else
                     writer.WriteLine("**NO** > Impossibile verificare la relazione tra rettilineo e raggi curve collegate")
                     dati.verifiche.Add("Relazione rettifilo <-> curve: impossibile verificare la relazione tra rettilineo e raggi curve collegate", New List(Of String) From {"KO", ""})
-                    IconaNodoErrore(nodo1, "STOP")
+                    IconaNodoErrore(nodoRettifilo, "STOP")
                 End If
             End If
 

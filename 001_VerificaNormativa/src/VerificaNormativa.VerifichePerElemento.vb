@@ -202,39 +202,39 @@ Partial Public Class VerificaNormativa
 
                 'Controllo entita' su indice i
                 If i > 0 And i < m_Alignment.Entities.Count - 1 Then            'se l'elemento corrette che sto analizzando è tra il secondo e il penultimo (quindi escluso primo e ultimo). Altrimenti, non avendo l'elemento h-1 (primo) o h+1(ultimo) non posso fare le verifiche seguenti
-                    Dim r1 As Boolean
-                    Dim r2 As Boolean
-                    Dim er1 As AlignmentEntity = m_Alignment.Entities.GetEntityByOrder(i - 1)
-                    Dim er2 As AlignmentEntity = m_Alignment.Entities.GetEntityByOrder(i + 1)
+                    Dim spiralePrec As Boolean
+                    Dim spiraleSucc As Boolean
+                    Dim entPrec As AlignmentEntity = m_Alignment.Entities.GetEntityByOrder(i - 1)
+                    Dim entSucc As AlignmentEntity = m_Alignment.Entities.GetEntityByOrder(i + 1)
                     ' The preceding entity counts as a spiral if it is a standalone spiral or if
                     ' its last subentity is a spiral, the part adjoining the straight; the following
                     ' entity likewise by its first subentity.
-                    r1 = (er1.EntityType = AlignmentEntityType.Spiral Or (er1.SubEntityCount > 1 And er1(er1.SubEntityCount - 1).SubEntityType = AlignmentSubEntityType.Spiral))
-                    r2 = (er2.EntityType = AlignmentEntityType.Spiral Or (er2.SubEntityCount > 1 And er2(0).SubEntityType = AlignmentSubEntityType.Spiral))
-                    If r1 And r2 Then                                     'Se gli elementi h+ 1 e h -1 sono delle spirali / reverse
+                    spiralePrec = (entPrec.EntityType = AlignmentEntityType.Spiral Or (entPrec.SubEntityCount > 1 And entPrec(entPrec.SubEntityCount - 1).SubEntityType = AlignmentSubEntityType.Spiral))
+                    spiraleSucc = (entSucc.EntityType = AlignmentEntityType.Spiral Or (entSucc.SubEntityCount > 1 And entSucc(0).SubEntityType = AlignmentSubEntityType.Spiral))
+                    If spiralePrec And spiraleSucc Then                                     'Se gli elementi h+ 1 e h -1 sono delle spirali / reverse
 
                         Dim A1 As Double
                         Dim A2 As Double
                         Dim SpiralDirection1 As SpiralDirectionType
                         Dim SpiralDirection2 As SpiralDirectionType
-                        If er1.EntityType = AlignmentEntityType.Spiral Then
-                            Dim t As AlignmentSpiral = er1
+                        If entPrec.EntityType = AlignmentEntityType.Spiral Then
+                            Dim t As AlignmentSpiral = entPrec
                             A1 = t.A
                             SpiralDirection1 = t.Direction
                         Else
                             ' The last subentity of the preceding entity is the one touching the
                             ' start of the straight.
-                            Dim t As AlignmentSubEntitySpiral = er1(er1.SubEntityCount - 1)
+                            Dim t As AlignmentSubEntitySpiral = entPrec(entPrec.SubEntityCount - 1)
                             A1 = t.A
                             SpiralDirection1 = t.Direction
                         End If
 
-                        If er2.EntityType = AlignmentEntityType.Spiral Then
-                            Dim t As AlignmentSpiral = er2
+                        If entSucc.EntityType = AlignmentEntityType.Spiral Then
+                            Dim t As AlignmentSpiral = entSucc
                             A2 = t.A
                             SpiralDirection2 = t.Direction
                         Else
-                            Dim t As AlignmentSubEntitySpiral = er2(0)
+                            Dim t As AlignmentSubEntitySpiral = entSucc(0)
                             A2 = t.A
                             SpiralDirection2 = t.Direction
                         End If
@@ -245,10 +245,10 @@ Partial Public Class VerificaNormativa
                             ' straight is allowed up to (A1+A2)/12.5, e.g. A1=150 and A2=100 allow
                             ' 20 m. Straights between spirals of the same direction fall through
                             ' to the generic minimum-length KO.
-                            Dim lMin2 As Double = (A1 + A2) / 12.5
-                            If l <= lMin2 Then
+                            Dim lMaxFlesso As Double = (A1 + A2) / 12.5
+                            If l <= lMaxFlesso Then
                                 writer.WriteLine("       > rettilineo di flesso massimo consentito ((A1+A2)/12,5)")
-                                dati.verifiche.Add("Lunghezza massima rettifilo: flesso massimo consentito", New List(Of String)({"OK", Math.Round(l, 4) & "m", "", Math.Round(lMin2, 4) & "m"}))
+                                dati.verifiche.Add("Lunghezza massima rettifilo: flesso massimo consentito", New List(Of String)({"OK", Math.Round(l, 4) & "m", "", Math.Round(lMaxFlesso, 4) & "m"}))
 
                                 ' Setting uscita stops the generic minimum-length KO from being
                                 ' written for an accepted inflection straight.
@@ -257,7 +257,7 @@ Partial Public Class VerificaNormativa
                                 ' uscita stays False here, so the generic minimum-length KO below
                                 ' is also written for the same straight.
                                 writer.WriteLine("**NO** > Lunghezza MIN del rettifilo non raggiunta" & " (" & lMin & "m" & " MIN a " & speed & "Km/h" & ") e rettilineo di flesso di lunghezza maggiore al massimo consentito ((A1+A2)/12,5)")
-                                dati.verifiche.Add("Lunghezza massima rettifilo: flesso massimo consentito", New List(Of String)({"KO", Math.Round(l, 4) & "m", "", Math.Round(lMin2, 4) & "m"}))
+                                dati.verifiche.Add("Lunghezza massima rettifilo: flesso massimo consentito", New List(Of String)({"KO", Math.Round(l, 4) & "m", "", Math.Round(lMaxFlesso, 4) & "m"}))
                                 IconaNodoErrore(NodoCorrente, "STOP")
                             End If
                         End If
@@ -320,43 +320,43 @@ Partial Public Class VerificaNormativa
     ''' Overload for a spiral that is a subentity of a compound element. The element is marked STOP
     ''' with no speed and no further checks.
     ''' </summary>
-    Private Sub Not_A_Clothoid(ByVal pos As String, ByVal subelement As String, ByVal oSPiral As AlignmentSubEntitySpiral, ByVal Tree As TreeNodeCollection, _
+    Private Sub Not_A_Clothoid(ByVal pos As String, ByVal subelement As String, ByVal oSpiral As AlignmentSubEntitySpiral, ByVal Tree As TreeNodeCollection, _
                            ByVal writer As System.IO.StreamWriter, ByVal dati As datiEnt)
-        Dim lunghezza As Double = (oSPiral.EndStation - oSPiral.StartStation)
+        Dim lunghezza As Double = (oSpiral.EndStation - oSpiral.StartStation)
         writer.WriteLine()
-        writer.WriteLine("ID=" & (pos + 1) & subelement & " Curva a raggio variabile - NON è una clotoide, da progressiva " & ScriviProgressiva(oSPiral.StartStation) & " a " & ScriviProgressiva(oSPiral.EndStation) & " [Lunghezza=" & Math.Round(lunghezza, 3) & "]")
+        writer.WriteLine("ID=" & (pos + 1) & subelement & " Curva a raggio variabile - NON è una clotoide, da progressiva " & ScriviProgressiva(oSpiral.StartStation) & " a " & ScriviProgressiva(oSpiral.EndStation) & " [Lunghezza=" & Math.Round(lunghezza, 3) & "]")
         writer.WriteLine("**NO** > La curva a raggio variabile non è una clotoide!!!")
         Dim TreeClothoid As TreeNode = myPalette.TreeView1.Nodes.Add(Convert.ToString(pos + 1) & subelement, Convert.ToString(pos + 1) & subelement & " - Curva a raggio variabile NON clotoide")
         TreeClothoid.Tag = (pos + 1).ToString + subelement
         IconaNodo(TreeClothoid, "STOP")
 
         dati.pos = (pos + 1).ToString + subelement : dati.tipo = "Curva a raggio variabile NON clotoide"
-        dati.progressive.Add("Iniziale", ScriviProgressiva(oSPiral.StartStation))
-        dati.progressive.Add("Finale", ScriviProgressiva(oSPiral.EndStation))
+        dati.progressive.Add("Iniziale", ScriviProgressiva(oSpiral.StartStation))
+        dati.progressive.Add("Finale", ScriviProgressiva(oSpiral.EndStation))
         dati.progressive.Add("Lunghezza", Math.Round(lunghezza, 3) & "m")
 
-        ScriviPuntoInizialeFinale(oSPiral.StartPoint, oSPiral.EndPoint, dati.progressive, writer)
+        ScriviPuntoInizialeFinale(oSpiral.StartPoint, oSpiral.EndPoint, dati.progressive, writer)
     End Sub
 
     ''' <summary>
     ''' Same output as the subentity overload, for a standalone spiral entity.
     ''' </summary>
-    Private Sub Not_A_Clothoid(ByVal pos As String, ByVal subelement As String, ByVal oSPiral As AlignmentSpiral, ByVal Tree As TreeNodeCollection, _
+    Private Sub Not_A_Clothoid(ByVal pos As String, ByVal subelement As String, ByVal oSpiral As AlignmentSpiral, ByVal Tree As TreeNodeCollection, _
                            ByVal writer As System.IO.StreamWriter, ByVal dati As datiEnt)
-        Dim lunghezza As Double = (oSPiral.EndStation - oSPiral.StartStation)
+        Dim lunghezza As Double = (oSpiral.EndStation - oSpiral.StartStation)
         writer.WriteLine()
-        writer.WriteLine("ID=" & (pos + 1) & subelement & " Curva a raggio variabile - NON è una clotoide, da progressiva " & ScriviProgressiva(oSPiral.StartStation) & " a " & ScriviProgressiva(oSPiral.EndStation) & " [Lunghezza=" & Math.Round(lunghezza, 3) & "]")
+        writer.WriteLine("ID=" & (pos + 1) & subelement & " Curva a raggio variabile - NON è una clotoide, da progressiva " & ScriviProgressiva(oSpiral.StartStation) & " a " & ScriviProgressiva(oSpiral.EndStation) & " [Lunghezza=" & Math.Round(lunghezza, 3) & "]")
         writer.WriteLine("**NO** > La curva a raggio variabile non è una clotoide!!!")
         Dim TreeClothoid As TreeNode = myPalette.TreeView1.Nodes.Add(Convert.ToString(pos + 1) & subelement, Convert.ToString(pos + 1) & subelement & " - Curva a raggio variabile NON clotoide")
         TreeClothoid.Tag = (pos + 1).ToString + subelement
         IconaNodo(TreeClothoid, "STOP")
 
         dati.pos = (pos + 1).ToString + subelement : dati.tipo = "Curva a raggio variabile NON clotoide"
-        dati.progressive.Add("Iniziale", ScriviProgressiva(oSPiral.StartStation))
-        dati.progressive.Add("Finale", ScriviProgressiva(oSPiral.EndStation))
+        dati.progressive.Add("Iniziale", ScriviProgressiva(oSpiral.StartStation))
+        dati.progressive.Add("Finale", ScriviProgressiva(oSpiral.EndStation))
         dati.progressive.Add("Lunghezza", Math.Round(lunghezza, 3) & "m")
 
-        ScriviPuntoInizialeFinale(oSPiral.StartPoint, oSPiral.EndPoint, dati.progressive, writer)
+        ScriviPuntoInizialeFinale(oSpiral.StartPoint, oSpiral.EndPoint, dati.progressive, writer)
     End Sub
 
 #End Region
