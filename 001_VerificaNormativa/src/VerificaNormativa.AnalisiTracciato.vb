@@ -68,16 +68,16 @@ Partial Public Class VerificaNormativa
                 m_Alignment = l_Trans.GetObject(m_Alignment.ObjectId, OpenMode.ForRead)
 
                 ' Inizializzo il file di scrittura delle grandezze
-                fs = System.IO.Path.GetTempPath() & "Verifica_Normativa.txt"
+                m_ReportFileName = System.IO.Path.GetTempPath() & "Verifica_Normativa.txt"
 
                 Dim sw As StreamWriter
 
                 Try
-                    sw = New StreamWriter(fs)
+                    sw = New StreamWriter(m_ReportFileName)
                 Catch ex As System.Exception
                     ' Exiting here happens before the palette is prepared, so an open palette
                     ' keeps its earlier results.
-                    MsgBox("ERRORE: non riesco a creare il file di output '" & fs & "'", MsgBoxStyle.Critical, "Verifica normativa")
+                    MsgBox("ERRORE: non riesco a creare il file di output '" & m_ReportFileName & "'", MsgBoxStyle.Critical, "Verifica normativa")
                     Exit Sub
                 End Try
 
@@ -784,7 +784,7 @@ Partial Public Class VerificaNormativa
                                     Dim isSTS As Boolean = True
 
                                     Dim l_inextelem As Integer
-                                    Dim sscsATANG As Double
+                                    Dim velIniziale As Double
                                     Dim sub_l_clot1 As AlignmentSubEntitySpiral
                                     Dim sub_l_clot2 As AlignmentSubEntitySpiral
                                     Dim V_op As Double
@@ -805,7 +805,7 @@ Partial Public Class VerificaNormativa
                                             l_VelProgetto = l_CV.GetDesignSpeed(l_progIniziale).Value
                                         Catch
                                         End Try
-                                        sscsATANG = l_VelProgetto
+                                        velIniziale = l_VelProgetto
                                         isSTS = True
                                     Catch ex As System.Exception
                                         ' Prendo l'elemento come SCS
@@ -817,11 +817,11 @@ Partial Public Class VerificaNormativa
                                             l_VelProgetto = l_CV.GetDesignSpeed(l_progIniziale).Value
                                         Catch
                                         End Try
-                                        sscsATANG = l_VelProgetto
+                                        velIniziale = l_VelProgetto
                                         isSTS = False
                                     End Try
 
-                                    V_op = sscsATANG
+                                    V_op = velIniziale
 
                                     de = New datiEnt
                                     de.progressive = New Dictionary(Of String, String)
@@ -928,7 +928,7 @@ Partial Public Class VerificaNormativa
                                 Dim sts As AlignmentSTS = Nothing
                                 Dim scs As AlignmentSCS = Nothing
                                 Dim sub_l_clot1 As AlignmentSubEntitySpiral
-                                Dim sscsATANG As Double
+                                Dim velIniziale As Double
 
                                 ' Prendo l'elemento come STS
                                 Dim isSTS As Boolean = True
@@ -943,7 +943,7 @@ Partial Public Class VerificaNormativa
                                         l_VelProgetto = l_CV.GetDesignSpeed(l_progIniziale).Value
                                     Catch
                                     End Try
-                                    sscsATANG = l_VelProgetto
+                                    velIniziale = l_VelProgetto
                                     isSTS = True
                                 Catch ex As System.Exception
                                     ' Prendo l'elemento come SCS
@@ -954,11 +954,11 @@ Partial Public Class VerificaNormativa
                                         l_VelProgetto = l_CV.GetDesignSpeed(l_progIniziale).Value
                                     Catch
                                     End Try
-                                    sscsATANG = l_VelProgetto
+                                    velIniziale = l_VelProgetto
                                     isSTS = False
                                 End Try
 
-                                V_op = sscsATANG
+                                V_op = velIniziale
 
                                 ' Verifica ultima clotoide e trova il parametro A per il secondo controllo
                                 If tipoCalcolo <> "C" Then

@@ -110,25 +110,25 @@ Partial Public Class VerificaNormativa
         ' Se la verifica va a NO la icono come un warning
         IconaNodo(NodoCorrente, "WARNING")
 
-        Dim myTree As TreeNode
+        Dim nodoErrore As TreeNode
         Select Case tiponodo
             ' These three codes have fixed texts; any other value gets the generic message.
             Case N_Rettilineo_Connesso_direttamente_a_Curva
-                myTree = NodoCorrente.Nodes.Add("Rettilineo connesso direttamente ad una curva circolare senza raccordo a raggio variabile")
+                nodoErrore = NodoCorrente.Nodes.Add("Rettilineo connesso direttamente ad una curva circolare senza raccordo a raggio variabile")
             Case N_Rettilineo_No_Curva_Prec
-                myTree = NodoCorrente.Nodes.Add("Non riesco a ricavare il raggio della curva precedente")
+                nodoErrore = NodoCorrente.Nodes.Add("Non riesco a ricavare il raggio della curva precedente")
             Case N_Rettilineo_No_Curva_Succ
-                myTree = NodoCorrente.Nodes.Add("Non riesco a ricavare il raggio della curva successiva")
+                nodoErrore = NodoCorrente.Nodes.Add("Non riesco a ricavare il raggio della curva successiva")
             Case Else
-                myTree = NodoCorrente.Nodes.Add("Errore non specificato (AggiungiNodoErrore)")
+                nodoErrore = NodoCorrente.Nodes.Add("Errore non specificato (AggiungiNodoErrore)")
         End Select
 
         ' Il messaggio di errore icona con uno STOP
-        IconaNodo(myTree, "STOP")
+        IconaNodo(nodoErrore, "STOP")
 
         ' Propago l'icona di WARNING sui padri
-        IconaNodo(myTree.Parent, "WARNING")
-        ' myTree.Parent is NodoCorrente, so the line above marks it again. These two calls need a
+        IconaNodo(nodoErrore.Parent, "WARNING")
+        ' nodoErrore.Parent is NodoCorrente, so the line above marks it again. These two calls need a
         ' parent and a grandparent, or they throw.
         IconaNodo(NodoCorrente.Parent, "WARNING")
         IconaNodo(NodoCorrente.Parent.Parent, "WARNING")
@@ -190,10 +190,10 @@ Partial Public Class VerificaNormativa
                 ' = 20 and J = 0.7. With Rmin = 300 and a cross-slope change of 0.05, this gives
                 ' sqrt(11428.6 - 4204.3) ≈ 85.0. A negative radicand yields NaN here rather than
                 ' an exception.
-                Dim Rmin_2 As Double = System.Math.Sqrt(V ^ 3 / J - 9.81 * V * Rmin * System.Math.Abs(cnt_end - cnt_start) / J)
+                Dim Amin As Double = System.Math.Sqrt(V ^ 3 / J - 9.81 * V * Rmin * System.Math.Abs(cnt_end - cnt_start) / J)
 
                 ' Non riesce a risolvere
-                If Double.IsNaN(Rmin_2) = True Then
+                If Double.IsNaN(Amin) = True Then
 
                     ' A NaN result is recorded as KO with "ERR" as threshold. The 0.021 × V²
                     ' fallback below runs only when something in this block throws, such as the
@@ -204,13 +204,13 @@ Partial Public Class VerificaNormativa
                     dati.verifiche.Add("Limitazione contraccolpo", New List(Of String) From {"KO", CStr(Math.Round(A1, 3)), "ERR"})
                     IconaNodoErrore(NodoCorrente, "STOP")
 
-                ElseIf A1 >= Rmin_2 Then
-                    writer.WriteLine("       > Limitazione contraccolpo verificata: A = " & CStr(Math.Round(A1, 3)) & " >= " & CStr(Rmin_2))
-                    dati.verifiche.Add("Limitazione contraccolpo", New List(Of String) From {"OK", CStr(Math.Round(A1, 3)), CStr(Math.Round(Rmin_2, 3))})
+                ElseIf A1 >= Amin Then
+                    writer.WriteLine("       > Limitazione contraccolpo verificata: A = " & CStr(Math.Round(A1, 3)) & " >= " & CStr(Amin))
+                    dati.verifiche.Add("Limitazione contraccolpo", New List(Of String) From {"OK", CStr(Math.Round(A1, 3)), CStr(Math.Round(Amin, 3))})
                 Else
-                    Dim msg As String = "Limitazione contraccolpo *NON* verificata: A = " & CStr(Math.Round(A1, 3)) & " < " & CStr(Rmin_2)
+                    Dim msg As String = "Limitazione contraccolpo *NON* verificata: A = " & CStr(Math.Round(A1, 3)) & " < " & CStr(Amin)
                     writer.WriteLine("**NO** > " + msg)
-                    dati.verifiche.Add("Limitazione contraccolpo", New List(Of String) From {"KO", CStr(Math.Round(A1, 3)), CStr(Math.Round(Rmin_2, 3))})
+                    dati.verifiche.Add("Limitazione contraccolpo", New List(Of String) From {"KO", CStr(Math.Round(A1, 3)), CStr(Math.Round(Amin, 3))})
                     IconaNodoErrore(NodoCorrente, "STOP")
                 End If
             Catch ex As System.Exception

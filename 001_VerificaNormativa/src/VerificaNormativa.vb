@@ -38,7 +38,7 @@ Partial Public Class VerificaNormativa
   ''' </summary>
   Private Shared m_PaletteSet_ProfileCheck As New PaletteSet("CK Italia - Verifica Planimetrica")
   Private Shared myPalette As New FormMostraRisultatiAnalisi
-  Private Shared fs As String = Nothing
+  Private Shared m_ReportFileName As String = Nothing
   Public m_LargCorsia As Double
   Public m_DistAsseCiglio As Double
   Public m_RMax As Double
@@ -305,7 +305,7 @@ Partial Public Class VerificaNormativa
   End Function
 
   Public Shared Function ReportFileName() As String
-    Return fs
+    Return m_ReportFileName
   End Function
   ''' <summary>
   ''' Tags the entity with "T=&lt;tipo&gt;" and "V=&lt;vel without decimals&gt;", for example vel
@@ -554,27 +554,26 @@ Partial Public Class VerificaNormativa
   End Sub
 
 
-  Private Shared s As String
+  Private Shared nomeAssembly As String
   Public Shared Function AssemblyName() As String
-    If s Is Nothing Then
-      s = [Assembly].GetExecutingAssembly().GetName().Name & "."
+    If nomeAssembly Is Nothing Then
+      nomeAssembly = [Assembly].GetExecutingAssembly().GetName().Name & "."
     End If
-    Return s
+    Return nomeAssembly
   End Function
   Public Function GetIcon(ByVal IconName As String) As System.Drawing.Icon
 
     Dim myAssembly As Assembly = [Assembly].GetExecutingAssembly()
-    Dim ext As String = IconName
+    Dim iconFile As String = IconName
     ' ".ico" is appended only when it appears nowhere in the name, compared case-insensitively.
     ' For example, "doc" becomes "doc.ico".
-    If InStr(ext.ToLower(), ".ico") <= 0 Then
-      ext = ext & ".ico"
+    If InStr(iconFile.ToLower(), ".ico") <= 0 Then
+      iconFile = iconFile & ".ico"
     End If
-    Dim name As String = AssemblyName() + ext
-    ' This local s is a Stream and hides the Shared String s used by AssemblyName.
-    Dim s As System.IO.Stream = myAssembly.GetManifestResourceStream(name)
-    If s IsNot Nothing Then
-      Return New System.Drawing.Icon(s)
+    Dim name As String = AssemblyName() + iconFile
+    Dim stream As System.IO.Stream = myAssembly.GetManifestResourceStream(name)
+    If stream IsNot Nothing Then
+      Return New System.Drawing.Icon(stream)
     End If
     ' Returns Nothing when no embedded resource matches the name.
     Return Nothing
@@ -588,25 +587,25 @@ Partial Public Class VerificaNormativa
   ''' </summary>
   Public Shared Sub ZoomToSegment(ByVal idx As String)
 
-    Dim CAAligCrvPev As AlignmentCurve
-    CAAligCrvPev = Nothing
+    Dim elemento As AlignmentCurve
+    elemento = Nothing
     Dim alignSubEnt As AlignmentSubEntity
 
 
     Try
       If idx.Contains(".") = True Then
 
-        CAAligCrvPev = m_Alignment.Entities.GetEntityByOrder(CInt(idx.Substring(0, idx.IndexOf("."))) - 1)
-        If Not CAAligCrvPev Is Nothing Then
-          alignSubEnt = CAAligCrvPev(CInt(idx.Substring(idx.IndexOf(".") + 1)) - 1)
+        elemento = m_Alignment.Entities.GetEntityByOrder(CInt(idx.Substring(0, idx.IndexOf("."))) - 1)
+        If Not elemento Is Nothing Then
+          alignSubEnt = elemento(CInt(idx.Substring(idx.IndexOf(".") + 1)) - 1)
           If Not (alignSubEnt Is Nothing) Then
             ZoomToWindow(alignSubEnt.StartPoint, alignSubEnt.EndPoint)
           End If
         End If
       Else
-        CAAligCrvPev = m_Alignment.Entities.GetEntityByOrder(CInt(idx) - 1)
-        If Not CAAligCrvPev Is Nothing Then
-          ZoomToWindow(CAAligCrvPev.StartPoint, CAAligCrvPev.EndPoint)
+        elemento = m_Alignment.Entities.GetEntityByOrder(CInt(idx) - 1)
+        If Not elemento Is Nothing Then
+          ZoomToWindow(elemento.StartPoint, elemento.EndPoint)
         End If
       End If
 
@@ -659,16 +658,16 @@ Partial Public Class VerificaNormativa
     Try
       Dim ed As Editor = Autodesk.AutoCAD.ApplicationServices.Core.Application.DocumentManager.MdiActiveDocument.Editor
       Dim db As Autodesk.AutoCAD.DatabaseServices.Database = Autodesk.AutoCAD.ApplicationServices.Core.Application.DocumentManager.MdiActiveDocument.Database
-      Dim UnitVie As ViewTableRecord = ed.GetCurrentView
+      Dim vista As ViewTableRecord = ed.GetCurrentView
       Using trans As Transaction = db.TransactionManager.StartTransaction
-        UnitVie.Target = New Point3d(0, 0, 0)
+        vista.Target = New Point3d(0, 0, 0)
         ' The view is fitted to the box spanned by the two points. For example, A(100,50) and
         ' B(300,150) give width 200, height 100 and centre (200,100).
-        UnitVie.Width = Math.Abs(PointB.X - PointA.X)
-        UnitVie.Height = Math.Abs(PointB.Y - PointA.Y)
-        UnitVie.CenterPoint = New Point2d(Math.Min(PointA.X, PointB.X) + UnitVie.Width / 2,
-                                          Math.Min(PointA.Y, PointB.Y) + UnitVie.Height / 2)
-        ed.SetCurrentView(UnitVie)
+        vista.Width = Math.Abs(PointB.X - PointA.X)
+        vista.Height = Math.Abs(PointB.Y - PointA.Y)
+        vista.CenterPoint = New Point2d(Math.Min(PointA.X, PointB.X) + vista.Width / 2,
+                                        Math.Min(PointA.Y, PointB.Y) + vista.Height / 2)
+        ed.SetCurrentView(vista)
 
         trans.Commit()
       End Using
