@@ -160,53 +160,53 @@ Public Class FormMostraRisultatiAnalisi
     Private Sub dgVerifiche_CellContentClick(sender As Object, e As DataGridViewCellEventArgs) Handles dgVerifiche.CellContentClick
         ' A click on the column header (row -1) shows no help.
         If e.RowIndex < 0 Then Exit Sub
-        Dim col As String = dgVerifiche.Rows(e.RowIndex).Cells(0).Value
-        Dim fName As System.IO.Stream = Nothing
+        Dim nomeVerifica As String = dgVerifiche.Rows(e.RowIndex).Cells(0).Value
+        Dim rtf As System.IO.Stream = Nothing
 
-        Dim ciclo As String = ""
+        Dim suffisso As String = ""
         ' The help file depends on the calculation type: "R" adds "_rampe", "C" adds "_ciclo", and
         ' any other value adds no suffix. For example, "Raggio minimo curva" with "R" loads
         ' "Raggio_minimo_curva_rampe.rtf".
         If tipoCalcolo = "R" Then
-            ciclo = "_rampe"
+            suffisso = "_rampe"
         ElseIf tipoCalcolo = "C" Then
-            ciclo = "_ciclo"
+            suffisso = "_ciclo"
         End If
         ' Both sides are upper-cased, so matching ignores case. A check name not listed leaves
-        ' fName as Nothing and blanks the help text.
-        Select Case col.ToUpper
+        ' rtf as Nothing and blanks the help text.
+        Select Case nomeVerifica.ToUpper
             Case "Lunghezza minima rettifilo".ToUpper
-                fName = GetRTFfile("Rettilineo_L_Min" + ciclo + ".rtf")
+                rtf = GetRTFfile("Rettilineo_L_Min" + suffisso + ".rtf")
             Case "Lunghezza massima rettifilo".ToUpper
-                fName = GetRTFfile("Rettilineo_L_Max" + ciclo + ".rtf")
+                rtf = GetRTFfile("Rettilineo_L_Max" + suffisso + ".rtf")
             Case "Lunghezza massima rettifilo: flesso massimo consentito".ToUpper
-                fName = GetRTFfile("Lungh_max_rettifilo_flesso" + ciclo + ".rtf")
+                rtf = GetRTFfile("Lungh_max_rettifilo_flesso" + suffisso + ".rtf")
             Case "Relazione rettifilo <-> curve: raggio minimo".ToUpper
-                fName = GetRTFfile("Relazione_rettifilo_curve" + ciclo + ".rtf")
+                rtf = GetRTFfile("Relazione_rettifilo_curve" + suffisso + ".rtf")
             Case "Sviluppo minimo curva".ToUpper
-                fName = GetRTFfile("Sviluppo_minimo_curva" + ciclo + ".rtf")
+                rtf = GetRTFfile("Sviluppo_minimo_curva" + suffisso + ".rtf")
             Case "Raggio minimo curva".ToUpper, "Raggio minimo ciglio interno".ToUpper
-                fName = GetRTFfile("Raggio_minimo_curva" + ciclo + ".rtf")
+                rtf = GetRTFfile("Raggio_minimo_curva" + suffisso + ".rtf")
             Case "Limitazione contraccolpo".ToUpper
-                fName = GetRTFfile("Limitazione_contraccolpo" + ciclo + ".rtf")
+                rtf = GetRTFfile("Limitazione_contraccolpo" + suffisso + ".rtf")
             Case "Limitazione contraccolpo semplificata".ToUpper
-                fName = GetRTFfile("Limitazione_contraccolpo_semplificata" + ciclo + ".rtf")
+                rtf = GetRTFfile("Limitazione_contraccolpo_semplificata" + suffisso + ".rtf")
             Case "Criterio Ottico".ToUpper
-                fName = GetRTFfile("Criterio_Ottico" + ciclo + ".rtf")
+                rtf = GetRTFfile("Criterio_Ottico" + suffisso + ".rtf")
             Case "Campo utilizzo clotoidi".ToUpper
-                fName = GetRTFfile("Campo_utilizzazione_clotoidi" + ciclo + ".rtf")
+                rtf = GetRTFfile("Campo_utilizzazione_clotoidi" + suffisso + ".rtf")
             Case "Necessario allargamento in curva".ToUpper
-                fName = GetRTFfile("Allargamento_in_Curva" + ciclo + ".rtf")
+                rtf = GetRTFfile("Allargamento_in_Curva" + suffisso + ".rtf")
             Case "Limitazione rollio".ToUpper
-                fName = GetRTFfile("Criterio_Limitazione_Rollio" + ciclo + ".rtf")
+                rtf = GetRTFfile("Criterio_Limitazione_Rollio" + suffisso + ".rtf")
             Case "Rettilineo non seguito da una curva a raggio variabile".ToUpper,
                  "Curva circolare non preceduta/seguita da una curva a raggio variabile ma di raggio maggiore di R'".ToUpper,
                 "Curva circolare non preceduta/seguita da una curva a raggio variabile".ToUpper
-                fName = GetRTFfile("Necessita_clotoidi" + ciclo + ".rtf")
+                rtf = GetRTFfile("Necessita_clotoidi" + suffisso + ".rtf")
         End Select
-        If Not fName Is Nothing Then
-            RichTextBox1.LoadFile(fName, RichTextBoxStreamType.RichText)
-            fName.Dispose()
+        If Not rtf Is Nothing Then
+            RichTextBox1.LoadFile(rtf, RichTextBoxStreamType.RichText)
+            rtf.Dispose()
         Else
             RichTextBox1.Text = " "
         End If

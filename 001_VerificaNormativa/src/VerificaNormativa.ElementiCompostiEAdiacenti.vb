@@ -243,19 +243,19 @@ Partial Public Class VerificaNormativa
         Const MsgErrore2 As String = "Curva circolare non preceduta/seguita da una curva a raggio variabile"
 
         Try
-            Dim e1 As Object = Alignment.GetEntityByOrder(i)
-            Dim entityType As AlignmentEntityType = e1.EntityType
+            Dim currentEntity As Object = Alignment.GetEntityByOrder(i)
+            Dim entityType As AlignmentEntityType = currentEntity.EntityType
             Dim esito As String
 
             If entityType = AlignmentEntityType.Arc Then
                 ' Arcs with a radius at or above m_RMax skip the neighbour check and are reported
                 ' only as a warning (MsgErrore1), and the function returns False.
-                If CType(e1, AlignmentArc).Radius < m_RMax Then
-                    Dim e2 As Object = Alignment.GetEntityByOrder(i + direction)
+                If CType(currentEntity, AlignmentArc).Radius < m_RMax Then
+                    Dim adjacentEntity As Object = Alignment.GetEntityByOrder(i + direction)
 
                     ' Any result below 1 fails, so an unsupported compound neighbour (-1) is
                     ' treated the same as a neighbour that doesn't start with a spiral (0).
-                    If NextEntityIsASpiral(e2) < TrovataSpirale Then
+                    If NextEntityIsASpiral(adjacentEntity) < TrovataSpirale Then
                         esito = MsgErrore2
                     Else
                         ' One neighbour starting with a spiral is enough; the opposite side is
@@ -267,10 +267,10 @@ Partial Public Class VerificaNormativa
                     ' this side is recorded as an error.
                     If i = 0 Then GoTo esci
 
-                    Dim e0 As Object = Alignment.GetEntityByOrder(i - direction)
+                    Dim oppositeEntity As Object = Alignment.GetEntityByOrder(i - direction)
 
                     ' On this side the neighbour must end with a spiral, the part touching the arc.
-                    If Not (e0.EntityType = AlignmentEntityType.Spiral Or (e0.SubEntityCount > 1 AndAlso e0(e0.SubEntityCount - 1).SubEntityType = AlignmentSubEntityType.Spiral)) Then
+                    If Not (oppositeEntity.EntityType = AlignmentEntityType.Spiral Or (oppositeEntity.SubEntityCount > 1 AndAlso oppositeEntity(oppositeEntity.SubEntityCount - 1).SubEntityType = AlignmentSubEntityType.Spiral)) Then
                         esito = MsgErrore2
                         GoTo esci
                     Else
