@@ -29,7 +29,7 @@ Public Class VerificaNormativaTest
 
     ''' <summary>A left click (or a double click) on the tree node with the element's key, e.g. "3" or "6.2".</summary>
     Private Shared Sub Clicca(chiave As String, Optional doppio As Boolean = False)
-        Dim albero = Di(Of TreeView)("TreeView1")
+        Dim albero = Di(Of TreeView)("TreeViewRisultati")
         Dim clic As New TreeNodeMouseClickEventArgs(albero.Nodes(chiave), MouseButtons.Left, If(doppio, 2, 1), 0, 0)
         Invoca(albero, If(doppio, "OnNodeMouseDoubleClick", "OnNodeMouseClick"), clic)
     End Sub
@@ -66,7 +66,7 @@ Public Class VerificaNormativaTest
         Assert.Contains("ID=7 Rettifilo, da progressiva 0+860.00 a 2+860.00 [Lunghezza=2000m]", testo)
 
         SulThreadUI(Sub()
-                        Dim nodi = Di(Of TreeView)("TreeView1").Nodes.Cast(Of TreeNode)().ToList()
+                        Dim nodi = Di(Of TreeView)("TreeViewRisultati").Nodes.Cast(Of TreeNode)().ToList()
                         Assert.Equal({"Dati Tracciato", "1 - Rettifilo", "2 - Curva a raggio variabile", "3 - Curva circolare",
                                       "4 - Curva a raggio variabile", "5 - Rettifilo", "6.1 - Curva a raggio variabile",
                                       "6.2 - Curva circolare", "6.3 - Curva a raggio variabile", "7 - Rettifilo"}, nodi.Select(Function(n) n.Text))
@@ -110,11 +110,11 @@ Public Class VerificaNormativaTest
         Assert.Contains("*WARN* > Raggio MIN della curva OK (R=5m", testo)
         Assert.Contains("**NO** > Raggio della curva inferiore al minimo (R=4m", testo)
         SulThreadUI(Sub()
-                        Assert.Equal({"OK", "BLUE_WARNING", "STOP"}, {"2", "4", "6"}.Select(Function(k) Di(Of TreeView)("TreeView1").Nodes(k).ImageKey))
+                        Assert.Equal({"OK", "BLUE_WARNING", "STOP"}, {"2", "4", "6"}.Select(Function(k) Di(Of TreeView)("TreeViewRisultati").Nodes(k).ImageKey))
                         Clicca("4")
                         Assert.Equal("Raggio minimo ciglio interno|5m|3m|", Righe("dgVerifiche").Single())
                         CliccaCella("dgVerifiche", 0, 0)
-                        Assert.Contains("DM 557/1999 (percorsi ciclabili)", Di(Of RichTextBox)("RichTextBox1").Text)
+                        Assert.Contains("DM 557/1999 (percorsi ciclabili)", Di(Of RichTextBox)("RichTextBoxGuida").Text)
                     End Sub)
     End Sub
 
@@ -184,11 +184,11 @@ Public Class VerificaNormativaTest
                         Assert.Equal({"Sviluppo minimo curva|160m|62.5m|", "Raggio minimo curva|450m|118m|"}, Righe("dgVerifiche"))
                         Assert.Equal("Raggio|450.0|Applica", Righe("dgEdit").Single())
                         CliccaCella("dgVerifiche", 1, 0)
-                        Assert.Contains("DM 05.11.2001 (strade)", Di(Of RichTextBox)("RichTextBox1").Text)
+                        Assert.Contains("DM 05.11.2001 (strade)", Di(Of RichTextBox)("RichTextBoxGuida").Text)
                         ' A click on the column header raises the event with row -1 (the stand-in's Mono grid does not
                         ' raise it for headers, so the handler is called as Windows does); the help stays as it is.
                         Invoca(Paletta(), "dgVerifiche_CellContentClick", Di(Of DataGridView)("dgVerifiche"), New DataGridViewCellEventArgs(0, -1))
-                        Assert.Contains("DM 05.11.2001 (strade)", Di(Of RichTextBox)("RichTextBox1").Text)
+                        Assert.Contains("DM 05.11.2001 (strade)", Di(Of RichTextBox)("RichTextBoxGuida").Text)
                     End Sub)
         Esegui(Sub() Clicca("6.2", doppio:=True))
         ' The arc of the spiral-curve-spiral, from (1484.564,2441.378) to (1576.054,2517.789).
@@ -225,7 +225,7 @@ Public Class VerificaNormativaTest
         Dim testo = File.ReadAllText(report)
         Assert.Contains("[Lunghezza=120m, Raggio=350]", testo)
         Assert.Contains("       > Criterio ottico verificato: A = 190 compreso in tra 150 e 450", testo)
-        SulThreadUI(Sub() Assert.Equal("OK", Di(Of TreeView)("TreeView1").Nodes("4").ImageKey))
+        SulThreadUI(Sub() Assert.Equal("OK", Di(Of TreeView)("TreeViewRisultati").Nodes("4").ImageKey))
     End Sub
 
     <Fact>

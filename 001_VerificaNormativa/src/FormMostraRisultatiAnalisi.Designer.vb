@@ -24,57 +24,57 @@ Partial Class FormMostraRisultatiAnalisi
     Private Sub InitializeComponent()
         Dim DataGridViewCellStyle1 As System.Windows.Forms.DataGridViewCellStyle = New System.Windows.Forms.DataGridViewCellStyle()
         Dim DataGridViewCellStyle2 As System.Windows.Forms.DataGridViewCellStyle = New System.Windows.Forms.DataGridViewCellStyle()
-        TreeView1 = New TreeView()
-        RichTextBox1 = New RichTextBox()
+        TreeViewRisultati = New TreeView()
+        RichTextBoxGuida = New RichTextBox()
         ButtonOpenReport = New Button()
         TextBoxNomeTracciato = New TextBox()
-        Label1 = New Label()
+        lblTracciato = New Label()
         ButtonRefreshReport = New Button()
         lblTipoEnt = New Label()
-        GroupBox1 = New GroupBox()
+        GroupBoxDatiGeometrici = New GroupBox()
         dgProgressive = New DataGridView()
         Dato = New DataGridViewTextBoxColumn()
         Valore = New DataGridViewTextBoxColumn()
-        GroupBox2 = New GroupBox()
+        GroupBoxDatiEditabili = New GroupBox()
         dgEdit = New DataGridView()
         Dato1 = New DataGridViewTextBoxColumn()
         Valore1 = New DataGridViewTextBoxColumn()
         salva = New DataGridViewButtonColumn()
-        GroupBox3 = New GroupBox()
+        GroupBoxVerifiche = New GroupBox()
         dgVerifiche = New DataGridView()
-        DataGridViewTextBoxColumn1 = New DataGridViewTextBoxColumn()
-        DataGridViewTextBoxColumn2 = New DataGridViewTextBoxColumn()
+        Verifica = New DataGridViewTextBoxColumn()
+        Valore2 = New DataGridViewTextBoxColumn()
         Min = New DataGridViewTextBoxColumn()
         Max = New DataGridViewTextBoxColumn()
-        GroupBox1.SuspendLayout()
+        GroupBoxDatiGeometrici.SuspendLayout()
         CType(dgProgressive, ComponentModel.ISupportInitialize).BeginInit()
-        GroupBox2.SuspendLayout()
+        GroupBoxDatiEditabili.SuspendLayout()
         CType(dgEdit, ComponentModel.ISupportInitialize).BeginInit()
-        GroupBox3.SuspendLayout()
+        GroupBoxVerifiche.SuspendLayout()
         CType(dgVerifiche, ComponentModel.ISupportInitialize).BeginInit()
         SuspendLayout()
         ' 
-        ' TreeView1
+        ' TreeViewRisultati
         ' 
-        TreeView1.BorderStyle = BorderStyle.FixedSingle
-        TreeView1.Location = New Point(3, 70)
-        TreeView1.Margin = New Padding(3, 4, 3, 4)
-        TreeView1.Name = "TreeView1"
-        TreeView1.Size = New Size(380, 430)
-        TreeView1.TabIndex = 1
+        TreeViewRisultati.BorderStyle = BorderStyle.FixedSingle
+        TreeViewRisultati.Location = New Point(3, 70)
+        TreeViewRisultati.Margin = New Padding(3, 4, 3, 4)
+        TreeViewRisultati.Name = "TreeViewRisultati"
+        TreeViewRisultati.Size = New Size(380, 430)
+        TreeViewRisultati.TabIndex = 1
         ' 
-        ' RichTextBox1
+        ' RichTextBoxGuida
         ' 
-        RichTextBox1.Anchor = AnchorStyles.Top Or AnchorStyles.Bottom Or AnchorStyles.Left
-        RichTextBox1.BackColor = SystemColors.Window
-        RichTextBox1.BorderStyle = BorderStyle.None
-        RichTextBox1.Location = New Point(5, 505)
-        RichTextBox1.Margin = New Padding(1)
-        RichTextBox1.Name = "RichTextBox1"
-        RichTextBox1.ReadOnly = True
-        RichTextBox1.Size = New Size(378, 311)
-        RichTextBox1.TabIndex = 3
-        RichTextBox1.Text = ""
+        RichTextBoxGuida.Anchor = AnchorStyles.Top Or AnchorStyles.Bottom Or AnchorStyles.Left
+        RichTextBoxGuida.BackColor = SystemColors.Window
+        RichTextBoxGuida.BorderStyle = BorderStyle.None
+        RichTextBoxGuida.Location = New Point(5, 505)
+        RichTextBoxGuida.Margin = New Padding(1)
+        RichTextBoxGuida.Name = "RichTextBoxGuida"
+        RichTextBoxGuida.ReadOnly = True
+        RichTextBoxGuida.Size = New Size(378, 311)
+        RichTextBoxGuida.TabIndex = 3
+        RichTextBoxGuida.Text = ""
         ' 
         ' ButtonOpenReport
         ' 
@@ -98,14 +98,14 @@ Partial Class FormMostraRisultatiAnalisi
         TextBoxNomeTracciato.Size = New Size(377, 16)
         TextBoxNomeTracciato.TabIndex = 5
         ' 
-        ' Label1
+        ' lblTracciato
         ' 
-        Label1.AutoSize = True
-        Label1.Location = New Point(3, 18)
-        Label1.Name = "Label1"
-        Label1.Size = New Size(69, 20)
-        Label1.TabIndex = 6
-        Label1.Text = "Tracciato"
+        lblTracciato.AutoSize = True
+        lblTracciato.Location = New Point(3, 18)
+        lblTracciato.Name = "lblTracciato"
+        lblTracciato.Size = New Size(69, 20)
+        lblTracciato.TabIndex = 6
+        lblTracciato.Text = "Tracciato"
         ' 
         ' ButtonRefreshReport
         ' 
@@ -129,16 +129,16 @@ Partial Class FormMostraRisultatiAnalisi
         lblTipoEnt.Text = "Tipo entità"
         lblTipoEnt.TextAlign = ContentAlignment.MiddleRight
         ' 
-        ' GroupBox1
+        ' GroupBoxDatiGeometrici
         ' 
-        GroupBox1.Anchor = AnchorStyles.Top Or AnchorStyles.Left Or AnchorStyles.Right
-        GroupBox1.Controls.Add(dgProgressive)
-        GroupBox1.Location = New Point(389, 72)
-        GroupBox1.Name = "GroupBox1"
-        GroupBox1.Size = New Size(603, 297)
-        GroupBox1.TabIndex = 12
-        GroupBox1.TabStop = False
-        GroupBox1.Text = "Dati geometrici"
+        GroupBoxDatiGeometrici.Anchor = AnchorStyles.Top Or AnchorStyles.Left Or AnchorStyles.Right
+        GroupBoxDatiGeometrici.Controls.Add(dgProgressive)
+        GroupBoxDatiGeometrici.Location = New Point(389, 72)
+        GroupBoxDatiGeometrici.Name = "GroupBoxDatiGeometrici"
+        GroupBoxDatiGeometrici.Size = New Size(603, 297)
+        GroupBoxDatiGeometrici.TabIndex = 12
+        GroupBoxDatiGeometrici.TabStop = False
+        GroupBoxDatiGeometrici.Text = "Dati geometrici"
         ' 
         ' dgProgressive
         ' 
@@ -180,16 +180,16 @@ Partial Class FormMostraRisultatiAnalisi
         Valore.ReadOnly = True
         Valore.Width = 250
         ' 
-        ' GroupBox2
+        ' GroupBoxDatiEditabili
         ' 
-        GroupBox2.Anchor = AnchorStyles.Top Or AnchorStyles.Left Or AnchorStyles.Right
-        GroupBox2.Controls.Add(dgEdit)
-        GroupBox2.Location = New Point(389, 375)
-        GroupBox2.Name = "GroupBox2"
-        GroupBox2.Size = New Size(603, 95)
-        GroupBox2.TabIndex = 13
-        GroupBox2.TabStop = False
-        GroupBox2.Text = "Dati editabili"
+        GroupBoxDatiEditabili.Anchor = AnchorStyles.Top Or AnchorStyles.Left Or AnchorStyles.Right
+        GroupBoxDatiEditabili.Controls.Add(dgEdit)
+        GroupBoxDatiEditabili.Location = New Point(389, 375)
+        GroupBoxDatiEditabili.Name = "GroupBoxDatiEditabili"
+        GroupBoxDatiEditabili.Size = New Size(603, 95)
+        GroupBoxDatiEditabili.TabIndex = 13
+        GroupBoxDatiEditabili.TabStop = False
+        GroupBoxDatiEditabili.Text = "Dati editabili"
         ' 
         ' dgEdit
         ' 
@@ -228,16 +228,16 @@ Partial Class FormMostraRisultatiAnalisi
         salva.Text = ""
         salva.Width = 125
         ' 
-        ' GroupBox3
+        ' GroupBoxVerifiche
         ' 
-        GroupBox3.Anchor = AnchorStyles.Top Or AnchorStyles.Left Or AnchorStyles.Right
-        GroupBox3.Controls.Add(dgVerifiche)
-        GroupBox3.Location = New Point(389, 476)
-        GroupBox3.Name = "GroupBox3"
-        GroupBox3.Size = New Size(603, 346)
-        GroupBox3.TabIndex = 14
-        GroupBox3.TabStop = False
-        GroupBox3.Text = "Verifiche"
+        GroupBoxVerifiche.Anchor = AnchorStyles.Top Or AnchorStyles.Left Or AnchorStyles.Right
+        GroupBoxVerifiche.Controls.Add(dgVerifiche)
+        GroupBoxVerifiche.Location = New Point(389, 476)
+        GroupBoxVerifiche.Name = "GroupBoxVerifiche"
+        GroupBoxVerifiche.Size = New Size(603, 346)
+        GroupBoxVerifiche.TabIndex = 14
+        GroupBoxVerifiche.TabStop = False
+        GroupBoxVerifiche.Text = "Verifiche"
         ' 
         ' dgVerifiche
         ' 
@@ -245,7 +245,7 @@ Partial Class FormMostraRisultatiAnalisi
         dgVerifiche.AllowUserToDeleteRows = False
         dgVerifiche.Anchor = AnchorStyles.Top Or AnchorStyles.Left Or AnchorStyles.Right
         dgVerifiche.ColumnHeadersHeightSizeMode = DataGridViewColumnHeadersHeightSizeMode.AutoSize
-        dgVerifiche.Columns.AddRange(New DataGridViewColumn() {DataGridViewTextBoxColumn1, DataGridViewTextBoxColumn2, Min, Max})
+        dgVerifiche.Columns.AddRange(New DataGridViewColumn() {Verifica, Valore2, Min, Max})
         DataGridViewCellStyle2.Alignment = DataGridViewContentAlignment.MiddleLeft
         DataGridViewCellStyle2.BackColor = SystemColors.InactiveCaption
         DataGridViewCellStyle2.Font = New Font("Segoe UI", 9F)
@@ -264,21 +264,21 @@ Partial Class FormMostraRisultatiAnalisi
         dgVerifiche.Size = New Size(591, 314)
         dgVerifiche.TabIndex = 2
         ' 
-        ' DataGridViewTextBoxColumn1
+        ' Verifica
         ' 
-        DataGridViewTextBoxColumn1.HeaderText = "Verifica"
-        DataGridViewTextBoxColumn1.MinimumWidth = 6
-        DataGridViewTextBoxColumn1.Name = "DataGridViewTextBoxColumn1"
-        DataGridViewTextBoxColumn1.ReadOnly = True
-        DataGridViewTextBoxColumn1.Width = 250
+        Verifica.HeaderText = "Verifica"
+        Verifica.MinimumWidth = 6
+        Verifica.Name = "Verifica"
+        Verifica.ReadOnly = True
+        Verifica.Width = 250
         ' 
-        ' DataGridViewTextBoxColumn2
+        ' Valore2
         ' 
-        DataGridViewTextBoxColumn2.HeaderText = "Valore"
-        DataGridViewTextBoxColumn2.MinimumWidth = 6
-        DataGridViewTextBoxColumn2.Name = "DataGridViewTextBoxColumn2"
-        DataGridViewTextBoxColumn2.ReadOnly = True
-        DataGridViewTextBoxColumn2.Width = 125
+        Valore2.HeaderText = "Valore"
+        Valore2.MinimumWidth = 6
+        Valore2.Name = "Valore2"
+        Valore2.ReadOnly = True
+        Valore2.Width = 125
         ' 
         ' Min
         ' 
@@ -301,46 +301,46 @@ Partial Class FormMostraRisultatiAnalisi
         AutoScaleDimensions = New SizeF(8F, 20F)
         AutoScaleMode = AutoScaleMode.Font
         BorderStyle = BorderStyle.FixedSingle
-        Controls.Add(GroupBox2)
-        Controls.Add(GroupBox3)
-        Controls.Add(GroupBox1)
+        Controls.Add(GroupBoxDatiEditabili)
+        Controls.Add(GroupBoxVerifiche)
+        Controls.Add(GroupBoxDatiGeometrici)
         Controls.Add(lblTipoEnt)
         Controls.Add(ButtonRefreshReport)
-        Controls.Add(Label1)
+        Controls.Add(lblTracciato)
         Controls.Add(TextBoxNomeTracciato)
         Controls.Add(ButtonOpenReport)
-        Controls.Add(RichTextBox1)
-        Controls.Add(TreeView1)
+        Controls.Add(RichTextBoxGuida)
+        Controls.Add(TreeViewRisultati)
         Margin = New Padding(3, 4, 3, 4)
         Name = "FormMostraRisultatiAnalisi"
         Size = New Size(1007, 838)
-        GroupBox1.ResumeLayout(False)
+        GroupBoxDatiGeometrici.ResumeLayout(False)
         CType(dgProgressive, ComponentModel.ISupportInitialize).EndInit()
-        GroupBox2.ResumeLayout(False)
+        GroupBoxDatiEditabili.ResumeLayout(False)
         CType(dgEdit, ComponentModel.ISupportInitialize).EndInit()
-        GroupBox3.ResumeLayout(False)
+        GroupBoxVerifiche.ResumeLayout(False)
         CType(dgVerifiche, ComponentModel.ISupportInitialize).EndInit()
         ResumeLayout(False)
         PerformLayout()
     End Sub
 
-    Friend WithEvents TreeView1 As TreeView
-    Friend WithEvents RichTextBox1 As RichTextBox
+    Friend WithEvents TreeViewRisultati As TreeView
+    Friend WithEvents RichTextBoxGuida As RichTextBox
     Friend WithEvents ButtonOpenReport As Button
     Friend WithEvents TextBoxNomeTracciato As TextBox
-    Friend WithEvents Label1 As Label
+    Friend WithEvents lblTracciato As Label
     Friend WithEvents ButtonRefreshReport As Button
     Friend WithEvents lblTipoEnt As Label
-    Friend WithEvents GroupBox1 As GroupBox
-    Friend WithEvents GroupBox2 As GroupBox
-    Friend WithEvents GroupBox3 As GroupBox
+    Friend WithEvents GroupBoxDatiGeometrici As GroupBox
+    Friend WithEvents GroupBoxDatiEditabili As GroupBox
+    Friend WithEvents GroupBoxVerifiche As GroupBox
     Friend WithEvents dgProgressive As DataGridView
     Friend WithEvents dgEdit As DataGridView
     Friend WithEvents dgVerifiche As DataGridView
     Friend WithEvents Dato As DataGridViewTextBoxColumn
     Friend WithEvents Valore As DataGridViewTextBoxColumn
-    Friend WithEvents DataGridViewTextBoxColumn1 As DataGridViewTextBoxColumn
-    Friend WithEvents DataGridViewTextBoxColumn2 As DataGridViewTextBoxColumn
+    Friend WithEvents Verifica As DataGridViewTextBoxColumn
+    Friend WithEvents Valore2 As DataGridViewTextBoxColumn
     Friend WithEvents Min As DataGridViewTextBoxColumn
     Friend WithEvents Max As DataGridViewTextBoxColumn
     Friend WithEvents Dato1 As DataGridViewTextBoxColumn

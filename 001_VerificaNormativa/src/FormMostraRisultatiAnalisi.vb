@@ -37,7 +37,7 @@ Public Class FormMostraRisultatiAnalisi
 
     End Sub
 
-    Private Sub TreeView1_NodeMouseDoubleClick(sender As Object, e As TreeNodeMouseClickEventArgs) Handles TreeView1.NodeMouseDoubleClick
+    Private Sub TreeViewRisultati_NodeMouseDoubleClick(sender As Object, e As TreeNodeMouseClickEventArgs) Handles TreeViewRisultati.NodeMouseDoubleClick
         VerificaNormativa.ZoomToSegment(e.Node.Tag)
     End Sub
 
@@ -51,7 +51,7 @@ Public Class FormMostraRisultatiAnalisi
         verif.verifica(tipoCalcolo)
     End Sub
 
-    Private Sub TreeView1_NodeMouseClick(sender As Object, e As TreeNodeMouseClickEventArgs) Handles TreeView1.NodeMouseClick
+    Private Sub TreeViewRisultati_NodeMouseClick(sender As Object, e As TreeNodeMouseClickEventArgs) Handles TreeViewRisultati.NodeMouseClick
         If e.Button = MouseButtons.Left Then
             ' The node Tag holds the element position; it is kept so the edit handler knows which
             ' element to change.
@@ -66,7 +66,7 @@ Public Class FormMostraRisultatiAnalisi
                 Call compilaTabellaEdit(dgEdit, dat.editabili)
             End If
             ' The help text is blanked on every left click, even when no element matches.
-            RichTextBox1.Text = " "
+            RichTextBoxGuida.Text = " "
         End If
     End Sub
 
@@ -205,10 +205,10 @@ Public Class FormMostraRisultatiAnalisi
                 rtf = GetRTFfile("Necessita_clotoidi" + suffisso + ".rtf")
         End Select
         If Not rtf Is Nothing Then
-            RichTextBox1.LoadFile(rtf, RichTextBoxStreamType.RichText)
+            RichTextBoxGuida.LoadFile(rtf, RichTextBoxStreamType.RichText)
             rtf.Dispose()
         Else
-            RichTextBox1.Text = " "
+            RichTextBoxGuida.Text = " "
         End If
     End Sub
 End Class

@@ -308,7 +308,7 @@ Partial Public Class VerificaNormativa
                     Dim nodoMaster As TreeNode
                     ' The root node of the tree is the alignment summary; it shares the "-1" tag
                     ' with its record in m_listaDati.
-                    nodoMaster = myPalette.TreeView1.Nodes.Add("Dati Tracciato")
+                    nodoMaster = myPalette.TreeViewRisultati.Nodes.Add("Dati Tracciato")
 
                     Dim de As New datiEnt
                     de.progressive = New Dictionary(Of String, String)
@@ -375,7 +375,7 @@ Partial Public Class VerificaNormativa
                                 End Try
                                 Dim V_op As Double = l_VelProgetto
 
-                                Verifica_Rettifilo(l_indice, "", rettifilo, V_op, myPalette.TreeView1.Nodes, sw, de, count_ent, tipoCalcolo)
+                                Verifica_Rettifilo(l_indice, "", rettifilo, V_op, myPalette.TreeViewRisultati.Nodes, sw, de, count_ent, tipoCalcolo)
 
                                 ' Inserisce in lista il nodo master
                                 m_listaDati.Add(de)
@@ -390,9 +390,9 @@ Partial Public Class VerificaNormativa
                                 ' Cycle-path curves use a separate check that takes the
                                 ' axis-to-edge distance entered in the form.
                                 If tipoCalcolo <> "C" Then
-                                    nodoMaster = Verifica_Curva(l_indice, arco, myPalette.TreeView1.Nodes, sw, l_VelProgetto, de, tipoCalcolo)
+                                    nodoMaster = Verifica_Curva(l_indice, arco, myPalette.TreeViewRisultati.Nodes, sw, l_VelProgetto, de, tipoCalcolo)
                                 Else
-                                    Verifica_Curva_ciclo(l_indice, arco, myPalette.TreeView1.Nodes, sw, l_VelProgetto, de, m_DistAsseCiglio)
+                                    Verifica_Curva_ciclo(l_indice, arco, myPalette.TreeViewRisultati.Nodes, sw, l_VelProgetto, de, m_DistAsseCiglio)
                                 End If
 
                                 'Inserisce in lista il nodo master
@@ -422,9 +422,9 @@ Partial Public Class VerificaNormativa
                                         ' .A in 3D = AlignmentSpiral => autocad.spirals.spiral
                                         If l_clot.SpiralDefinition = SpiralType.Clothoid Then
                                             ' Verifico la clotoide
-                                            nodoMaster = Verifica_Clotoide(l_indice, "", l_clot, myPalette.TreeView1.Nodes, sw, V_op, de)
+                                            nodoMaster = Verifica_Clotoide(l_indice, "", l_clot, myPalette.TreeViewRisultati.Nodes, sw, V_op, de)
                                         Else
-                                            Not_A_Clothoid(l_indice, "", l_clot, myPalette.TreeView1.Nodes, sw, de)
+                                            Not_A_Clothoid(l_indice, "", l_clot, myPalette.TreeViewRisultati.Nodes, sw, de)
                                         End If
 
                                     Catch ex As System.Exception
@@ -453,9 +453,9 @@ Partial Public Class VerificaNormativa
 
                                         If l_clot1.SpiralDefinition = SpiralType.Clothoid Then
                                             ' Verifico la clotoide
-                                            nodoMaster = Verifica_Clotoide(l_indice, ".1", l_clot1, V_op, myPalette.TreeView1.Nodes, sw, de)
+                                            nodoMaster = Verifica_Clotoide(l_indice, ".1", l_clot1, V_op, myPalette.TreeViewRisultati.Nodes, sw, de)
                                         Else
-                                            Not_A_Clothoid(l_indice, ".1", l_clot1, myPalette.TreeView1.Nodes, sw, de)
+                                            Not_A_Clothoid(l_indice, ".1", l_clot1, myPalette.TreeViewRisultati.Nodes, sw, de)
                                         End If
 
                                     End Try
@@ -471,7 +471,7 @@ Partial Public Class VerificaNormativa
                                             ' The number is used as a string key. Find with
                                             ' searchAllChildren False searches only the top-level
                                             ' nodes of the tree.
-                                            If myPalette.TreeView1.Nodes.Find(l_indice + 1, False).Length() >= 1 Then
+                                            If myPalette.TreeViewRisultati.Nodes.Find(l_indice + 1, False).Length() >= 1 Then
                                                 Select Case ent_next.EntityType
                                                     ' A following spiral, or a shape that begins with
                                                     ' its entering spiral, holds that spiral at Item(0).
@@ -539,9 +539,9 @@ Partial Public Class VerificaNormativa
 
                                         If scs.SpiralIn.SpiralDefinition = SpiralType.Clothoid Then
                                             ' Verifico la clotoide
-                                            nodoMaster = Verifica_Clotoide(l_indice, "." & l_inext, scs.SpiralIn, V_op, myPalette.TreeView1.Nodes, sw, de)
+                                            nodoMaster = Verifica_Clotoide(l_indice, "." & l_inext, scs.SpiralIn, V_op, myPalette.TreeViewRisultati.Nodes, sw, de)
                                         Else
-                                            Not_A_Clothoid(l_indice, "." & l_inext, scs.SpiralIn, myPalette.TreeView1.Nodes, sw, de)
+                                            Not_A_Clothoid(l_indice, "." & l_inext, scs.SpiralIn, myPalette.TreeViewRisultati.Nodes, sw, de)
                                         End If
 
                                         ' Inserisce in lista il nodo master
@@ -568,14 +568,14 @@ Partial Public Class VerificaNormativa
                                 V_op = l_VelProgetto
 
                                 If tipoCalcolo <> "C" Then
-                                    nodoMaster = Verifica_Curva(l_indice, "." & l_inext, l_arco, myPalette.TreeView1.Nodes, sw, V_op, de, tipoCalcolo)
+                                    nodoMaster = Verifica_Curva(l_indice, "." & l_inext, l_arco, myPalette.TreeViewRisultati.Nodes, sw, V_op, de, tipoCalcolo)
                                     ' A spiral pair exists only in the spiral-curve-spiral shape,
                                     ' so only that shape compares entering and outgoing A.
                                     If l_ent.EntityType = AlignmentEntityType.SpiralCurveSpiral Then
                                         Check_Uso_Clotoidi(nodoMaster, scs.SpiralIn.A, scs.SpiralOut.A, sw, de)
                                     End If
                                 Else
-                                    Verifica_Curva_ciclo(l_indice, "." & l_inext, l_arco, myPalette.TreeView1.Nodes, sw, V_op, de, m_DistAsseCiglio)
+                                    Verifica_Curva_ciclo(l_indice, "." & l_inext, l_arco, myPalette.TreeViewRisultati.Nodes, sw, V_op, de, m_DistAsseCiglio)
                                 End If
 
                                 ' Inserisce in lista il nodo master
@@ -598,9 +598,9 @@ Partial Public Class VerificaNormativa
                                         Catch
                                         End Try
                                         V_op = l_VelProgetto
-                                        nodoMaster = Verifica_Clotoide(l_indice, "." & l_inext, scs.SpiralOut, V_op, myPalette.TreeView1.Nodes, sw, de)
+                                        nodoMaster = Verifica_Clotoide(l_indice, "." & l_inext, scs.SpiralOut, V_op, myPalette.TreeViewRisultati.Nodes, sw, de)
                                     Else
-                                        Not_A_Clothoid(l_indice, "." & l_inext, scs.SpiralOut, myPalette.TreeView1.Nodes, sw, de)
+                                        Not_A_Clothoid(l_indice, "." & l_inext, scs.SpiralOut, myPalette.TreeViewRisultati.Nodes, sw, de)
                                     End If
 
                                     ' Inserisce in lista il nodo master
@@ -630,9 +630,9 @@ Partial Public Class VerificaNormativa
                                     de.editabili = New Dictionary(Of String, String)
 
                                     If scsscs.Spiral1.SpiralDefinition = SpiralType.Clothoid Then
-                                        nodoMaster = Verifica_Clotoide(l_indice, "." & l_inext, scsscs.Spiral1, V_op, myPalette.TreeView1.Nodes, sw, de)
+                                        nodoMaster = Verifica_Clotoide(l_indice, "." & l_inext, scsscs.Spiral1, V_op, myPalette.TreeViewRisultati.Nodes, sw, de)
                                     Else
-                                        Not_A_Clothoid(l_indice, "." & l_inext, scsscs.Spiral1, myPalette.TreeView1.Nodes, sw, de)
+                                        Not_A_Clothoid(l_indice, "." & l_inext, scsscs.Spiral1, myPalette.TreeViewRisultati.Nodes, sw, de)
                                     End If
 
                                     m_listaDati.Add(de)
@@ -653,12 +653,12 @@ Partial Public Class VerificaNormativa
                                 V_op = l_VelProgetto
 
                                 If tipoCalcolo <> "C" Then
-                                    nodoMaster = Verifica_Curva(l_indice, "." & l_inext, l_arco, myPalette.TreeView1.Nodes, sw, V_op, de, tipoCalcolo)
+                                    nodoMaster = Verifica_Curva(l_indice, "." & l_inext, l_arco, myPalette.TreeViewRisultati.Nodes, sw, V_op, de, tipoCalcolo)
                                     ' Compares the A of the spirals on either side of the first
                                     ' curve.
                                     Check_Uso_Clotoidi(nodoMaster, scsscs.Spiral1.A, scsscs.Spiral2.A, sw, de)
                                 Else
-                                    Verifica_Curva_ciclo(l_indice, "." & l_inext, l_arco, myPalette.TreeView1.Nodes, sw, V_op, de, m_DistAsseCiglio)
+                                    Verifica_Curva_ciclo(l_indice, "." & l_inext, l_arco, myPalette.TreeViewRisultati.Nodes, sw, V_op, de, m_DistAsseCiglio)
                                 End If
 
                                 m_listaDati.Add(de)
@@ -677,9 +677,9 @@ Partial Public Class VerificaNormativa
                                         Catch
                                         End Try
                                         V_op = l_VelProgetto
-                                        nodoMaster = Verifica_Clotoide(l_indice, "." & l_inext, scsscs.Spiral2, V_op, myPalette.TreeView1.Nodes, sw, de)
+                                        nodoMaster = Verifica_Clotoide(l_indice, "." & l_inext, scsscs.Spiral2, V_op, myPalette.TreeViewRisultati.Nodes, sw, de)
                                     Else
-                                        Not_A_Clothoid(l_indice, "." & l_inext, scsscs.Spiral2, myPalette.TreeView1.Nodes, sw, de)
+                                        Not_A_Clothoid(l_indice, "." & l_inext, scsscs.Spiral2, myPalette.TreeViewRisultati.Nodes, sw, de)
                                     End If
 
                                     ' The inflection check is the ratio of the A of the spiral
@@ -719,9 +719,9 @@ Partial Public Class VerificaNormativa
                                         ' The third spiral reuses the speed computed over the
                                         ' second spiral's range; it is not recomputed for its own
                                         ' stations.
-                                        nodoMaster = Verifica_Clotoide(l_indice, "." & l_inext, scsscs.Spiral3, V_op, myPalette.TreeView1.Nodes, sw, de)
+                                        nodoMaster = Verifica_Clotoide(l_indice, "." & l_inext, scsscs.Spiral3, V_op, myPalette.TreeViewRisultati.Nodes, sw, de)
                                     Else
-                                        Not_A_Clothoid(l_indice, "." & l_inext, scsscs.Spiral3, myPalette.TreeView1.Nodes, sw, de)
+                                        Not_A_Clothoid(l_indice, "." & l_inext, scsscs.Spiral3, myPalette.TreeViewRisultati.Nodes, sw, de)
                                     End If
 
                                     m_listaDati.Add(de)
@@ -742,12 +742,12 @@ Partial Public Class VerificaNormativa
                                 V_op = l_VelProgetto
 
                                 If tipoCalcolo <> "C" Then
-                                    nodoMaster = Verifica_Curva(l_indice, "." & l_inext, l_arco, myPalette.TreeView1.Nodes, sw, V_op, de, tipoCalcolo)
+                                    nodoMaster = Verifica_Curva(l_indice, "." & l_inext, l_arco, myPalette.TreeViewRisultati.Nodes, sw, V_op, de, tipoCalcolo)
                                     ' Compares the A of the spirals on either side of the second
                                     ' curve.
                                     Check_Uso_Clotoidi(nodoMaster, scsscs.Spiral3.A, scsscs.Spiral4.A, sw, de)
                                 Else
-                                    Verifica_Curva_ciclo(l_indice, "." & l_inext, l_arco, myPalette.TreeView1.Nodes, sw, V_op, de, m_DistAsseCiglio)
+                                    Verifica_Curva_ciclo(l_indice, "." & l_inext, l_arco, myPalette.TreeViewRisultati.Nodes, sw, V_op, de, m_DistAsseCiglio)
                                 End If
 
                                 m_listaDati.Add(de)
@@ -766,9 +766,9 @@ Partial Public Class VerificaNormativa
                                         Catch
                                         End Try
                                         V_op = l_VelProgetto
-                                        nodoMaster = Verifica_Clotoide(l_indice, "." & l_inext, scsscs.Spiral4, V_op, myPalette.TreeView1.Nodes, sw, de)
+                                        nodoMaster = Verifica_Clotoide(l_indice, "." & l_inext, scsscs.Spiral4, V_op, myPalette.TreeViewRisultati.Nodes, sw, de)
                                     Else
-                                        Not_A_Clothoid(l_indice, "." & l_inext, scsscs.Spiral4, myPalette.TreeView1.Nodes, sw, de)
+                                        Not_A_Clothoid(l_indice, "." & l_inext, scsscs.Spiral4, myPalette.TreeViewRisultati.Nodes, sw, de)
                                     End If
                                 End If
 
@@ -836,13 +836,13 @@ Partial Public Class VerificaNormativa
                                         End Try
                                         V_op = l_VelProgetto
 
-                                        nodoMaster = Verifica_Clotoide(l_indice, ".1", sub_l_clot1, V_op, myPalette.TreeView1.Nodes, sw, de)
+                                        nodoMaster = Verifica_Clotoide(l_indice, ".1", sub_l_clot1, V_op, myPalette.TreeViewRisultati.Nodes, sw, de)
                                         ' The pairing check between entering and outgoing spiral
                                         ' runs only when the entering spiral is a clothoid.
                                         Check_Uso_Clotoidi(nodoMaster, sub_l_clot1.A, sub_l_clot2.A, sw, de)
 
                                     Else
-                                        Not_A_Clothoid(l_indice, ".1", sub_l_clot1, myPalette.TreeView1.Nodes, sw, de)
+                                        Not_A_Clothoid(l_indice, ".1", sub_l_clot1, myPalette.TreeViewRisultati.Nodes, sw, de)
                                     End If
 
                                     ' Inserisce in lista il nodo master
@@ -855,9 +855,9 @@ Partial Public Class VerificaNormativa
                                     de.editabili = New Dictionary(Of String, String)
 
                                     If isSTS Then
-                                        Verifica_sTs2(l_indice, ".2", sts, myPalette.TreeView1.Nodes, sw, de)
+                                        Verifica_sTs2(l_indice, ".2", sts, myPalette.TreeViewRisultati.Nodes, sw, de)
                                     Else
-                                        Verifica_sCs(l_indice, ".2", scs, myPalette.TreeView1.Nodes, sw, de)
+                                        Verifica_sCs(l_indice, ".2", scs, myPalette.TreeViewRisultati.Nodes, sw, de)
                                     End If
                                     m_listaDati.Add(de)
 
@@ -873,9 +873,9 @@ Partial Public Class VerificaNormativa
                                         Catch
                                         End Try
                                         V_op = l_VelProgetto
-                                        nodoMaster = Verifica_Clotoide(l_indice, "." & l_inextelem, sub_l_clot2, V_op, myPalette.TreeView1.Nodes, sw, de)
+                                        nodoMaster = Verifica_Clotoide(l_indice, "." & l_inextelem, sub_l_clot2, V_op, myPalette.TreeViewRisultati.Nodes, sw, de)
                                     Else
-                                        Not_A_Clothoid(l_indice, "." & l_inextelem, sub_l_clot2, myPalette.TreeView1.Nodes, sw, de)
+                                        Not_A_Clothoid(l_indice, "." & l_inextelem, sub_l_clot2, myPalette.TreeViewRisultati.Nodes, sw, de)
                                     End If
 
                                     Dim ent_next As AlignmentEntity = Nothing
@@ -884,7 +884,7 @@ Partial Public Class VerificaNormativa
                                     If l_indice + 1 < m_Alignment.Entities.Count Then
                                         ent_next = m_Alignment.Entities.GetEntityByOrder(l_indice + 1)
                                         If (ent_next.EntityType = AlignmentEntityType.Spiral Or ent_next.EntityType = AlignmentEntityType.SpiralCurveSpiral Or ent_next.EntityType = AlignmentEntityType.SpiralLineSpiral Or ent_next.EntityType = AlignmentEntityType.SpiralCurve Or ent_next.EntityType = AlignmentEntityType.Arc) And ent_next.SubEntityCount > 0 Then
-                                            If myPalette.TreeView1.Nodes.Find(l_indice + 1, False).Length() >= 1 Then
+                                            If myPalette.TreeViewRisultati.Nodes.Find(l_indice + 1, False).Length() >= 1 Then
                                                 Select Case ent_next.EntityType
                                                     ' A following spiral, or a shape that begins with
                                                     ' its entering spiral, holds that spiral at Item(0).
@@ -976,10 +976,10 @@ Partial Public Class VerificaNormativa
                                         End Try
                                         V_op = l_VelProgetto
 
-                                        nodoMaster = Verifica_Clotoide(l_indice, ".1", sub_l_clot1, V_op, myPalette.TreeView1.Nodes, sw, de)
+                                        nodoMaster = Verifica_Clotoide(l_indice, ".1", sub_l_clot1, V_op, myPalette.TreeViewRisultati.Nodes, sw, de)
 
                                     Else
-                                        Not_A_Clothoid(l_indice, ".1", sub_l_clot1, myPalette.TreeView1.Nodes, sw, de)
+                                        Not_A_Clothoid(l_indice, ".1", sub_l_clot1, myPalette.TreeViewRisultati.Nodes, sw, de)
                                     End If
 
                                     ' Inserisce in lista il nodo master
@@ -1004,10 +1004,10 @@ Partial Public Class VerificaNormativa
                                     Catch
                                     End Try
                                     V_op = l_VelProgetto
-                                    Verifica_Rettifilo(l_indice, "", l_tangente, V_op, myPalette.TreeView1.Nodes, sw, de, count_ent, tipoCalcolo)
+                                    Verifica_Rettifilo(l_indice, "", l_tangente, V_op, myPalette.TreeViewRisultati.Nodes, sw, de, count_ent, tipoCalcolo)
                                     l_rettVerificato = True
                                 Else
-                                    Verifica_sCs(l_indice, ".2", scs, myPalette.TreeView1.Nodes, sw, de)
+                                    Verifica_sCs(l_indice, ".2", scs, myPalette.TreeViewRisultati.Nodes, sw, de)
                                 End If
 
                                 If tipoCalcolo <> "C" Or l_rettVerificato Then
@@ -1028,7 +1028,7 @@ Partial Public Class VerificaNormativa
 
                                 ' Unsupported elements are keyed and tagged with the one-based
                                 ' index and get the STOP icon so they stand out in the palette.
-                                nodoMaster = myPalette.TreeView1.Nodes.Add(Convert.ToString(l_indice + 1), Convert.ToString(l_indice + 1) & l_msgTipo)
+                                nodoMaster = myPalette.TreeViewRisultati.Nodes.Add(Convert.ToString(l_indice + 1), Convert.ToString(l_indice + 1) & l_msgTipo)
                                 nodoMaster.Tag = (l_indice + 1).ToString
                                 IconaNodo(nodoMaster, "STOP")
                                 de.pos = (l_indice + 1).ToString

@@ -54,7 +54,7 @@ Partial Public Class VerificaNormativa
 
             ' Node key and tag are the 1-based position, e.g. pos 0 gives "1". The node is added
             ' at the root of the palette tree.
-            Nodo = myPalette.TreeView1.Nodes.Add(Convert.ToString(pos + 1), Convert.ToString(pos + 1) & " - Curva circolare")
+            Nodo = myPalette.TreeViewRisultati.Nodes.Add(Convert.ToString(pos + 1), Convert.ToString(pos + 1) & " - Curva circolare")
             Nodo.Tag = (pos + 1).ToString
             ' Every node starts with the OK icon. Each failed check below calls IconaNodoErrore on
             ' it, so the icon follows the checks that ran.
@@ -148,7 +148,7 @@ Partial Public Class VerificaNormativa
                                  oArc.HighestDesignSpeed & "Km/h)")
 
             Dim Nodo As TreeNode
-            Nodo = myPalette.TreeView1.Nodes.Add(Convert.ToString(pos + 1), Convert.ToString(pos + 1) & " - Curva circolare")
+            Nodo = myPalette.TreeViewRisultati.Nodes.Add(Convert.ToString(pos + 1), Convert.ToString(pos + 1) & " - Curva circolare")
             Nodo.Tag = (pos + 1).ToString
             IconaNodo(Nodo, "OK")
 
@@ -209,7 +209,7 @@ Partial Public Class VerificaNormativa
 
             ' The subelement is appended to the key, text and tag, so pos 2 with subelement "b"
             ' gives "3b" and stays apart from the plain entity key "3".
-            Nodo = myPalette.TreeView1.Nodes.Add(Convert.ToString(pos + 1) & subelement, Convert.ToString(pos + 1) & subelement & " - Curva circolare")
+            Nodo = myPalette.TreeViewRisultati.Nodes.Add(Convert.ToString(pos + 1) & subelement, Convert.ToString(pos + 1) & subelement & " - Curva circolare")
             Nodo.Tag = (pos + 1).ToString & subelement
             IconaNodo(Nodo, "OK")
 
@@ -284,7 +284,7 @@ Partial Public Class VerificaNormativa
             writer.WriteLine("       > Velocità = " & Round(speed, 2) & "Km/h)")
 
             Dim Nodo As TreeNode
-            Nodo = myPalette.TreeView1.Nodes.Add(Convert.ToString(pos + 1) & subelement, Convert.ToString(pos + 1) & subelement & " - Curva circolare")
+            Nodo = myPalette.TreeViewRisultati.Nodes.Add(Convert.ToString(pos + 1) & subelement, Convert.ToString(pos + 1) & subelement & " - Curva circolare")
             Nodo.Tag = (pos + 1).ToString & subelement
             IconaNodo(Nodo, "OK")
 

@@ -115,7 +115,7 @@ Partial Public Class VerificaNormativa
             ' This node goes to the palette tree, not to the tree argument, so myPalette must
             ' exist before this runs. Key and Tag both equal dati.pos, so the node and its dati
             ' entry can be matched.
-            Dim oNodo As TreeNode = myPalette.TreeView1.Nodes.Add(Convert.ToString(CDbl(pos) + 1) & subelement, Convert.ToString(CDbl(pos) + 1) & subelement & " - Rettifilo combinato con clotoidi")
+            Dim oNodo As TreeNode = myPalette.TreeViewRisultati.Nodes.Add(Convert.ToString(CDbl(pos) + 1) & subelement, Convert.ToString(CDbl(pos) + 1) & subelement & " - Rettifilo combinato con clotoidi")
             oNodo.Tag = (CDbl(pos) + 1).ToString & subelement
             IconaNodo(oNodo, "OK")
 
@@ -174,7 +174,7 @@ Partial Public Class VerificaNormativa
             writer.WriteLine("ID=" & CDbl(pos) + 1 & subelement & " Curva circolare combinata con clotoidi, da progressiva " & ScriviProgressiva(oArcoCircolareInterno.StartStation) &
                 " a " & ScriviProgressiva(oArcoCircolareInterno.EndStation) &
                 " [Lunghezza=" & Math.Round(length, 3) & "]")
-            oNodo = myPalette.TreeView1.Nodes.Add(Convert.ToString(CDbl(pos) + 1) & subelement, Convert.ToString(CDbl(pos) + 1) & subelement & " - Curva circolare combinata con clotoidi")
+            oNodo = myPalette.TreeViewRisultati.Nodes.Add(Convert.ToString(CDbl(pos) + 1) & subelement, Convert.ToString(CDbl(pos) + 1) & subelement & " - Curva circolare combinata con clotoidi")
             oNodo.Tag = (CDbl(pos) + 1).ToString & subelement
             IconaNodo(oNodo, "OK")
 

@@ -140,7 +140,7 @@ Partial Public Class VerificaNormativa
             Dim nodoRettifilo As TreeNode
 
             'SCRIVO SU TREEVIEW:
-            nodoRettifilo = myPalette.TreeView1.Nodes.Add(Convert.ToString(pos + 1), Convert.ToString(pos + 1) & " - Rettifilo")
+            nodoRettifilo = myPalette.TreeViewRisultati.Nodes.Add(Convert.ToString(pos + 1), Convert.ToString(pos + 1) & " - Rettifilo")
             ' The tag, the node key and dati.pos all carry the same 1-based ID.
             nodoRettifilo.Tag = (pos + 1).ToString
             'SISTEMO ICONA (INIZIALMENTE IMPOSTO OK, POI CAMBIERO' SE C'E' UN WARNING O UN ERRORE) 

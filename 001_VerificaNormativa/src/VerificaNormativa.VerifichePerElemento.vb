@@ -31,7 +31,7 @@ Partial Public Class VerificaNormativa
             writer.WriteLine("       > Velocità = " & Math.Round(speed, 2))
             ' The node is added to myPalette's tree, not to the Tree argument. Its key, Tag and
             ' dati.pos all hold the same 1-based id.
-            Dim TreeRettifilo As TreeNode = myPalette.TreeView1.Nodes.Add(Convert.ToString(pos + 1), Convert.ToString(pos + 1) & " - Rettifilo")
+            Dim TreeRettifilo As TreeNode = myPalette.TreeViewRisultati.Nodes.Add(Convert.ToString(pos + 1), Convert.ToString(pos + 1) & " - Rettifilo")
             TreeRettifilo.Tag = (pos + 1).ToString
 
             ' With tipoCalcolo "C" the node gets no initial OK icon; only error icons are set on
@@ -293,7 +293,7 @@ Partial Public Class VerificaNormativa
 
         writer.WriteLine("       > Velocità impostata = " & speed & "Km/h)")
 
-        Dim TreeClothoid As TreeNode = myPalette.TreeView1.Nodes.Add(Convert.ToString(pos + 1) & subelement, Convert.ToString(pos + 1) & subelement & " - Curva a raggio variabile")
+        Dim TreeClothoid As TreeNode = myPalette.TreeViewRisultati.Nodes.Add(Convert.ToString(pos + 1) & subelement, Convert.ToString(pos + 1) & subelement & " - Curva a raggio variabile")
         TreeClothoid.Tag = (pos + 1).ToString + subelement
         IconaNodo(TreeClothoid, "OK")
 
@@ -326,7 +326,7 @@ Partial Public Class VerificaNormativa
         writer.WriteLine()
         writer.WriteLine("ID=" & (pos + 1) & subelement & " Curva a raggio variabile - NON è una clotoide, da progressiva " & ScriviProgressiva(oSpiral.StartStation) & " a " & ScriviProgressiva(oSpiral.EndStation) & " [Lunghezza=" & Math.Round(lunghezza, 3) & "]")
         writer.WriteLine("**NO** > La curva a raggio variabile non è una clotoide!!!")
-        Dim TreeClothoid As TreeNode = myPalette.TreeView1.Nodes.Add(Convert.ToString(pos + 1) & subelement, Convert.ToString(pos + 1) & subelement & " - Curva a raggio variabile NON clotoide")
+        Dim TreeClothoid As TreeNode = myPalette.TreeViewRisultati.Nodes.Add(Convert.ToString(pos + 1) & subelement, Convert.ToString(pos + 1) & subelement & " - Curva a raggio variabile NON clotoide")
         TreeClothoid.Tag = (pos + 1).ToString + subelement
         IconaNodo(TreeClothoid, "STOP")
 
@@ -347,7 +347,7 @@ Partial Public Class VerificaNormativa
         writer.WriteLine()
         writer.WriteLine("ID=" & (pos + 1) & subelement & " Curva a raggio variabile - NON è una clotoide, da progressiva " & ScriviProgressiva(oSpiral.StartStation) & " a " & ScriviProgressiva(oSpiral.EndStation) & " [Lunghezza=" & Math.Round(lunghezza, 3) & "]")
         writer.WriteLine("**NO** > La curva a raggio variabile non è una clotoide!!!")
-        Dim TreeClothoid As TreeNode = myPalette.TreeView1.Nodes.Add(Convert.ToString(pos + 1) & subelement, Convert.ToString(pos + 1) & subelement & " - Curva a raggio variabile NON clotoide")
+        Dim TreeClothoid As TreeNode = myPalette.TreeViewRisultati.Nodes.Add(Convert.ToString(pos + 1) & subelement, Convert.ToString(pos + 1) & subelement & " - Curva a raggio variabile NON clotoide")
         TreeClothoid.Tag = (pos + 1).ToString + subelement
         IconaNodo(TreeClothoid, "STOP")
 

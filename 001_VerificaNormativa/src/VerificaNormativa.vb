@@ -437,7 +437,7 @@ Partial Public Class VerificaNormativa
       myImages.Images.Add("WARNING", GetIcon("warning.ico"))
       myImages.Images.Add("BLUE_WARNING", GetIcon("blue_warning.ico"))
       myImages.Images.Add("GREEN_WARNING", GetIcon("green_warning.ico"))
-      myPalette.TreeView1.ImageList = myImages
+      myPalette.TreeViewRisultati.ImageList = myImages
 
       ' m_Alignment must be set before this runs.
       myPalette.TextBoxNomeTracciato.Text = m_Alignment.Name
@@ -453,7 +453,7 @@ Partial Public Class VerificaNormativa
 
     Else
       ' On later calls, only the result tree is emptied so it can be refilled.
-      myPalette.TreeView1.Nodes.Clear()
+      myPalette.TreeViewRisultati.Nodes.Clear()
     End If
     ' Returns True when the palette already existed, False when it was built by this call.
     Return Paletta_Presente
@@ -487,14 +487,14 @@ Partial Public Class VerificaNormativa
       myPalette.dgVerifiche.DefaultCellStyle.ForeColor = Color.FromArgb(128, 128, 128)
       myPalette.dgVerifiche.Columns(0).DefaultCellStyle.ForeColor = Color.FromArgb(255, 255, 255)
 
-      myPalette.TreeView1.BackColor = Color.FromArgb(59, 68, 83)
-      myPalette.TreeView1.ForeColor = Color.FromArgb(255, 255, 255)
+      myPalette.TreeViewRisultati.BackColor = Color.FromArgb(59, 68, 83)
+      myPalette.TreeViewRisultati.ForeColor = Color.FromArgb(255, 255, 255)
 
-      myPalette.Label1.ForeColor = Color.FromArgb(255, 255, 255)
+      myPalette.lblTracciato.ForeColor = Color.FromArgb(255, 255, 255)
       myPalette.lblTipoEnt.ForeColor = Color.FromArgb(255, 255, 255)
-      myPalette.GroupBox1.ForeColor = Color.FromArgb(255, 255, 255)
-      myPalette.GroupBox2.ForeColor = Color.FromArgb(255, 255, 255)
-      myPalette.GroupBox3.ForeColor = Color.FromArgb(255, 255, 255)
+      myPalette.GroupBoxDatiGeometrici.ForeColor = Color.FromArgb(255, 255, 255)
+      myPalette.GroupBoxDatiEditabili.ForeColor = Color.FromArgb(255, 255, 255)
+      myPalette.GroupBoxVerifiche.ForeColor = Color.FromArgb(255, 255, 255)
       myPalette.TextBoxNomeTracciato.BackColor = Color.FromArgb(59, 68, 83)
       myPalette.TextBoxNomeTracciato.ForeColor = Color.FromArgb(255, 255, 255)
       myPalette.ButtonOpenReport.BackColor = Color.FromArgb(59, 68, 83)
@@ -516,13 +516,13 @@ Partial Public Class VerificaNormativa
       myPalette.dgVerifiche.EnableHeadersVisualStyles = False
       myPalette.dgVerifiche.ColumnHeadersDefaultCellStyle.BackColor = Color.FromArgb(240, 240, 240)
       myPalette.dgVerifiche.ColumnHeadersDefaultCellStyle.ForeColor = Color.FromArgb(0, 0, 0)
-      myPalette.TreeView1.BackColor = Color.FromArgb(255, 255, 255)
-      myPalette.TreeView1.ForeColor = Color.FromArgb(0, 0, 0)
-      myPalette.Label1.ForeColor = Color.FromArgb(0, 0, 0)
+      myPalette.TreeViewRisultati.BackColor = Color.FromArgb(255, 255, 255)
+      myPalette.TreeViewRisultati.ForeColor = Color.FromArgb(0, 0, 0)
+      myPalette.lblTracciato.ForeColor = Color.FromArgb(0, 0, 0)
       myPalette.lblTipoEnt.ForeColor = Color.FromArgb(0, 0, 0)
-      myPalette.GroupBox1.ForeColor = Color.FromArgb(0, 0, 0)
-      myPalette.GroupBox2.ForeColor = Color.FromArgb(0, 0, 0)
-      myPalette.GroupBox3.ForeColor = Color.FromArgb(0, 0, 0)
+      myPalette.GroupBoxDatiGeometrici.ForeColor = Color.FromArgb(0, 0, 0)
+      myPalette.GroupBoxDatiEditabili.ForeColor = Color.FromArgb(0, 0, 0)
+      myPalette.GroupBoxVerifiche.ForeColor = Color.FromArgb(0, 0, 0)
       myPalette.TextBoxNomeTracciato.BackColor = Color.FromArgb(255, 255, 255)
       myPalette.TextBoxNomeTracciato.ForeColor = Color.FromArgb(0, 0, 0)
       myPalette.ButtonOpenReport.BackColor = Color.FromArgb(245, 245, 245)
