@@ -24,9 +24,9 @@ Public Class FormMostraRisultatiAnalisi
         ' back when no such resource exists.
         If InStr(RTFName.ToLower, ".rtf") <= 0 Then RTFName += ".rtf"
         RTFName = VerificaNormativa.AssemblyName() + RTFName
-        Dim str As System.IO.Stream = a.GetManifestResourceStream(RTFName)
-        If Not str Is Nothing Then
-            GetRTFfile = str
+        Dim stream As System.IO.Stream = a.GetManifestResourceStream(RTFName)
+        If Not stream Is Nothing Then
+            GetRTFfile = stream
         Else
             GetRTFfile = Nothing
         End If

@@ -237,13 +237,13 @@ Partial Public Class VerificaNormativa
     ''' at least one side. Otherwise it returns False, and for arcs it also records the finding in
     ''' dati and sets the node icon.
     ''' </summary>
-    Private Function Check_Adjacent_Entity(ByVal i As Integer, ByVal Alignment As AlignmentEntityCollection, ByVal direction As Integer, ByVal Nodo As TreeNode,
+    Private Function Check_Adjacent_Entity(ByVal i As Integer, ByVal entities As AlignmentEntityCollection, ByVal direction As Integer, ByVal Nodo As TreeNode,
                                            ByVal writer As IO.StreamWriter, ByRef dati As datiEnt) As Boolean
         Const MsgErrore1 As String = "Curva circolare non preceduta/seguita da una curva a raggio variabile ma di raggio maggiore di R'"
         Const MsgErrore2 As String = "Curva circolare non preceduta/seguita da una curva a raggio variabile"
 
         Try
-            Dim currentEntity As Object = Alignment.GetEntityByOrder(i)
+            Dim currentEntity As Object = entities.GetEntityByOrder(i)
             Dim entityType As AlignmentEntityType = currentEntity.EntityType
             Dim esito As String
 
@@ -251,7 +251,7 @@ Partial Public Class VerificaNormativa
                 ' Arcs with a radius at or above m_RMax skip the neighbour check and are reported
                 ' only as a warning (MsgErrore1), and the function returns False.
                 If CType(currentEntity, AlignmentArc).Radius < m_RMax Then
-                    Dim adjacentEntity As Object = Alignment.GetEntityByOrder(i + direction)
+                    Dim adjacentEntity As Object = entities.GetEntityByOrder(i + direction)
 
                     ' Any result below 1 fails, so an unsupported compound neighbour (-1) is
                     ' treated the same as a neighbour that doesn't start with a spiral (0).
@@ -267,7 +267,7 @@ Partial Public Class VerificaNormativa
                     ' this side is recorded as an error.
                     If i = 0 Then GoTo esci
 
-                    Dim oppositeEntity As Object = Alignment.GetEntityByOrder(i - direction)
+                    Dim oppositeEntity As Object = entities.GetEntityByOrder(i - direction)
 
                     ' On this side the neighbour must end with a spiral, the part touching the arc.
                     If Not (oppositeEntity.EntityType = AlignmentEntityType.Spiral Or (oppositeEntity.SubEntityCount > 1 AndAlso oppositeEntity(oppositeEntity.SubEntityCount - 1).SubEntityType = AlignmentSubEntityType.Spiral)) Then
@@ -300,14 +300,14 @@ esci:
 
         Return False
     End Function
-    Private Function Check_Adjacent_Entity_OLD(ByVal i As Integer, ByVal Alignment As AlignmentEntityCollection, ByVal direction As Integer, ByVal Nodo As TreeNode,
+    Private Function Check_Adjacent_Entity_OLD(ByVal i As Integer, ByVal entities As AlignmentEntityCollection, ByVal direction As Integer, ByVal Nodo As TreeNode,
                                            ByVal writer As IO.StreamWriter) As Boolean
         Const MsgErrore As String = "Rettilineo non seguito da una curva a raggio variabile"
         Const MsgErrore2 As String = "Curva circolare non seguita da una curva a raggio variabile"
         Try
-            Dim currentEntity As Object = Alignment.GetEntityByOrder(i)
+            Dim currentEntity As Object = entities.GetEntityByOrder(i)
             Dim currentEntityType As AlignmentEntityType = currentEntity.EntityType
-            Dim adjacentEntity As Object = Alignment.GetEntityByOrder(i + direction)
+            Dim adjacentEntity As Object = entities.GetEntityByOrder(i + direction)
             Dim adjacentEntityType As AlignmentEntityType = adjacentEntity.EntityType
             Dim esito As String
 
