@@ -50,8 +50,8 @@ Partial Public Class VerificaNormativa
 
   ' indica la tipologia di entita' già identificata
 
-  Const N_Rettilineo_No_Curva_Prec As Int32 = 1 'indica un tratto rettilineo senza curva successiva
-  Const N_Rettilineo_No_Curva_Succ As Int32 = 2 'indica un tratto rettilineo senza curva precedente
+  Const N_Rettilineo_No_Curva_Prec As Int32 = 1 'indica un tratto rettilineo senza curva precedente
+  Const N_Rettilineo_No_Curva_Succ As Int32 = 2 'indica un tratto rettilineo senza curva successiva
   Const N_Rettilineo_No_Curva_2_Prec As Int32 = 3 'indica un tratto rettilineo senza curva al successivo +- precedente
   Const N_Rettilineo_No_Curva_2_Succ As Int32 = 4 'indica un tratto rettilineo senza curva al successivo +-  successivo
   Const N_Rettilineo_Connesso_direttamente_a_Curva As Int32 = 5
