@@ -30,8 +30,8 @@ Partial Public Class mirafen
                 ' stops at the first match even if its critical stations are missing, leaving
                 ' SpiralIn and SpiralOut at 0.
                 If Math.Abs(oc1.StartStation - oC.EndStation) < 0.1 Then
-                    Dim CSI As CANTCriticalStation = (From x As CANTCriticalStation In oc1.CANTCriticalStations Where x.StationType = StationType.NCStart).FirstOrDefault()
-                    Dim CSF As CANTCriticalStation = (From x As CANTCriticalStation In oc1.CANTCriticalStations Where x.StationType = StationType.BCEnd).FirstOrDefault()
+                    Dim CSI As CANTCriticalStation = (From x As CANTCriticalStation In oc1.CANTCriticalStations Where x.StationType = SuperelevationCriticalStationType.BeginFullCant).FirstOrDefault()
+                    Dim CSF As CANTCriticalStation = (From x As CANTCriticalStation In oc1.CANTCriticalStations Where x.StationType = SuperelevationCriticalStationType.EndLevelRail).FirstOrDefault()
                     If CSI IsNot Nothing And CSF IsNot Nothing Then
                         ' Scaled by 1000 like s below, so coefCant has to be in the same scaled
                         ' units.
@@ -63,10 +63,10 @@ Partial Public Class mirafen
                 End If
             Else
                 ' Exit spiral: the CANT curve must end within 0.1 of the spiral's start, and its
-                ' ECEnd and ECStart stations are read.
+                ' EndFullCant and BeginLevelRail stations are read.
                 If Math.Abs(oc1.EndStation - oC.StartStation) < 0.1 Then
-                    Dim CSI As CANTCriticalStation = (From x As CANTCriticalStation In oc1.CANTCriticalStations Where x.StationType = StationType.ECEnd).FirstOrDefault()
-                    Dim CSF As CANTCriticalStation = (From x As CANTCriticalStation In oc1.CANTCriticalStations Where x.StationType = StationType.ECStart).FirstOrDefault()
+                    Dim CSI As CANTCriticalStation = (From x As CANTCriticalStation In oc1.CANTCriticalStations Where x.StationType = SuperelevationCriticalStationType.EndFullCant).FirstOrDefault()
+                    Dim CSF As CANTCriticalStation = (From x As CANTCriticalStation In oc1.CANTCriticalStations Where x.StationType = SuperelevationCriticalStationType.BeginLevelRail).FirstOrDefault()
                     If CSI IsNot Nothing And CSF IsNot Nothing Then
                         SpiralIn = (CSI.AppliedCANT - CSF.AppliedCANT) * 1000
                         Dim Vk As Double = Math.Min(Math.Sqrt((CSI.AppliedCANT * 1000 + coefCant) * (oC.RadiusIn / 11.8)), Math.Sqrt((CSF.AppliedCANT * 1000 + coefCant) * (oC.RadiusOut / 11.8)))
@@ -126,10 +126,10 @@ Partial Public Class mirafen
         ' curve listed after that one is never read and CSI stays Nothing.
         For Each oc1 As DS.CANTCurve In m_Alignment.CANTCurves
             If Math.Abs(oc1.StartStation - oC.EndStation) < 0.1 Then
-                CSF = (From x As CANTCriticalStation In oc1.CANTCriticalStations Where x.StationType = StationType.NCStart).FirstOrDefault()
+                CSF = (From x As CANTCriticalStation In oc1.CANTCriticalStations Where x.StationType = SuperelevationCriticalStationType.BeginFullCant).FirstOrDefault()
                 Exit For
             ElseIf Math.Abs(oc1.EndStation - oC.StartStation) < 0.1 Then
-                CSI = (From x As CANTCriticalStation In oc1.CANTCriticalStations Where x.StationType = StationType.ECEnd).FirstOrDefault()
+                CSI = (From x As CANTCriticalStation In oc1.CANTCriticalStations Where x.StationType = SuperelevationCriticalStationType.EndFullCant).FirstOrDefault()
             End If
         Next
 
@@ -291,7 +291,7 @@ Partial Public Class mirafen
                     f.WriteLine("Nome del tracciato: " & m_Alignment.Name)
                     f.WriteLine("=============================================")
                     Dim nTratte = m_Profile.Entities.Count - 1
-                    Dim Design As AlignmentDesignSpeedCollection = m_Alignment.DesignSpeeds
+                    Dim Design As DesignSpeedCollection = m_Alignment.DesignSpeeds
 
                     m_listaDati = New List(Of datiEnt)
                     Dim Tipo As String = ReadObjectXDATA("T")

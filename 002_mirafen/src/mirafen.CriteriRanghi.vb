@@ -373,8 +373,8 @@ Partial Public Class mirafen
 				If Math.Abs(cantcurve.StartStation - oC.EndStation) < 0.1 Then
 					Dim SbarUk As Double
 
-					Dim crs1 = cantcurve.CANTCriticalStations.Where(Function(x) x.StationType = 770).FirstOrDefault
-					Dim crs2 = cantcurve.CANTCriticalStations.Where(Function(x) x.StationType = 768).FirstOrDefault
+					Dim crs1 = cantcurve.CANTCriticalStations.Where(Function(x) x.StationType = SuperelevationCriticalStationType.BeginFullCant).FirstOrDefault
+					Dim crs2 = cantcurve.CANTCriticalStations.Where(Function(x) x.StationType = SuperelevationCriticalStationType.EndLevelRail).FirstOrDefault
 
 					If crs1 IsNot Nothing And crs2 IsNot Nothing Then
 						' The cant difference is scaled by 1000, so 0.150 and 0.030 give 120.
@@ -410,8 +410,8 @@ Partial Public Class mirafen
 				If Math.Abs(cantcurve.EndStation - oC.StartStation) < 0.1 Then
 					Dim SbarUk As Double
 
-					Dim crs1 = cantcurve.CANTCriticalStations.Where(Function(x) x.StationType = 771).FirstOrDefault
-					Dim crs2 = cantcurve.CANTCriticalStations.Where(Function(x) x.StationType = 769).FirstOrDefault
+					Dim crs1 = cantcurve.CANTCriticalStations.Where(Function(x) x.StationType = SuperelevationCriticalStationType.EndFullCant).FirstOrDefault
+					Dim crs2 = cantcurve.CANTCriticalStations.Where(Function(x) x.StationType = SuperelevationCriticalStationType.BeginLevelRail).FirstOrDefault
 
 					If crs1 IsNot Nothing And crs2 IsNot Nothing Then
 						Di1 = (crs1.AppliedCANT - crs2.AppliedCANT) * 1000

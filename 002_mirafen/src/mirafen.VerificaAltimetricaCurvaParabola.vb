@@ -43,7 +43,7 @@ Partial Public Class mirafen
             'provo a recuperare l'extra superelevazione
             For Each cant As CANTCurve In m_Alignment.CANTCurves
                 If Math.Abs(cant.StartStation - oC.StartStation) < 0.1 Then
-                    Dim crCan As CANTCriticalStation = cant.CANTCriticalStations.Where(Function(x) x.StationType = 770).FirstOrDefault
+                    Dim crCan As CANTCriticalStation = cant.CANTCriticalStations.Where(Function(x) x.StationType = Autodesk.Civil.SuperelevationCriticalStationType.BeginFullCant).FirstOrDefault
                     If crCan IsNot Nothing Then
                         Dim extra As Double = crCan.AppliedCANT
                     End If
@@ -109,12 +109,12 @@ Partial Public Class mirafen
             ' Stored with one decimal, formatted with the current culture's decimal separator.
             ent.editabili.Add("Raggio", CStr(raggio.ToString("0.0")))
             'verifico raggio minimo (art.5.2.7 D.M. 05-11-2001 n.6792)
-            Dim RMin As Double = (Vmax ^ 2) * CDbl(leggeXML(xdate, "VERIFICAALTIMETRICAFERR", "Raggio_minimo_curve_altimetriche_fattore", If(oC.CurveType = 770, "dossi", "sacche")))
+            Dim RMin As Double = (Vmax ^ 2) * CDbl(leggeXML(xdate, "VERIFICAALTIMETRICAFERR", "Raggio_minimo_curve_altimetriche_fattore", If(oC.CurveType = VerticalCurveType.Crest, "dossi", "sacche")))
             ' RMin is Vmax squared times the configured factor, raised to the configured floor
-            ' when smaller; CurveType = 770 selects the "dossi" section, anything else "sacche".
+            ' when smaller; CurveType = Crest selects the "dossi" section, anything else "sacche".
             ' Example: with factor f and Vmax = 100, RMin = 10000·f unless the floor is larger.
-            If RMin < CDbl(leggeXML(xdate, "VERIFICAALTIMETRICAFERR", "Raggio_minimo_curve_altimetriche", If(oC.CurveType = 770, "dossi", "sacche"))) Then
-                RMin = CDbl(leggeXML(xdate, "VERIFICAALTIMETRICAFERR", "Raggio_minimo_curve_altimetriche", If(oC.CurveType = 770, "dossi", "sacche")))
+            If RMin < CDbl(leggeXML(xdate, "VERIFICAALTIMETRICAFERR", "Raggio_minimo_curve_altimetriche", If(oC.CurveType = VerticalCurveType.Crest, "dossi", "sacche"))) Then
+                RMin = CDbl(leggeXML(xdate, "VERIFICAALTIMETRICAFERR", "Raggio_minimo_curve_altimetriche", If(oC.CurveType = VerticalCurveType.Crest, "dossi", "sacche")))
             End If
             If raggio >= RMin Then
                 writer.WriteLine("       > Raggio del raccordo altimetrico circolare OK (maggiore di " & Math.Round(RMin, 4) & "m)")
@@ -216,7 +216,7 @@ Partial Public Class mirafen
             'provo a recuperare l'extra superelevazione
             For Each cant As CANTCurve In m_Alignment.CANTCurves
                 If Math.Abs(cant.StartStation - oC.StartStation) < 0.1 Then
-                    Dim crCan As CANTCriticalStation = cant.CANTCriticalStations.Where(Function(x) x.StationType = 770).FirstOrDefault
+                    Dim crCan As CANTCriticalStation = cant.CANTCriticalStations.Where(Function(x) x.StationType = Autodesk.Civil.SuperelevationCriticalStationType.BeginFullCant).FirstOrDefault
                     If crCan IsNot Nothing Then
                         Dim extra As Double = crCan.AppliedCANT
                     End If
@@ -270,9 +270,9 @@ Partial Public Class mirafen
 
             ent.editabili.Add("Raggio", CStr(raggio.ToString("0.0")))
             'verifico raggio minimo (art.5.2.7 D.M. 05-11-2001 n.6792)
-            Dim RMin As Double = (Vmax ^ 2) * CDbl(leggeXML(xdate, "VERIFICAALTIMETRICAFERR", "Raggio_minimo_curve_altimetriche_fattore", If(oC.CurveType = 770, "dossi", "sacche")))
-            If RMin < CDbl(leggeXML(xdate, "VERIFICAALTIMETRICAFERR", "Raggio_minimo_curve_altimetriche", If(oC.CurveType = 770, "dossi", "sacche"))) Then
-                RMin = CDbl(leggeXML(xdate, "VERIFICAALTIMETRICAFERR", "Raggio_minimo_curve_altimetriche", If(oC.CurveType = 770, "dossi", "sacche")))
+            Dim RMin As Double = (Vmax ^ 2) * CDbl(leggeXML(xdate, "VERIFICAALTIMETRICAFERR", "Raggio_minimo_curve_altimetriche_fattore", If(oC.CurveType = VerticalCurveType.Crest, "dossi", "sacche")))
+            If RMin < CDbl(leggeXML(xdate, "VERIFICAALTIMETRICAFERR", "Raggio_minimo_curve_altimetriche", If(oC.CurveType = VerticalCurveType.Crest, "dossi", "sacche"))) Then
+                RMin = CDbl(leggeXML(xdate, "VERIFICAALTIMETRICAFERR", "Raggio_minimo_curve_altimetriche", If(oC.CurveType = VerticalCurveType.Crest, "dossi", "sacche")))
             End If
             If raggio >= RMin Then
                 writer.WriteLine("       > Raggio del raccordo altimetrico parabolico OK (maggiore di " & Math.Round(RMin, 4) & "m)")

@@ -41,14 +41,6 @@ Namespace Autodesk.Civil
         EndFullCant = 771
     End Enum
 
-    ''' <summary>Not in the real API: mirafen.4 names these critical stations this way.</summary>
-    Public Enum StationType
-        BCEnd = 768
-        ECStart = 769
-        NCStart = 770
-        ECEnd = 771
-    End Enum
-
     Public Class CivilException
         Inherits SystemException
     End Class
@@ -687,15 +679,8 @@ Namespace Autodesk.Civil.DatabaseServices
         End Sub
     End Class
 
-    ''' <summary>Not in the real API: mirafen.4 declares DesignSpeeds with this type.</summary>
-    Public MustInherit Class AlignmentDesignSpeedCollection
-        Friend Sub New()
-        End Sub
-    End Class
-
     ''' <summary>The design speeds by station; a speed holds from its station to the next one.</summary>
     Public NotInheritable Class DesignSpeedCollection
-        Inherits AlignmentDesignSpeedCollection
         Implements IEnumerable(Of DesignSpeed)
 
         Friend ReadOnly Items As New List(Of DesignSpeed)
