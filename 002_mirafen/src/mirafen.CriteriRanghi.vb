@@ -7,9 +7,6 @@ Imports Autodesk.AutoCAD.DatabaseServices
 Imports Autodesk.AutoCAD.Geometry
 Imports Autodesk.Civil.ApplicationServices
 Imports Autodesk.Civil.DatabaseServices
-Imports Autodesk.Civil.at
-
-Imports AeccDbMgd
 
 Imports acad = Autodesk.AutoCAD.ApplicationServices.Application
 Imports acCore = Autodesk.AutoCAD.Internal.Utils
@@ -21,7 +18,6 @@ Imports OutCmnt = Autodesk.AutoCAD.Internal.OutputHelper
 Imports System.Runtime.InteropServices.Marshal
 Imports Autodesk.Civil
 
-Imports mirafen.funzioniSuPunti
 Imports Microsoft.VisualBasic.ApplicationServices
 Imports Microsoft.VisualBasic.Devices
 Imports System.Windows.Forms

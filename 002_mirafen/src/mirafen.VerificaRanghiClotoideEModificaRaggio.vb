@@ -6,7 +6,6 @@ Imports Autodesk.AutoCAD.Runtime
 Imports Autodesk.AutoCAD.Geometry
 Imports Autodesk.AutoCAD.Windows
 Imports Autodesk.Gis
-Imports mirafen.DBDataManager
 Imports Autodesk.Aec.Geometry
 
 Imports System
@@ -14,7 +13,6 @@ Imports System.Collections.Generic
 Imports System.Linq
 Imports System.Resources
 Imports System.Runtime.InteropServices
-Imports VB = mirafen.VB
 
 Imports System.Windows
 Imports System.Windows.Forms

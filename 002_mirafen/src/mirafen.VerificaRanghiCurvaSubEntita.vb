@@ -32,7 +32,6 @@ Imports System.Runtime.InteropServices
 Imports AecUtils = Autodesk.Civil.DatabaseServices
 
 Imports QRCoder
-Imports TESISNAMESPACE
 Partial Public Class mirafen
 
     Implements IExtensionApplication
