@@ -6,7 +6,7 @@ Public Class FormAltimetria
     Public tema As Integer = 1
 
     'Pulsante verifica
-    Private Sub Button1_Click(sender As Object, e As EventArgs) Handles btVerifica.Click
+    Private Sub btVerifica_Click(sender As Object, e As EventArgs) Handles btVerifica.Click
         ' pictureBoxProfilo.Visible is the only record that a profile diagram was picked. A combo
         ' with nothing selected returns Nothing, which Visual Basic compares equal to "", so it
         ' fails the check.
@@ -19,12 +19,12 @@ Public Class FormAltimetria
     End Sub
 
     Private Sub btProfAlt_Click(sender As Object, e As EventArgs) Handles btProfAlt.Click
-        Dim erg As New mirafen
+        Dim cmd As New mirafen
 
 
         ' A failed new selection hides the marker again, which blocks confirmation even if an
         ' earlier pick succeeded.
-        pictureBoxProfilo.Visible = erg.selDiagramma("Altimetria")
+        pictureBoxProfilo.Visible = cmd.selDiagramma("Altimetria")
     End Sub
 
     'Tema

@@ -31,7 +31,7 @@ Partial Class FormMostraRisultatiAnalisi
         Me.Label1 = New System.Windows.Forms.Label()
         Me.ButtonRefreshReport = New System.Windows.Forms.Button()
         Me.ComboTratte = New System.Windows.Forms.ComboBox()
-        Me.Label2 = New System.Windows.Forms.Label()
+        Me.lblTratte = New System.Windows.Forms.Label()
         Me.ButtonInsertTable = New System.Windows.Forms.Button()
         Me.lblTipoEnt = New System.Windows.Forms.Label()
         Me.GroupBox1 = New System.Windows.Forms.GroupBox()
@@ -131,14 +131,14 @@ Partial Class FormMostraRisultatiAnalisi
         Me.ComboTratte.Size = New System.Drawing.Size(260, 24)
         Me.ComboTratte.TabIndex = 8
         '
-        'Label2
+        'lblTratte
         '
-        Me.Label2.AutoSize = True
-        Me.Label2.Location = New System.Drawing.Point(4, 64)
-        Me.Label2.Name = "Label2"
-        Me.Label2.Size = New System.Drawing.Size(47, 20)
-        Me.Label2.TabIndex = 9
-        Me.Label2.Text = "Tratta"
+        Me.lblTratte.AutoSize = True
+        Me.lblTratte.Location = New System.Drawing.Point(4, 64)
+        Me.lblTratte.Name = "lblTratte"
+        Me.lblTratte.Size = New System.Drawing.Size(47, 20)
+        Me.lblTratte.TabIndex = 9
+        Me.lblTratte.Text = "Tratta"
         '
         'ButtonInsertTable
         '
@@ -365,7 +365,7 @@ Partial Class FormMostraRisultatiAnalisi
         Me.Controls.Add(Me.GroupBox1)
         Me.Controls.Add(Me.lblTipoEnt)
         Me.Controls.Add(Me.ButtonInsertTable)
-        Me.Controls.Add(Me.Label2)
+        Me.Controls.Add(Me.lblTratte)
         Me.Controls.Add(Me.ComboTratte)
         Me.Controls.Add(Me.ButtonRefreshReport)
         Me.Controls.Add(Me.Label1)
@@ -392,7 +392,7 @@ Partial Class FormMostraRisultatiAnalisi
     Friend WithEvents Label1 As Label
     Friend WithEvents ButtonRefreshReport As Button
     Friend WithEvents ComboTratte As ComboBox
-    Friend WithEvents Label2 As Label
+    Friend WithEvents lblTratte As Label
     Friend WithEvents ButtonInsertTable As Button
     Friend WithEvents lblTipoEnt As Label
     Friend WithEvents GroupBox1 As GroupBox

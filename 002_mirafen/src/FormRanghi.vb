@@ -6,7 +6,7 @@
     Public tema As Integer = 1
     Public trattaUnica As Boolean = False
 
-    Private Sub Button1_Click(sender As Object, e As EventArgs) Handles btVerifica.Click
+    Private Sub btVerifica_Click(sender As Object, e As EventArgs) Handles btVerifica.Click
         ' Accepts only with both combos chosen. When trattaUnica is set, the grid may hold one
         ' row, or two rows with the second one's first cell empty (the new-entry row), so at most
         ' one section is filled.
@@ -25,8 +25,8 @@
     Private velOld As Double = 0
     Private Sub lstTratte_CellEndEdit(ByVal sender As Object, ByVal e As System.Windows.Forms.DataGridViewCellEventArgs) Handles lstTratte.CellEndEdit
         If e.RowIndex < 0 Then Return
-        Dim klass As New mirafen
-        Dim NE As String = klass.ReadObjectXDATA("NE")
+        Dim cmd As New mirafen
+        Dim NE As String = cmd.ReadObjectXDATA("NE")
         If e.ColumnIndex = 1 Then 'velocità
             If lstTratte.Rows(e.RowIndex).Cells(1).Value Is Nothing Then Return
             ' A cell left without a number is cleared.
@@ -41,10 +41,10 @@
             If Not (aggiorna And (velOld <> 0 Or vel <> velOld)) Then Return
             ' Values written here do not raise CellEndEdit, so they are not checked against the
             ' rank maximums.
-            lstTratte.Rows(e.RowIndex).Cells(2).Value = vel * klass.leggeXML(NE, "VERIFICARANGHI", "Coefficienti_velocità_ranghi", "A")
-            lstTratte.Rows(e.RowIndex).Cells(3).Value = vel * klass.leggeXML(NE, "VERIFICARANGHI", "Coefficienti_velocità_ranghi", "B")
-            lstTratte.Rows(e.RowIndex).Cells(4).Value = vel * klass.leggeXML(NE, "VERIFICARANGHI", "Coefficienti_velocità_ranghi", "C")
-            lstTratte.Rows(e.RowIndex).Cells(5).Value = vel * klass.leggeXML(NE, "VERIFICARANGHI", "Coefficienti_velocità_ranghi", "P")
+            lstTratte.Rows(e.RowIndex).Cells(2).Value = vel * cmd.leggeXML(NE, "VERIFICARANGHI", "Coefficienti_velocità_ranghi", "A")
+            lstTratte.Rows(e.RowIndex).Cells(3).Value = vel * cmd.leggeXML(NE, "VERIFICARANGHI", "Coefficienti_velocità_ranghi", "B")
+            lstTratte.Rows(e.RowIndex).Cells(4).Value = vel * cmd.leggeXML(NE, "VERIFICARANGHI", "Coefficienti_velocità_ranghi", "C")
+            lstTratte.Rows(e.RowIndex).Cells(5).Value = vel * cmd.leggeXML(NE, "VERIFICARANGHI", "Coefficienti_velocità_ranghi", "P")
         ElseIf e.ColumnIndex > 1 Then
             ' Columns 2 to 5 map to ranks A, B, C, P. This must match the column order in the
             ' designer.
@@ -67,7 +67,7 @@
                 Return
             End If
             Dim vel As Double = lstTratte.Rows(e.RowIndex).Cells(e.ColumnIndex).Value
-            Dim velMax As Double = klass.leggeXML(NE, "VERIFICARANGHI", "Velocità_massima_ranghi", rango)
+            Dim velMax As Double = cmd.leggeXML(NE, "VERIFICARANGHI", "Velocità_massima_ranghi", rango)
             If vel > velMax Then
                 lstTratte.Rows(e.RowIndex).Cells(e.ColumnIndex).Value = velMax
                 MsgBox("Velocità impostata maggiore di quella massima " & velMax.ToString & " per il rango " & rango, MsgBoxStyle.Exclamation, "Verifica ranghi")

@@ -34,9 +34,9 @@ Imports System.Drawing
 
     Private Sub FormSelezioneTracciato_Load(sender As Object, e As EventArgs) Handles Me.Load
         ' imposta l'icona della finestra
-        Dim x As New mirafen
+        Dim cmd As New mirafen
         ' Replaces the designer's resource icon.
-        Me.Icon = x.GetIcon("italia.ico")
+        Me.Icon = cmd.GetIcon("italia.ico")
 
         If tema = 0 Then
 

@@ -15,7 +15,7 @@ Public Class FormTratte
     ''' Runs for btSalva. When a required field is empty, the dialog stays open and shows no
     ''' message.
     ''' </summary>
-    Private Sub Button1_Click(sender As Object, e As EventArgs) Handles btSalva.Click
+    Private Sub btSalva_Click(sender As Object, e As EventArgs) Handles btSalva.Click
 
         ' SelectedItem is an Object, so this is a late-bound string comparison in which Nothing
         ' counts as "". A combo with no selection therefore fails the check. Only emptiness is

@@ -244,7 +244,7 @@ Partial Public Class mirafen
                             ' Report type "A" hides the section and rank selectors. myPalette has
                             ' to be assigned already, as nothing here creates it.
                             myPalette.tipoReport = "A"
-                            myPalette.Label2.Visible = False
+                            myPalette.lblTratte.Visible = False
                             myPalette.ComboTratte.Visible = False
                             myPalette.lblRanghi.Visible = False
                             myPalette.ComboRanghi.Visible = False

@@ -68,7 +68,7 @@ Partial Public Class mirafen
             myPalette.TreeView1.ForeColor = Color.FromArgb(255, 255, 255)
 
             myPalette.Label1.ForeColor = Color.FromArgb(255, 255, 255)
-            myPalette.Label2.ForeColor = Color.FromArgb(255, 255, 255)
+            myPalette.lblTratte.ForeColor = Color.FromArgb(255, 255, 255)
             myPalette.lblRanghi.ForeColor = Color.FromArgb(255, 255, 255)
             myPalette.lblTipoEnt.ForeColor = Color.FromArgb(255, 255, 255)
             myPalette.GroupBox1.ForeColor = Color.FromArgb(255, 255, 255)
@@ -114,7 +114,7 @@ Partial Public Class mirafen
             myPalette.TreeView1.ForeColor = Color.FromArgb(0, 0, 0)
 
             myPalette.Label1.ForeColor = Color.FromArgb(0, 0, 0)
-            myPalette.Label2.ForeColor = Color.FromArgb(0, 0, 0)
+            myPalette.lblTratte.ForeColor = Color.FromArgb(0, 0, 0)
             myPalette.lblRanghi.ForeColor = Color.FromArgb(0, 0, 0)
             myPalette.lblTipoEnt.ForeColor = Color.FromArgb(0, 0, 0)
             myPalette.GroupBox1.ForeColor = Color.FromArgb(0, 0, 0)

@@ -476,7 +476,7 @@ Partial Public Class mirafen
                 ' solo per ferrovie:
                 myPalette.tipoReport = "F"
                 ' nasconde i control per selezionare la tipologia dell'analisi strade/ferrovie e ranghi per le verifiche strade
-                myPalette.Label2.Visible = False 'NO Strade/Ferrovie
+                myPalette.lblTratte.Visible = False 'NO Strade/Ferrovie
                 myPalette.ComboTratte.Visible = False
                 myPalette.lblRanghi.Visible = False
                 myPalette.ComboRanghi.Visible = False

@@ -244,7 +244,7 @@ Partial Public Class mirafen
 
                         ' The palette is set up for the rank report before its combos are filled.
                         myPalette.tipoReport = "R"
-                        myPalette.Label2.Visible = True
+                        myPalette.lblTratte.Visible = True
                         myPalette.ComboTratte.Visible = True
 
                         myPalette.lblRanghi.Visible = True
