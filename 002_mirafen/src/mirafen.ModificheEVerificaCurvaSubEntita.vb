@@ -101,7 +101,7 @@ Partial Public Class mirafen
         Try
             Dim lunghezza As Double = oC.EndStation - oC.StartStation
             Dim raggio As Double = oC.Radius
-            Dim filepath As String = ReadObjectXDATA("NE")
+            Dim NE As String = ReadObjectXDATA("NE")
             Dim IAmax As Double = ReadObjectXDATA("Imax")
             Dim EAmax As Double = ReadObjectXDATA("Emax")
             Dim DAmax As Double = ReadObjectXDATA("Dmax")
@@ -218,16 +218,16 @@ Partial Public Class mirafen
             ' VERIFICA LUNGHEZZA MINIMA CURVA
             '------------------------------------
             Dim LmDD As Double = 0
-            ' The divisors come from the XML file named by the NE XDATA. A zero divisor gives
+            ' The divisors come from the StandardVerifiche section chosen by NE. A zero divisor gives
             ' an infinite minimum length that always fails.
             If Vmax <= 70 Then
-                LmDD = Vmax / CDbl(leggeXML(filepath, "VERIFICAFERROVIARIA", "Lunghezza_minima_curve", "v70"))
+                LmDD = Vmax / CDbl(leggeXML(NE, "VERIFICAFERROVIARIA", "Lunghezza_minima_curve", "v70"))
                 ' Up to 70 km/h the minimum length never drops under 20 m.
                 If LmDD < 20 Then LmDD = 20
             ElseIf Vmax > 70 And Vmax <= 200 Then
-                LmDD = Vmax / CDbl(leggeXML(filepath, "VERIFICAFERROVIARIA", "Lunghezza_minima_curve", "v200"))
+                LmDD = Vmax / CDbl(leggeXML(NE, "VERIFICAFERROVIARIA", "Lunghezza_minima_curve", "v200"))
             ElseIf Vmax > 200 Then
-                LmDD = Vmax / CDbl(leggeXML(filepath, "VERIFICAFERROVIARIA", "Lunghezza_minima_curve", "v500"))
+                LmDD = Vmax / CDbl(leggeXML(NE, "VERIFICAFERROVIARIA", "Lunghezza_minima_curve", "v500"))
             End If
             If lunghezza >= LmDD Then
                 writer.WriteLine("       > Lunghezza MIN della curva OK (maggiore di " & LmDD & "m a " & Vmax & "Km/h)")

@@ -38,7 +38,7 @@ Partial Public Class mirafen
             Dim lunghezza As Double = oC.EndStation - oC.StartStation
             Dim raggio As Double = oC.Radius
             ' Settings source passed to every leggeXML lookup below.
-            Dim xdate As String = ReadObjectXDATA("NE")
+            Dim NE As String = ReadObjectXDATA("NE")
 
             'provo a recuperare l'extra superelevazione
             For Each cant As CANTCurve In m_Alignment.CANTCurves
@@ -109,12 +109,12 @@ Partial Public Class mirafen
             ' Stored with one decimal, formatted with the current culture's decimal separator.
             ent.editabili.Add("Raggio", CStr(raggio.ToString("0.0")))
             'verifico raggio minimo (art.5.2.7 D.M. 05-11-2001 n.6792)
-            Dim RMin As Double = (Vmax ^ 2) * CDbl(leggeXML(xdate, "VERIFICAALTIMETRICAFERR", "Raggio_minimo_curve_altimetriche_fattore", If(oC.CurveType = VerticalCurveType.Crest, "dossi", "sacche")))
+            Dim RMin As Double = (Vmax ^ 2) * CDbl(leggeXML(NE, "VERIFICAALTIMETRICAFERR", "Raggio_minimo_curve_altimetriche_fattore", If(oC.CurveType = VerticalCurveType.Crest, "dossi", "sacche")))
             ' RMin is Vmax squared times the configured factor, raised to the configured floor
             ' when smaller; CurveType = Crest selects the "dossi" section, anything else "sacche".
             ' Example: with factor f and Vmax = 100, RMin = 10000·f unless the floor is larger.
-            If RMin < CDbl(leggeXML(xdate, "VERIFICAALTIMETRICAFERR", "Raggio_minimo_curve_altimetriche", If(oC.CurveType = VerticalCurveType.Crest, "dossi", "sacche"))) Then
-                RMin = CDbl(leggeXML(xdate, "VERIFICAALTIMETRICAFERR", "Raggio_minimo_curve_altimetriche", If(oC.CurveType = VerticalCurveType.Crest, "dossi", "sacche")))
+            If RMin < CDbl(leggeXML(NE, "VERIFICAALTIMETRICAFERR", "Raggio_minimo_curve_altimetriche", If(oC.CurveType = VerticalCurveType.Crest, "dossi", "sacche"))) Then
+                RMin = CDbl(leggeXML(NE, "VERIFICAALTIMETRICAFERR", "Raggio_minimo_curve_altimetriche", If(oC.CurveType = VerticalCurveType.Crest, "dossi", "sacche")))
             End If
             If raggio >= RMin Then
                 writer.WriteLine("       > Raggio del raccordo altimetrico circolare OK (maggiore di " & Math.Round(RMin, 4) & "m)")
@@ -211,7 +211,7 @@ Partial Public Class mirafen
             ' A parabola's K is length per percent of grade change, so the equivalent radius is K
             ' times 100; K = 50 gives 5000 m.
             Dim raggio As Double = oC.K * 100
-            Dim xdate As String = ReadObjectXDATA("NE")
+            Dim NE As String = ReadObjectXDATA("NE")
 
             'provo a recuperare l'extra superelevazione
             For Each cant As CANTCurve In m_Alignment.CANTCurves
@@ -270,9 +270,9 @@ Partial Public Class mirafen
 
             ent.editabili.Add("Raggio", CStr(raggio.ToString("0.0")))
             'verifico raggio minimo (art.5.2.7 D.M. 05-11-2001 n.6792)
-            Dim RMin As Double = (Vmax ^ 2) * CDbl(leggeXML(xdate, "VERIFICAALTIMETRICAFERR", "Raggio_minimo_curve_altimetriche_fattore", If(oC.CurveType = VerticalCurveType.Crest, "dossi", "sacche")))
-            If RMin < CDbl(leggeXML(xdate, "VERIFICAALTIMETRICAFERR", "Raggio_minimo_curve_altimetriche", If(oC.CurveType = VerticalCurveType.Crest, "dossi", "sacche"))) Then
-                RMin = CDbl(leggeXML(xdate, "VERIFICAALTIMETRICAFERR", "Raggio_minimo_curve_altimetriche", If(oC.CurveType = VerticalCurveType.Crest, "dossi", "sacche")))
+            Dim RMin As Double = (Vmax ^ 2) * CDbl(leggeXML(NE, "VERIFICAALTIMETRICAFERR", "Raggio_minimo_curve_altimetriche_fattore", If(oC.CurveType = VerticalCurveType.Crest, "dossi", "sacche")))
+            If RMin < CDbl(leggeXML(NE, "VERIFICAALTIMETRICAFERR", "Raggio_minimo_curve_altimetriche", If(oC.CurveType = VerticalCurveType.Crest, "dossi", "sacche"))) Then
+                RMin = CDbl(leggeXML(NE, "VERIFICAALTIMETRICAFERR", "Raggio_minimo_curve_altimetriche", If(oC.CurveType = VerticalCurveType.Crest, "dossi", "sacche")))
             End If
             If raggio >= RMin Then
                 writer.WriteLine("       > Raggio del raccordo altimetrico parabolico OK (maggiore di " & Math.Round(RMin, 4) & "m)")

@@ -26,7 +26,7 @@ Partial Public Class mirafen
             Dim RaggioOut As Double = oC.RadiusOut
 
             ' This path is passed to every leggeXML call below.
-            Dim sPath As String = ReadObjectXDATA("NE")
+            Dim NE As String = ReadObjectXDATA("NE")
 
             Dim datiIn As New datiEnt
             ' All three dictionaries use Add, which throws on a repeated key. A repeated label
@@ -154,29 +154,29 @@ Partial Public Class mirafen
             ' Every limit is read from the settings file again for each spiral. Vmax up to 200
             ' reads the v200 key and higher speeds read v500.
             If Vmax <= 200 Then
-                rapporto_variazione_sopraelevazione = leggeXML(sPath, "VERIFICAFERROVIARIA", "Rapporto_variazione_sopraelevazione", "v200")
+                rapporto_variazione_sopraelevazione = leggeXML(NE, "VERIFICAFERROVIARIA", "Rapporto_variazione_sopraelevazione", "v200")
             Else
-                rapporto_variazione_sopraelevazione = leggeXML(sPath, "VERIFICAFERROVIARIA", "Rapporto_variazione_sopraelevazione", "v500")
+                rapporto_variazione_sopraelevazione = leggeXML(NE, "VERIFICAFERROVIARIA", "Rapporto_variazione_sopraelevazione", "v500")
             End If
             ' This configured limit feeds the "valore limite" length check. The file value read
             ' below feeds the "valore raccomandato" one.
-            Dim pendenza_max_raccordo_raccomandata As Double = leggeXML(sPath, "VERIFICAFERROVIARIA", "Pendenza_max_raccordo_sopraelevazione", "")
+            Dim pendenza_max_raccordo_raccomandata As Double = leggeXML(NE, "VERIFICAFERROVIARIA", "Pendenza_max_raccordo_sopraelevazione", "")
             Dim Pendenza_max_raccordo_sopraelevazione2 As Double = 0
             ' Speed bands: up to 75 reads v75, above 75 up to 100 reads v100, and anything higher
             ' reads v500.
             Select Case Vmax
                 Case Is <= 75
-                    Pendenza_max_raccordo_sopraelevazione2 = leggeXML(sPath, "VERIFICAFERROVIARIA", "Pendenza_max_raccordo_sopraelevazione2", "v75")
+                    Pendenza_max_raccordo_sopraelevazione2 = leggeXML(NE, "VERIFICAFERROVIARIA", "Pendenza_max_raccordo_sopraelevazione2", "v75")
                 Case Is <= 100
-                    Pendenza_max_raccordo_sopraelevazione2 = leggeXML(sPath, "VERIFICAFERROVIARIA", "Pendenza_max_raccordo_sopraelevazione2", "v100")
+                    Pendenza_max_raccordo_sopraelevazione2 = leggeXML(NE, "VERIFICAFERROVIARIA", "Pendenza_max_raccordo_sopraelevazione2", "v100")
                 Case Else
-                    Pendenza_max_raccordo_sopraelevazione2 = leggeXML(sPath, "VERIFICAFERROVIARIA", "Pendenza_max_raccordo_sopraelevazione2", "v500")
+                    Pendenza_max_raccordo_sopraelevazione2 = leggeXML(NE, "VERIFICAFERROVIARIA", "Pendenza_max_raccordo_sopraelevazione2", "v500")
             End Select
             Dim tassoπ As Double = 0
             If Vmax <= 200 Then
-                tassoπ = leggeXML(sPath, "VERIFICAFERROVIARIA", "Rapporto_variazione_insufficienza_sopraelevazione", "v200")
+                tassoπ = leggeXML(NE, "VERIFICAFERROVIARIA", "Rapporto_variazione_insufficienza_sopraelevazione", "v200")
             Else
-                tassoπ = leggeXML(sPath, "VERIFICAFERROVIARIA", "Rapporto_variazione_insufficienza_sopraelevazione", "v500")
+                tassoπ = leggeXML(NE, "VERIFICAFERROVIARIA", "Rapporto_variazione_insufficienza_sopraelevazione", "v500")
             End If
 
             ' The editable length keeps one decimal, while the report and verifiche use four.
@@ -223,9 +223,9 @@ Partial Public Class mirafen
             End If
             Dim rollio As Double = 0
             If Vmax <= 200 Then
-                rollio = leggeXML(sPath, "VERIFICAFERROVIARIA", "Rollio", "v200")
+                rollio = leggeXML(NE, "VERIFICAFERROVIARIA", "Rollio", "v200")
             Else
-                rollio = leggeXML(sPath, "VERIFICAFERROVIARIA", "Rollio", "v500")
+                rollio = leggeXML(NE, "VERIFICAFERROVIARIA", "Rollio", "v500")
             End If
             If ω <= rollio Then
                 writer.WriteLine("       > Rollio OK (minore di " & Math.Round(rollio, 4) & "rad/s)")
@@ -249,11 +249,11 @@ Partial Public Class mirafen
             Dim pendenza2 As Double = 0
             Select Case Vmax
                 Case Is <= 75
-                    pendenza2 = leggeXML(sPath, "VERIFICAFERROVIARIA", "Pendenza_max_raccordo_sopraelevazione2", "v75")
+                    pendenza2 = leggeXML(NE, "VERIFICAFERROVIARIA", "Pendenza_max_raccordo_sopraelevazione2", "v75")
                 Case Is <= 100
-                    pendenza2 = leggeXML(sPath, "VERIFICAFERROVIARIA", "Pendenza_max_raccordo_sopraelevazione2", "v100")
+                    pendenza2 = leggeXML(NE, "VERIFICAFERROVIARIA", "Pendenza_max_raccordo_sopraelevazione2", "v100")
                 Case Else
-                    pendenza2 = leggeXML(sPath, "VERIFICAFERROVIARIA", "Pendenza_max_raccordo_sopraelevazione2", "v500")
+                    pendenza2 = leggeXML(NE, "VERIFICAFERROVIARIA", "Pendenza_max_raccordo_sopraelevazione2", "v500")
             End Select
             If P <= pendenza2 Then
                 writer.WriteLine("       > Pendenza del raccordo di sopraelevazione - valore raccomandato OK (minore di " & Math.Round(pendenza2, 0) & "mm/m)")
@@ -265,9 +265,9 @@ Partial Public Class mirafen
             End If
             Dim contraccolpo As Double = 0
             If Vmax <= 200 Then
-                contraccolpo = leggeXML(sPath, "VERIFICAFERROVIARIA", "Contraccolpo", "v200")
+                contraccolpo = leggeXML(NE, "VERIFICAFERROVIARIA", "Contraccolpo", "v200")
             Else
-                contraccolpo = leggeXML(sPath, "VERIFICAFERROVIARIA", "Contraccolpo", "v500")
+                contraccolpo = leggeXML(NE, "VERIFICAFERROVIARIA", "Contraccolpo", "v500")
             End If
             If Ψ <= contraccolpo Then
                 writer.WriteLine("       > Contraccolpo Ψ OK (minore di " & Math.Round(contraccolpo, 4) & "m/s2)")

@@ -30,7 +30,7 @@ Partial Public Class mirafen
             Dim OUT1 As Double = oC.RadiusOut
 
             ' Every limit below is read from this string through leggeXML.
-            Dim strA As String = ReadObjectXDATA("NE")
+            Dim NE As String = ReadObjectXDATA("NE")
             Dim datoStazione As New datiEnt
 
             ' Each key below is added once. A repeated Add would throw, and the Catch would drop
@@ -170,13 +170,13 @@ Partial Public Class mirafen
             Dim rapSop As Double = 0.0
             ' A Vmax of exactly 200 still uses the v200 limit.
             If Vmax <= 200 Then
-                rapSop = leggeXML(strA, "VERIFICAFERROVIARIA", "Rapporto_variazione_sopraelevazione", "v200")
+                rapSop = leggeXML(NE, "VERIFICAFERROVIARIA", "Rapporto_variazione_sopraelevazione", "v200")
             Else
-                rapSop = leggeXML(strA, "VERIFICAFERROVIARIA", "Rapporto_variazione_sopraelevazione", "v500")
+                rapSop = leggeXML(NE, "VERIFICAFERROVIARIA", "Rapporto_variazione_sopraelevazione", "v500")
             End If
 
             'pendenza massima del raccordo di sopraelevazione nel tratto
-            Dim pendVal As Double = leggeXML(strA, "VERIFICAFERROVIARIA", "Pendenza_max_raccordo_sopraelevazione", "")
+            Dim pendVal As Double = leggeXML(NE, "VERIFICAFERROVIARIA", "Pendenza_max_raccordo_sopraelevazione", "")
 
             'pendenza massima del raccordo di sopraelevazione nel tratto
             Dim pend2 As Double = 0.0
@@ -184,19 +184,19 @@ Partial Public Class mirafen
             ' higher takes v500.
             Select Case Vmax
                 Case Is <= 75
-                    pend2 = leggeXML(strA, "VERIFICAFERROVIARIA", "Pendenza_max_raccordo_sopraelevazione2", "v75")
+                    pend2 = leggeXML(NE, "VERIFICAFERROVIARIA", "Pendenza_max_raccordo_sopraelevazione2", "v75")
                 Case Is <= 100
-                    pend2 = leggeXML(strA, "VERIFICAFERROVIARIA", "Pendenza_max_raccordo_sopraelevazione2", "v100")
+                    pend2 = leggeXML(NE, "VERIFICAFERROVIARIA", "Pendenza_max_raccordo_sopraelevazione2", "v100")
                 Case Else
-                    pend2 = leggeXML(strA, "VERIFICAFERROVIARIA", "Pendenza_max_raccordo_sopraelevazione2", "v500")
+                    pend2 = leggeXML(NE, "VERIFICAFERROVIARIA", "Pendenza_max_raccordo_sopraelevazione2", "v500")
             End Select
 
             'variazione dell'insufficienza di sopraelevazione dI/dt
             Dim varInsuff As Double = 0.0
             If Vmax <= 200 Then
-                varInsuff = leggeXML(strA, "VERIFICAFERROVIARIA", "Rapporto_variazione_insufficienza_sopraelevazione", "v200")
+                varInsuff = leggeXML(NE, "VERIFICAFERROVIARIA", "Rapporto_variazione_insufficienza_sopraelevazione", "v200")
             Else
-                varInsuff = leggeXML(strA, "VERIFICAFERROVIARIA", "Rapporto_variazione_insufficienza_sopraelevazione", "v500")
+                varInsuff = leggeXML(NE, "VERIFICAFERROVIARIA", "Rapporto_variazione_insufficienza_sopraelevazione", "v500")
             End If
 
             'lunghezza minore minimo
@@ -253,9 +253,9 @@ Partial Public Class mirafen
             'rollio
             Dim rollVal As Double = 0.0
             If Vmax <= 200 Then
-                rollVal = leggeXML(strA, "VERIFICAFERROVIARIA", "Rollio", "v200")
+                rollVal = leggeXML(NE, "VERIFICAFERROVIARIA", "Rollio", "v200")
             Else
-                rollVal = leggeXML(strA, "VERIFICAFERROVIARIA", "Rollio", "v500")
+                rollVal = leggeXML(NE, "VERIFICAFERROVIARIA", "Rollio", "v500")
             End If
             If (rollio <= rollVal) Then
                 writer.WriteLine("       > Rollio OK (minore di " & Math.Round(rollVal, 4) & "rad/s)")
@@ -284,11 +284,11 @@ Partial Public Class mirafen
             Dim pend3 As Double = 0.0
             Select Case Vmax
                 Case Is <= 75
-                    pend3 = leggeXML(strA, "VERIFICAFERROVIARIA", "Pendenza_max_raccordo_sopraelevazione2", "v75")
+                    pend3 = leggeXML(NE, "VERIFICAFERROVIARIA", "Pendenza_max_raccordo_sopraelevazione2", "v75")
                 Case Is <= 100
-                    pend3 = leggeXML(strA, "VERIFICAFERROVIARIA", "Pendenza_max_raccordo_sopraelevazione2", "v100")
+                    pend3 = leggeXML(NE, "VERIFICAFERROVIARIA", "Pendenza_max_raccordo_sopraelevazione2", "v100")
                 Case Else
-                    pend3 = leggeXML(strA, "VERIFICAFERROVIARIA", "Pendenza_max_raccordo_sopraelevazione2", "v500")
+                    pend3 = leggeXML(NE, "VERIFICAFERROVIARIA", "Pendenza_max_raccordo_sopraelevazione2", "v500")
             End Select
             If (pendenzaRacc <= pend3) Then
                 writer.WriteLine("       > Pendenza del raccordo di sopraelevazione - valore raccomandato OK (minore di " & Math.Round(pend3, 0) & "mm/m)")
@@ -302,9 +302,9 @@ Partial Public Class mirafen
             'contraccolpo
             Dim contraccolpoVal As Double = 0.0
             If Vmax <= 200 Then
-                contraccolpoVal = leggeXML(strA, "VERIFICAFERROVIARIA", "Contraccolpo", "v200")
+                contraccolpoVal = leggeXML(NE, "VERIFICAFERROVIARIA", "Contraccolpo", "v200")
             Else
-                contraccolpoVal = leggeXML(strA, "VERIFICAFERROVIARIA", "Contraccolpo", "v500")
+                contraccolpoVal = leggeXML(NE, "VERIFICAFERROVIARIA", "Contraccolpo", "v500")
             End If
             If (contraccolpo <= contraccolpoVal) Then
                 writer.WriteLine("       > Contraccolpo Ψ OK (minore di " & Math.Round(contraccolpoVal, 4) & "m/s2)")

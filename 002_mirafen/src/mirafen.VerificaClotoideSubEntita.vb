@@ -39,7 +39,7 @@ Partial Public Class mirafen
             Dim lunghSpirale As Double = oC.EndStation - oC.StartStation
             Dim Raggioiniziale As Double = oC.RadiusIn
             Dim Raggiofinale As Double = oC.RadiusOut
-            Dim strXmlFile As String = ReadObjectXDATA("NE")
+            Dim NE As String = ReadObjectXDATA("NE")
             Dim oDati As New datiEnt()
             ' Each dictionary key is added once with a fixed string. A repeated Add would throw,
             ' and the catch would report the error.
@@ -177,28 +177,28 @@ Partial Public Class mirafen
             ' Exactly 200 km/h still uses the v200 limit. Every later ≤200/else choice follows the
             ' same split.
             If Vmax <= 200 Then
-                MaxRapVarSopraElevazione = leggeXML(strXmlFile, "VERIFICAFERROVIARIA", "Rapporto_variazione_sopraelevazione", "v200")
+                MaxRapVarSopraElevazione = leggeXML(NE, "VERIFICAFERROVIARIA", "Rapporto_variazione_sopraelevazione", "v200")
             Else
-                MaxRapVarSopraElevazione = leggeXML(strXmlFile, "VERIFICAFERROVIARIA", "Rapporto_variazione_sopraelevazione", "v500")
+                MaxRapVarSopraElevazione = leggeXML(NE, "VERIFICAFERROVIARIA", "Rapporto_variazione_sopraelevazione", "v500")
             End If
-            Dim MaxRampenadelRard As Double = leggeXML(strXmlFile, "VERIFICAFERROVIARIA", "Pendenza_max_raccordo_sopraelevazione", "")
+            Dim MaxRampenadelRard As Double = leggeXML(NE, "VERIFICAFERROVIARIA", "Pendenza_max_raccordo_sopraelevazione", "")
             Dim Pendenzadelraccordomax As Double = 0
 
             ' First match wins, so the bands are V≤75, 75<V≤100 and V>100. Reordering the cases
             ' would change which limit applies.
             Select Case Vmax
                 Case Is <= 75
-                    Pendenzadelraccordomax = leggeXML(strXmlFile, "VERIFICAFERROVIARIA", "Pendenza_max_raccordo_sopraelevazione2", "v75")
+                    Pendenzadelraccordomax = leggeXML(NE, "VERIFICAFERROVIARIA", "Pendenza_max_raccordo_sopraelevazione2", "v75")
                 Case Is <= 100
-                    Pendenzadelraccordomax = leggeXML(strXmlFile, "VERIFICAFERROVIARIA", "Pendenza_max_raccordo_sopraelevazione2", "v100")
+                    Pendenzadelraccordomax = leggeXML(NE, "VERIFICAFERROVIARIA", "Pendenza_max_raccordo_sopraelevazione2", "v100")
                 Case Else
-                    Pendenzadelraccordomax = leggeXML(strXmlFile, "VERIFICAFERROVIARIA", "Pendenza_max_raccordo_sopraelevazione2", "v500")
+                    Pendenzadelraccordomax = leggeXML(NE, "VERIFICAFERROVIARIA", "Pendenza_max_raccordo_sopraelevazione2", "v500")
             End Select
             Dim RapVarInsSopraElevazione As Double = 0
             If Vmax <= 200 Then
-                RapVarInsSopraElevazione = leggeXML(strXmlFile, "VERIFICAFERROVIARIA", "Rapporto_variazione_insufficienza_sopraelevazione", "v200")
+                RapVarInsSopraElevazione = leggeXML(NE, "VERIFICAFERROVIARIA", "Rapporto_variazione_insufficienza_sopraelevazione", "v200")
             Else
-                RapVarInsSopraElevazione = leggeXML(strXmlFile, "VERIFICAFERROVIARIA", "Rapporto_variazione_insufficienza_sopraelevazione", "v500")
+                RapVarInsSopraElevazione = leggeXML(NE, "VERIFICAFERROVIARIA", "Rapporto_variazione_insufficienza_sopraelevazione", "v500")
             End If
 
             ' The "0.0" format follows the current culture's decimal separator.
@@ -256,9 +256,9 @@ Partial Public Class mirafen
 
             Dim MaxRollio As Double = 0
             If Vmax <= 200 Then
-                MaxRollio = leggeXML(strXmlFile, "VERIFICAFERROVIARIA", "Rollio", "v200")
+                MaxRollio = leggeXML(NE, "VERIFICAFERROVIARIA", "Rollio", "v200")
             Else
-                MaxRollio = leggeXML(strXmlFile, "VERIFICAFERROVIARIA", "Rollio", "v500")
+                MaxRollio = leggeXML(NE, "VERIFICAFERROVIARIA", "Rollio", "v500")
             End If
             If dRollio <= MaxRollio Then
                 writer.WriteLine("       > Rollio OK (minore di " & CStr(Math.Round(MaxRollio, 4)) & "rad/s)")
@@ -288,11 +288,11 @@ Partial Public Class mirafen
 
             Select Case Vmax
                 Case Is <= 75
-                    Pendenzadelraccordomax2 = leggeXML(strXmlFile, "VERIFICAFERROVIARIA", "Pendenza_max_raccordo_sopraelevazione2", "v75")
+                    Pendenzadelraccordomax2 = leggeXML(NE, "VERIFICAFERROVIARIA", "Pendenza_max_raccordo_sopraelevazione2", "v75")
                 Case Is <= 100
-                    Pendenzadelraccordomax2 = leggeXML(strXmlFile, "VERIFICAFERROVIARIA", "Pendenza_max_raccordo_sopraelevazione2", "v100")
+                    Pendenzadelraccordomax2 = leggeXML(NE, "VERIFICAFERROVIARIA", "Pendenza_max_raccordo_sopraelevazione2", "v100")
                 Case Else
-                    Pendenzadelraccordomax2 = leggeXML(strXmlFile, "VERIFICAFERROVIARIA", "Pendenza_max_raccordo_sopraelevazione2", "v500")
+                    Pendenzadelraccordomax2 = leggeXML(NE, "VERIFICAFERROVIARIA", "Pendenza_max_raccordo_sopraelevazione2", "v500")
             End Select
             If dPendenzaRaccordo <= Pendenzadelraccordomax2 Then
                 writer.WriteLine("       > Pendenza del raccordo di sopraelevazione - valore raccomandato OK (minore di " & CStr(Math.Round(Pendenzadelraccordomax2, 0)) & "mm/m)")
@@ -305,9 +305,9 @@ Partial Public Class mirafen
 
             Dim MaxContraccolpo As Double = 0
             If Vmax <= 200 Then
-                MaxContraccolpo = leggeXML(strXmlFile, "VERIFICAFERROVIARIA", "Contraccolpo", "v200")
+                MaxContraccolpo = leggeXML(NE, "VERIFICAFERROVIARIA", "Contraccolpo", "v200")
             Else
-                MaxContraccolpo = leggeXML(strXmlFile, "VERIFICAFERROVIARIA", "Contraccolpo", "v500")
+                MaxContraccolpo = leggeXML(NE, "VERIFICAFERROVIARIA", "Contraccolpo", "v500")
             End If
             If dContraccolpo <= MaxContraccolpo Then
                 writer.WriteLine("       > Contraccolpo Ψ OK (minore di " & CStr(Math.Round(MaxContraccolpo, 4)) & "m/s2)")

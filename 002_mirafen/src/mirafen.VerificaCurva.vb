@@ -31,7 +31,7 @@ Partial Public Class mirafen
             ' The norms file path and the Imax, Emax and Dmax limits come from the drawing's
             ' XDATA. Imax, Emax and Dmax are converted from String to Double when assigned, so a
             ' non-numeric value throws and ends this curve's check.
-            Dim path2xmlnorme As String = ReadObjectXDATA("NE")
+            Dim NE As String = ReadObjectXDATA("NE")
             Dim Imax As Double = ReadObjectXDATA("Imax")
             Dim Emax As Double = ReadObjectXDATA("Emax")
             Dim Dmax As Double = ReadObjectXDATA("Dmax")
@@ -127,14 +127,14 @@ Partial Public Class mirafen
             ' The bands are Vmax <= 70, 70 < Vmax <= 200 and Vmax > 200. Each divides Vmax by a
             ' divisor read from the norms file, and only the lowest band has a 20 m floor.
             If Vmax <= 70 Then
-                lungiezzaMINCurva = Vmax / leggeXML(path2xmlnorme, "VERIFICAFERROVIARIA", "Lunghezza_minima_curve", "v70")
+                lungiezzaMINCurva = Vmax / leggeXML(NE, "VERIFICAFERROVIARIA", "Lunghezza_minima_curve", "v70")
                 If lungiezzaMINCurva < 20 Then
                     lungiezzaMINCurva = 20
                 End If
             ElseIf Vmax > 70 And Vmax <= 200 Then
-                lungiezzaMINCurva = Vmax / leggeXML(path2xmlnorme, "VERIFICAFERROVIARIA", "Lunghezza_minima_curve", "v200")
+                lungiezzaMINCurva = Vmax / leggeXML(NE, "VERIFICAFERROVIARIA", "Lunghezza_minima_curve", "v200")
             ElseIf Vmax > 200 Then
-                lungiezzaMINCurva = Vmax / leggeXML(path2xmlnorme, "VERIFICAFERROVIARIA", "Lunghezza_minima_curve", "v500")
+                lungiezzaMINCurva = Vmax / leggeXML(NE, "VERIFICAFERROVIARIA", "Lunghezza_minima_curve", "v500")
             End If
 
             If (lunghezza >= lungiezzaMINCurva) Then

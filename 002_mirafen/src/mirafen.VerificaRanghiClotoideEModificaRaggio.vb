@@ -57,7 +57,7 @@ Partial Public Class mirafen
             Dim NomiParametri() As String = datiT.Split({","c}, StringSplitOptions.None)
 
             ' Selects the project whose settings leggeXML reads below.
-            Dim ProgettoSel As String = ReadObjectXDATA("NE")
+            Dim NE As String = ReadObjectXDATA("NE")
 
             Dim DeltaD As Double = 0
             Dim Deltai As Double = 0
@@ -216,19 +216,19 @@ Partial Public Class mirafen
 
                     ' CDbl throws on an empty or non-numeric setting. The record is then not
                     ' stored, but the tree node and the report lines already written remain.
-                    Dim rapVarLunDD As Double = CDbl(leggeXML(ProgettoSel, "VERIFICARANGHI", "Rapporto_variazione_sopraelevazione_ranghi", nomerango))
-                    Dim pendenzaMaxSoprRacc As Double = CDbl(leggeXML(ProgettoSel, "VERIFICAFERROVIARIA", "Pendenza_max_raccordo_sopraelevazione", ""))
+                    Dim rapVarLunDD As Double = CDbl(leggeXML(NE, "VERIFICARANGHI", "Rapporto_variazione_sopraelevazione_ranghi", nomerango))
+                    Dim pendenzaMaxSoprRacc As Double = CDbl(leggeXML(NE, "VERIFICAFERROVIARIA", "Pendenza_max_raccordo_sopraelevazione", ""))
                     Dim pendenzaMaxSoprRacc2 As Double = 0
                     ' Speeds up to 75 use v75, up to 100 use v100, and anything higher uses v500.
                     ' The same choice is repeated below for pendRaccVerif2, so both give the same
                     ' value.
                     Select Case V
-                        Case <= 75 : pendenzaMaxSoprRacc2 = CDbl(leggeXML(ProgettoSel, "VERIFICAFERROVIARIA", "Pendenza_max_raccordo_sopraelevazione2", "v75"))
-                        Case <= 100 : pendenzaMaxSoprRacc2 = CDbl(leggeXML(ProgettoSel, "VERIFICAFERROVIARIA", "Pendenza_max_raccordo_sopraelevazione2", "v100"))
-                        Case Else : pendenzaMaxSoprRacc2 = CDbl(leggeXML(ProgettoSel, "VERIFICAFERROVIARIA", "Pendenza_max_raccordo_sopraelevazione2", "v500"))
+                        Case <= 75 : pendenzaMaxSoprRacc2 = CDbl(leggeXML(NE, "VERIFICAFERROVIARIA", "Pendenza_max_raccordo_sopraelevazione2", "v75"))
+                        Case <= 100 : pendenzaMaxSoprRacc2 = CDbl(leggeXML(NE, "VERIFICAFERROVIARIA", "Pendenza_max_raccordo_sopraelevazione2", "v100"))
+                        Case Else : pendenzaMaxSoprRacc2 = CDbl(leggeXML(NE, "VERIFICAFERROVIARIA", "Pendenza_max_raccordo_sopraelevazione2", "v500"))
                     End Select
 
-                    Dim RapVarInsufSop As Double = CDbl(leggeXML(ProgettoSel, "VERIFICARANGHI", "Rapporto_variazione_insufficienza_sopraelevazione_ranghi", nomerango))
+                    Dim RapVarInsufSop As Double = CDbl(leggeXML(NE, "VERIFICARANGHI", "Rapporto_variazione_insufficienza_sopraelevazione_ranghi", nomerango))
                     SingoloEL.editabili.Add("Lunghezza", lP.ToString("0.0"))
 
                     ' By operator precedence this is V * DeltaD / (3.6 * limit). Example: V = 90,
@@ -279,7 +279,7 @@ Partial Public Class mirafen
                         IconaNodoErrore(nodo1, "STOP")
                     End If
 
-                    Dim rollVerif As Double = CDbl(leggeXML(ProgettoSel, "VERIFICARANGHI", "Rollio_ranghi", nomerango))
+                    Dim rollVerif As Double = CDbl(leggeXML(NE, "VERIFICARANGHI", "Rollio_ranghi", nomerango))
                     If Rollio <= rollVerif Then
                         writer.WriteLine("       > Rollio OK (minore di " & Math.Round(rollVerif, 4).ToString & "rad/s)")
                         SingoloEL.verifiche.Add("Rollio", New List(Of String) From {"OK", Math.Round(Rollio, 4).ToString & "rad/s", "", Math.Round(rollVerif, 4).ToString & "rad/s"})
@@ -303,9 +303,9 @@ Partial Public Class mirafen
 
                     Dim pendRaccVerif2 As Double = 0
                     Select Case V
-                        Case <= 75 : pendRaccVerif2 = CDbl(leggeXML(ProgettoSel, "VERIFICAFERROVIARIA", "Pendenza_max_raccordo_sopraelevazione2", "v75"))
-                        Case <= 100 : pendRaccVerif2 = CDbl(leggeXML(ProgettoSel, "VERIFICAFERROVIARIA", "Pendenza_max_raccordo_sopraelevazione2", "v100"))
-                        Case Else : pendRaccVerif2 = CDbl(leggeXML(ProgettoSel, "VERIFICAFERROVIARIA", "Pendenza_max_raccordo_sopraelevazione2", "v500"))
+                        Case <= 75 : pendRaccVerif2 = CDbl(leggeXML(NE, "VERIFICAFERROVIARIA", "Pendenza_max_raccordo_sopraelevazione2", "v75"))
+                        Case <= 100 : pendRaccVerif2 = CDbl(leggeXML(NE, "VERIFICAFERROVIARIA", "Pendenza_max_raccordo_sopraelevazione2", "v100"))
+                        Case Else : pendRaccVerif2 = CDbl(leggeXML(NE, "VERIFICAFERROVIARIA", "Pendenza_max_raccordo_sopraelevazione2", "v500"))
                     End Select
 
                     If Pendenza <= pendRaccVerif2 Then
@@ -317,7 +317,7 @@ Partial Public Class mirafen
                         IconaNodoErrore(nodo1, "STOP")
                     End If
 
-                    Dim contVerif As Double = CDbl(leggeXML(ProgettoSel, "VERIFICARANGHI", "Contraccolpo_ranghi", nomerango))
+                    Dim contVerif As Double = CDbl(leggeXML(NE, "VERIFICARANGHI", "Contraccolpo_ranghi", nomerango))
                     If contraccolpo <= contVerif Then
                         writer.WriteLine("       > Contraccolpo Ψ OK (minore di " & Math.Round(contVerif, 4).ToString & "m/s2)")
                         SingoloEL.verifiche.Add("Contraccolpo", New List(Of String) From {"OK", Math.Round(contraccolpo, 4).ToString & "m/s2", "", Math.Round(contVerif, 4).ToString & "m/s2"})

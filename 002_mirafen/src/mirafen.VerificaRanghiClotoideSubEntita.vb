@@ -37,7 +37,7 @@ Partial Public Class mirafen
             ' Empty fields are kept, so positions stay aligned with nomiRanghi. The header lines
             ' need at least four fields; fewer ends the method before any rank is checked.
             Dim c() As String = datiT.Split({","c}, StringSplitOptions.None)
-            Dim targa As String = ReadObjectXDATA("NE")
+            Dim NE As String = ReadObjectXDATA("NE")
 
             Dim varSopra As Double = 0
             Dim varInsSopra As Double = 0
@@ -203,22 +203,22 @@ Partial Public Class mirafen
 
                     ' Rank limits are looked up by rank name; the absolute ramp-slope limit on the
                     ' next line has no rank key and applies to every rank.
-                    Dim pendRaccSopr_cambRampLong As Double = CDbl(leggeXML(targa, "VERIFICARANGHI", "Rapporto_variazione_sopraelevazione_ranghi", sel))
-                    Dim pendRaccSopr_Limite As Double = CDbl(leggeXML(targa, "VERIFICAFERROVIARIA", "Pendenza_max_raccordo_sopraelevazione", ""))
+                    Dim pendRaccSopr_cambRampLong As Double = CDbl(leggeXML(NE, "VERIFICARANGHI", "Rapporto_variazione_sopraelevazione_ranghi", sel))
+                    Dim pendRaccSopr_Limite As Double = CDbl(leggeXML(NE, "VERIFICAFERROVIARIA", "Pendenza_max_raccordo_sopraelevazione", ""))
                     Dim pendRaccSopr_Raccom As Double = 0
 
                     ' Speed bands for the recommended slope: up to 75 km/h reads v75, up to 100
                     ' reads v100, anything faster reads v500. So 80 km/h uses v100.
                     Select Case velModello
                         Case Is <= 75
-                            pendRaccSopr_Raccom = CDbl(leggeXML(targa, "VERIFICAFERROVIARIA", "Pendenza_max_raccordo_sopraelevazione2", "v75"))
+                            pendRaccSopr_Raccom = CDbl(leggeXML(NE, "VERIFICAFERROVIARIA", "Pendenza_max_raccordo_sopraelevazione2", "v75"))
                         Case Is <= 100
-                            pendRaccSopr_Raccom = CDbl(leggeXML(targa, "VERIFICAFERROVIARIA", "Pendenza_max_raccordo_sopraelevazione2", "v100"))
+                            pendRaccSopr_Raccom = CDbl(leggeXML(NE, "VERIFICAFERROVIARIA", "Pendenza_max_raccordo_sopraelevazione2", "v100"))
                         Case Else
-                            pendRaccSopr_Raccom = CDbl(leggeXML(targa, "VERIFICAFERROVIARIA", "Pendenza_max_raccordo_sopraelevazione2", "v500"))
+                            pendRaccSopr_Raccom = CDbl(leggeXML(NE, "VERIFICAFERROVIARIA", "Pendenza_max_raccordo_sopraelevazione2", "v500"))
                     End Select
 
-                    Dim pendRaccIn_cambRampLong As Double = CDbl(leggeXML(targa, "VERIFICARANGHI", "Rapporto_variazione_insufficienza_sopraelevazione_ranghi", sel))
+                    Dim pendRaccIn_cambRampLong As Double = CDbl(leggeXML(NE, "VERIFICARANGHI", "Rapporto_variazione_insufficienza_sopraelevazione_ranghi", sel))
 
                     datoEnt.editabili.Add("Lunghezza", lunghezza.ToString("0.0"))
 
@@ -272,7 +272,7 @@ Partial Public Class mirafen
                         IconaNodoErrore(newNode1, "STOP")
                     End If
 
-                    Dim rollRoad As Double = CDbl(leggeXML(targa, "VERIFICARANGHI", "Rollio_ranghi", sel))
+                    Dim rollRoad As Double = CDbl(leggeXML(NE, "VERIFICARANGHI", "Rollio_ranghi", sel))
                     If rollio <= rollRoad Then
                         writer.WriteLine("       > Rollio OK (minore di " + Math.Round(rollRoad, 4).ToString + "rad/s)")
                         ' Limit checks store status, value, an empty slot and the limit, which
@@ -304,11 +304,11 @@ Partial Public Class mirafen
 
                     Select Case velModello
                         Case Is <= 75
-                            valoreRacc = CDbl(leggeXML(targa, "VERIFICAFERROVIARIA", "Pendenza_max_raccordo_sopraelevazione2", "v75"))
+                            valoreRacc = CDbl(leggeXML(NE, "VERIFICAFERROVIARIA", "Pendenza_max_raccordo_sopraelevazione2", "v75"))
                         Case Is <= 100
-                            valoreRacc = CDbl(leggeXML(targa, "VERIFICAFERROVIARIA", "Pendenza_max_raccordo_sopraelevazione2", "v100"))
+                            valoreRacc = CDbl(leggeXML(NE, "VERIFICAFERROVIARIA", "Pendenza_max_raccordo_sopraelevazione2", "v100"))
                         Case Else
-                            valoreRacc = CDbl(leggeXML(targa, "VERIFICAFERROVIARIA", "Pendenza_max_raccordo_sopraelevazione2", "v500"))
+                            valoreRacc = CDbl(leggeXML(NE, "VERIFICAFERROVIARIA", "Pendenza_max_raccordo_sopraelevazione2", "v500"))
                     End Select
 
 
@@ -322,7 +322,7 @@ Partial Public Class mirafen
                         IconaNodoErrore(newNode1, "STOP")
                     End If
 
-                    Dim contraccoloImpostato As Double = CDbl(leggeXML(targa, "VERIFICARANGHI", "Contraccolpo_ranghi", sel))
+                    Dim contraccoloImpostato As Double = CDbl(leggeXML(NE, "VERIFICARANGHI", "Contraccolpo_ranghi", sel))
                     If contraccolpo <= contraccoloImpostato Then
                         writer.WriteLine("       > Contraccolpo Ψ OK (minore di " + Math.Round(contraccoloImpostato, 4).ToString + "m/s2)")
                         datoEnt.verifiche.Add("Contraccolpo", New List(Of String)({"OK", Math.Round(contraccolpo, 4).ToString + "m/s2", "", Math.Round(contraccoloImpostato, 4).ToString + "m/s2"}))

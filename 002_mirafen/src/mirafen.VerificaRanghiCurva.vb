@@ -33,14 +33,14 @@ Partial Public Class mirafen
         Dim nodoalignment As TreeNode = Nothing
         Try
             Dim Arc_Lunghezza, Arc_Raggio, A, B, C, P, sopraelevazione As Double
-            Dim chiaveArchivio As String
+            Dim NE As String
 
             ' The length is taken as the station difference along the alignment.
             Arc_Lunghezza = oC.EndStation - oC.StartStation
             Arc_Raggio = oC.Radius
             Dim values As String() = datiT.Split(",")
 
-            chiaveArchivio = ReadObjectXDATA("NE")
+            NE = ReadObjectXDATA("NE")
 
             Dim Emax, Dmax, Vmin, Vmax As Double
 
@@ -113,7 +113,7 @@ Partial Public Class mirafen
                     Vd = vi
                     'Legge i dati di verifica
                     Dim Gamma_max As Double 'Insufficienza di sopraelevazione massima
-                    Gamma_max = CDbl(leggeXML(chiaveArchivio, "VERIFICARANGHI", "Insufficienza_sopraelevazione_ranghi", rango))
+                    Gamma_max = CDbl(leggeXML(NE, "VERIFICARANGHI", "Insufficienza_sopraelevazione_ranghi", rango))
                     writer.WriteLine("Parametri Cinematici")
                     oTemp.progressive.Add("Sopraelevazione", Math.Round(sopraelevazione, 0) & "mm")
                     writer.WriteLine("       > Sopraelevazione = " & Math.Round(sopraelevazione, 0) & "mm")
@@ -184,14 +184,14 @@ Partial Public Class mirafen
                     ' Speed bands: 70 km/h falls in the first band and 200 km/h in the second.
                     ' Only the first band has a 20 m floor.
                     If vi <= 70 Then
-                        Lunghezza_min = vi / CDbl(leggeXML(chiaveArchivio, "VERIFICAFERROVIARIA", "Lunghezza_minima_curve", ("v70")))
+                        Lunghezza_min = vi / CDbl(leggeXML(NE, "VERIFICAFERROVIARIA", "Lunghezza_minima_curve", ("v70")))
                         ' For example, vi=60 with a divisor of 4 gives 15 m, which is raised to 20
                         ' m.
                         If Lunghezza_min < 20 Then Lunghezza_min = 20
                     ElseIf vi > 70 And vi <= 200 Then
-                        Lunghezza_min = vi / CDbl(leggeXML(chiaveArchivio, "VERIFICAFERROVIARIA", "Lunghezza_minima_curve", ("v200")))
+                        Lunghezza_min = vi / CDbl(leggeXML(NE, "VERIFICAFERROVIARIA", "Lunghezza_minima_curve", ("v200")))
                     ElseIf vi > 200 Then
-                        Lunghezza_min = vi / CDbl(leggeXML(chiaveArchivio, "VERIFICAFERROVIARIA", "Lunghezza_minima_curve", ("v500")))
+                        Lunghezza_min = vi / CDbl(leggeXML(NE, "VERIFICAFERROVIARIA", "Lunghezza_minima_curve", ("v500")))
                     End If
 
                     If Arc_Lunghezza >= Lunghezza_min Then
@@ -228,7 +228,7 @@ Partial Public Class mirafen
 
                     'Accelerazione massima non compensata
                     Dim Accelerazione_max As Double
-                    Accelerazione_max = CDbl(leggeXML(chiaveArchivio, "VERIFICARANGHI", "Accelerazione_non_compensata_ranghi", rango))
+                    Accelerazione_max = CDbl(leggeXML(NE, "VERIFICARANGHI", "Accelerazione_non_compensata_ranghi", rango))
                     If Accelerazione_non_compesata <= Accelerazione_max Then
                         writer.WriteLine("       > Accelerazione massima non compensata OK (minore di " & Accelerazione_max & "m/s2)")
                         oTemp.verifiche.Add("Accelerazione massima non compensata", New List(Of String) From {"OK", Accelerazione_non_compesata & "m/s2", "", Accelerazione_max & "m/s2"})

@@ -197,7 +197,7 @@ Partial Public Class mirafen
 
             If m_Alignment IsNot Nothing Then
                 Dim tipoStrada As String = ReadObjectXDATA("T")
-                Dim numeroEstremi As String = ReadObjectXDATA("NE")
+                Dim NE As String = ReadObjectXDATA("NE")
                 Dim VMin_Extraurb As String = ReadObjectXDATA("Vmin")
                 Dim VMax_Extraurb As String = ReadObjectXDATA("Vmax")
 
@@ -209,7 +209,7 @@ Partial Public Class mirafen
                     ' A stored value is preselected only when one exists. Otherwise the combo
                     ' keeps its default.
                     If tipoStrada <> "" Then fForm.cmbTipo.SelectedItem = tipoStrada
-                    If numeroEstremi <> "" Then fForm.cmbNE.SelectedItem = numeroEstremi
+                    If NE <> "" Then fForm.cmbNE.SelectedItem = NE
 
                     ' The alignment is read again in a transaction of its own, since the one of the
                     ' choice has ended.
