@@ -13,9 +13,9 @@ Partial Public Class mirafen
     Implements IExtensionApplication
 
     Function calcolaVmax(ByVal oC As DS.AlignmentSubEntitySpiral, ByVal speedFiancata As Double, ByVal coef As Double, ByVal DI As String, ByVal posIF As String, ByVal dati As String) As Double
-        Dim lengthVC As Double = oC.Length
-        Dim SpiralIn As Double = 0.0
-        Dim SpiralOut As Double = 0.0
+        Dim lC As Double = oC.Length
+        Dim Di1 As Double = 0.0
+        Dim Delta_i As Double = 0.0
         Dim p() As String
         ' dati needs at least four comma-separated fields or the indexing throws. Each field is
         ' converted to Double with the current culture, so a decimal comma would split a value.
@@ -28,35 +28,35 @@ Partial Public Class mirafen
             If posIF = "i" Then
                 ' Entry spiral: the CANT curve must start within 0.1 of the spiral's end. The loop
                 ' stops at the first match even if its critical stations are missing, leaving
-                ' SpiralIn and SpiralOut at 0.
+                ' Di1 and Delta_i at 0.
                 If Math.Abs(oc1.StartStation - oC.EndStation) < 0.1 Then
                     Dim CSI As CANTCriticalStation = (From x As CANTCriticalStation In oc1.CANTCriticalStations Where x.StationType = SuperelevationCriticalStationType.BeginFullCant).FirstOrDefault()
                     Dim CSF As CANTCriticalStation = (From x As CANTCriticalStation In oc1.CANTCriticalStations Where x.StationType = SuperelevationCriticalStationType.EndLevelRail).FirstOrDefault()
                     If CSI IsNot Nothing And CSF IsNot Nothing Then
                         ' Scaled by 1000 like s below, so coefCant has to be in the same scaled
                         ' units.
-                        SpiralIn = (CSI.AppliedCANT - CSF.AppliedCANT) * 1000
+                        Di1 = (CSI.AppliedCANT - CSF.AppliedCANT) * 1000
                         ' One speed for both ends: the highest that keeps the cant deficiency
                         ' within coefCant on each finite radius (CSF lies at the spiral's start,
                         ' CSI at its end); e.g. s=100, coefCant=92, R=1000 gives ≈127.56.
                         Dim Vk As Double = Math.Min(Math.Sqrt((CSF.AppliedCANT * 1000 + coefCant) * (oC.RadiusIn / 11.8)), Math.Sqrt((CSI.AppliedCANT * 1000 + coefCant) * (oC.RadiusOut / 11.8)))
                         Dim R1 As Double = oC.RadiusIn
-                        Dim V1 As Double = 0.0
+                        Dim sfI As Double = 0.0
                         If Not Double.IsInfinity(R1) Then
                             Dim s As Double = CSF.AppliedCANT * 1000
-                            ' The cant deficiency at that speed. An infinite radius leaves V1 at 0.
-                            V1 = (11.8 * (Math.Pow(Vk, 2) / R1)) - s
+                            ' The cant deficiency at that speed. An infinite radius leaves sfI at 0.
+                            sfI = (11.8 * (Math.Pow(Vk, 2) / R1)) - s
                         End If
                         Dim R2 As Double = oC.RadiusOut
-                        Dim V2 As Double = 0.0
+                        Dim sfF As Double = 0.0
                         If Not Double.IsInfinity(R2) Then
                             Dim s As Double = CSI.AppliedCANT * 1000
-                            V2 = (11.8 * (Math.Pow(Vk, 2) / R2)) - s
+                            sfF = (11.8 * (Math.Pow(Vk, 2) / R2)) - s
                         End If
 
-                        ' SpiralOut is coefCant when one radius is infinite, and the change of
+                        ' Delta_i is coefCant when one radius is infinite, and the change of
                         ' deficiency between the two arcs when both are finite.
-                        SpiralOut = Math.Abs(V1 - V2)
+                        Delta_i = Math.Abs(sfI - sfF)
 
                     End If
                     Exit For
@@ -68,22 +68,22 @@ Partial Public Class mirafen
                     Dim CSI As CANTCriticalStation = (From x As CANTCriticalStation In oc1.CANTCriticalStations Where x.StationType = SuperelevationCriticalStationType.EndFullCant).FirstOrDefault()
                     Dim CSF As CANTCriticalStation = (From x As CANTCriticalStation In oc1.CANTCriticalStations Where x.StationType = SuperelevationCriticalStationType.BeginLevelRail).FirstOrDefault()
                     If CSI IsNot Nothing And CSF IsNot Nothing Then
-                        SpiralIn = (CSI.AppliedCANT - CSF.AppliedCANT) * 1000
+                        Di1 = (CSI.AppliedCANT - CSF.AppliedCANT) * 1000
                         Dim Vk As Double = Math.Min(Math.Sqrt((CSI.AppliedCANT * 1000 + coefCant) * (oC.RadiusIn / 11.8)), Math.Sqrt((CSF.AppliedCANT * 1000 + coefCant) * (oC.RadiusOut / 11.8)))
                         Dim R1 As Double = oC.RadiusIn
-                        Dim V1 As Double = 0.0
+                        Dim sfI As Double = 0.0
                         If Not Double.IsInfinity(R1) Then
                             Dim s As Double = CSI.AppliedCANT * 1000
-                            V1 = (11.8 * (Math.Pow(Vk, 2) / R1)) - s
+                            sfI = (11.8 * (Math.Pow(Vk, 2) / R1)) - s
                         End If
                         Dim R2 As Double = oC.RadiusOut
-                        Dim V2 As Double = 0.0
+                        Dim sfF As Double = 0.0
                         If Not Double.IsInfinity(R2) Then
                             Dim s As Double = CSF.AppliedCANT * 1000
-                            V2 = (11.8 * (Math.Pow(Vk, 2) / R2)) - s
+                            sfF = (11.8 * (Math.Pow(Vk, 2) / R2)) - s
                         End If
 
-                        SpiralOut = Math.Abs(V1 - V2)
+                        Delta_i = Math.Abs(sfI - sfF)
 
                     End If
                     Exit For
@@ -91,26 +91,26 @@ Partial Public Class mirafen
             End If
         Next
 
-        Dim vSpiralOut As Double = 0
+        Dim Vx As Double = 0
         If DI = "I" Then
-            ' 3.6 turns m/s into km/h; e.g. coef=55, length 100, SpiralOut 92 gives
-            ' 55*3.6*100/92≈215.2. A SpiralOut of 0 gives infinity rather than an exception, since
+            ' 3.6 turns m/s into km/h; e.g. coef=55, length 100, Delta_i 92 gives
+            ' 55*3.6*100/92≈215.2. A Delta_i of 0 gives infinity rather than an exception, since
             ' these are Doubles.
-            vSpiralOut = coef * 3.6 * lengthVC * (1 / SpiralOut)
+            Vx = coef * 3.6 * lC * (1 / Delta_i)
         Else
-            ' Same as coef*length/SpiralIn; e.g. coef=200, length 120, SpiralIn 80 gives 300. A
-            ' negative SpiralIn gives a negative speed.
-            vSpiralOut = coef / (SpiralIn / lengthVC)
+            ' Same as coef*length/Di1; e.g. coef=200, length 120, Di1 80 gives 300. A
+            ' negative Di1 gives a negative speed.
+            Vx = coef / (Di1 / lC)
         End If
-        Return vSpiralOut
+        Return Vx
 
     End Function
 
     Function calcolaVmaxM(ByVal oC As DS.AlignmentSubEntitySpiral, ByVal speedFiancata As Double, ByVal coef As Double, ByVal DI As String, ByVal dati As String) As Double
 
-        Dim lengthVC As Double = oC.Length
-        Dim SpiralIn As Double = 0.0
-        Dim SpiralOut As Double = 0.0
+        Dim lC As Double = oC.Length
+        Dim Di1 As Double = 0.0
+        Dim Delta_i As Double = 0.0
         Dim p() As String
         p = dati.Split(",")
         Dim Ve As Double = p(0)
@@ -133,37 +133,37 @@ Partial Public Class mirafen
             End If
         Next
 
-        ' Both stations are needed; otherwise SpiralIn and SpiralOut stay 0 and the divisions
+        ' Both stations are needed; otherwise Di1 and Delta_i stay 0 and the divisions
         ' below get a zero divisor.
         If CSI IsNot Nothing And CSF IsNot Nothing Then
-            SpiralIn = (CSI.AppliedCANT - CSF.AppliedCANT) * 1000
+            Di1 = (CSI.AppliedCANT - CSF.AppliedCANT) * 1000
             ' One speed for both arcs, the lower of their two maximum speeds.
             Dim Vk As Double = Math.Min(Math.Sqrt((CSI.AppliedCANT * 1000 + coefCant) * (oC.RadiusIn / 11.8)), Math.Sqrt((CSF.AppliedCANT * 1000 + coefCant) * (oC.RadiusOut / 11.8)))
             Dim R1 As Double = oC.RadiusIn
-            Dim V1 As Double = 0.0
+            Dim sfI As Double = 0.0
             If Not Double.IsInfinity(R1) Then
                 Dim s As Double = CSI.AppliedCANT * 1000
-                V1 = (11.8 * (Math.Pow(Vk, 2) / R1)) - s
+                sfI = (11.8 * (Math.Pow(Vk, 2) / R1)) - s
             End If
 
             Dim R2 As Double = oC.RadiusOut
-            Dim V2 As Double = 0.0
+            Dim sfF As Double = 0.0
             If Not Double.IsInfinity(R2) Then
                 Dim s As Double = CSF.AppliedCANT * 1000
-                V2 = (11.8 * (Math.Pow(Vk, 2) / R2)) - s
+                sfF = (11.8 * (Math.Pow(Vk, 2) / R2)) - s
             End If
 
-            SpiralOut = Math.Abs(V1 - V2)
+            Delta_i = Math.Abs(sfI - sfF)
         End If
 
 
-        Dim vSpiralOut As Double = 0
+        Dim Vx As Double = 0
         If DI = "I" Then
-            vSpiralOut = coef * 3.6 * lengthVC * (1 / SpiralOut)
+            Vx = coef * 3.6 * lC * (1 / Delta_i)
         Else
-            vSpiralOut = coef / (SpiralIn / lengthVC)
+            Vx = coef / (Di1 / lC)
         End If
-        Return vSpiralOut
+        Return Vx
     End Function
 
     <CommandMethod("VerificaAltimetricaFerr")>
