@@ -25,7 +25,7 @@ Partial Public Class mirafen
             Dim RaggioIn As Double = oC.RadiusIn
             Dim RaggioOut As Double = oC.RadiusOut
 
-            ' This path is passed to every leggeXML call below.
+            ' NE is passed to every leggeXML call below.
             Dim NE As String = ReadObjectXDATA("NE")
 
             Dim datiIn As New datiEnt
@@ -37,7 +37,7 @@ Partial Public Class mirafen
 
             Dim ΔD As Double = 0.0
             Dim ΔI As Double = 0.0
-            Dim C As Double = 0.0
+            Dim Raggio As Double = 0.0
             ' m_Alignment must be set before this runs, or this line throws and the catch reports
             ' the error. The 0.1 is the station tolerance for matching a critical station
             ' to each end of the spiral.
@@ -51,40 +51,40 @@ Partial Public Class mirafen
                     ΔD = Math.Abs(FirstCriticalStation.AppliedCANT - SecondCriticalStation.AppliedCANT) * 1000
                     ' In the "i" case the reported radius is RadiusOut. In the other branch it is
                     ' RadiusIn. ΔD and ΔI are computed the same way in both branches.
-                    C = oC.RadiusOut
-                    Dim R0 As Double = FirstCriticalStation.AppliedCANT
+                    Raggio = oC.RadiusOut
+                    Dim D As Double = FirstCriticalStation.AppliedCANT
                     Dim Ri As Double = oC.RadiusIn
                     Dim Iup_max As Double = 0
                     ' An infinite radius (a tangent end) leaves this term at 0. Worked example:
                     ' Vmax 100, Ri 1000, applied cant 0.08 gives 11.8 * 10000 / 1000 - 80 = 38.
                     If Not Double.IsInfinity(Ri) Then
-                        Dim RaggioCant_0 As Double = FirstCriticalStation.AppliedCANT * 1000
-                        Iup_max = (11.8 * (Math.Pow(Vmax, 2) / Ri)) - RaggioCant_0
+                        Dim Cant_0 As Double = FirstCriticalStation.AppliedCANT * 1000
+                        Iup_max = (11.8 * (Math.Pow(Vmax, 2) / Ri)) - Cant_0
                     End If
                     Dim R As Double = oC.RadiusOut
                     Dim Idwn_max As Double = 0
                     If Not Double.IsInfinity(R) Then
-                        Dim RaggioCant_1 As Double = SecondCriticalStation.AppliedCANT * 1000
-                        Idwn_max = (11.8 * (Math.Pow(Vmax, 2) / R)) - RaggioCant_1
+                        Dim Cant_1 As Double = SecondCriticalStation.AppliedCANT * 1000
+                        Idwn_max = (11.8 * (Math.Pow(Vmax, 2) / R)) - Cant_1
                     End If
                     ΔI = Math.Abs(Iup_max - Idwn_max)
                 End If
             Else
                 If FirstCriticalStation IsNot Nothing And SecondCriticalStation IsNot Nothing Then
                     ΔD = Math.Abs(FirstCriticalStation.AppliedCANT - SecondCriticalStation.AppliedCANT) * 1000
-                    C = oC.RadiusIn
-                    Dim R0 As Double = FirstCriticalStation.AppliedCANT
+                    Raggio = oC.RadiusIn
+                    Dim D As Double = FirstCriticalStation.AppliedCANT
                     Dim Ri As Double = oC.RadiusIn
                     Dim Iup_max As Double = 0
                     If Not Double.IsInfinity(Ri) Then
-                        Dim RaggioCant_0 As Double = FirstCriticalStation.AppliedCANT * 1000
-                        Iup_max = (11.8 * (Math.Pow(Vmax, 2) / Ri)) - RaggioCant_0
+                        Dim Cant_0 As Double = FirstCriticalStation.AppliedCANT * 1000
+                        Iup_max = (11.8 * (Math.Pow(Vmax, 2) / Ri)) - Cant_0
                     End If
                     Dim R As Double = oC.RadiusOut
                     Dim Idwn_max As Double = 0
                     If Not Double.IsInfinity(R) Then
-                        Dim RaggioCant_1 As Double = SecondCriticalStation.AppliedCANT * 1000
-                        Idwn_max = (11.8 * (Math.Pow(Vmax, 2) / R)) - RaggioCant_1
+                        Dim Cant_1 As Double = SecondCriticalStation.AppliedCANT * 1000
+                        Idwn_max = (11.8 * (Math.Pow(Vmax, 2) / R)) - Cant_1
                     End If
                     ΔI = Math.Abs(Iup_max - Idwn_max)
                 End If
@@ -92,7 +92,7 @@ Partial Public Class mirafen
             writer.WriteLine()
             writer.WriteLine("ID=" & pos + 1 & " Curva a raggio variabile" & ", da progressiva " & ScriviProgressiva(oC.StartStation) & " a " & ScriviProgressiva(oC.EndStation) & " [" & _
                                                                              "Lunghezza=" & Math.Round(Lunghezza, 4) & "m" & ", " & _
-                                                                             "Raggio=" & Math.Round(C, 4) & "m" & ", " & _
+                                                                             "Raggio=" & Math.Round(Raggio, 4) & "m" & ", " & _
                                                                              "Variazione sopraelevazione=" & Math.Round(ΔD, 0) & "mm" & "]")
             writer.WriteLine("       > VMax = " & Math.Round(Vmax, 2) & "Km/h")
             writer.WriteLine("       > VMin = " & Math.Round(Vmin, 2) & "Km/h")
@@ -112,7 +112,7 @@ Partial Public Class mirafen
             datiIn.progressive.Add("Vmax", Math.Round(Vmax, 2) & "Km/h")
             datiIn.progressive.Add("VMin", Math.Round(Vmin, 2) & "Km/h")
             datiIn.progressive.Add("Lunghezza", Math.Round(Lunghezza, 4) & "m")
-            datiIn.progressive.Add("Raggio", Math.Round(C, 4) & "m")
+            datiIn.progressive.Add("Raggio", Math.Round(Raggio, 4) & "m")
 
             ScriviPuntoInizialeFinale(oC.StartPoint, oC.EndPoint, datiIn.progressive, writer)
 
@@ -160,7 +160,7 @@ Partial Public Class mirafen
             End If
             ' This configured limit feeds the "valore limite" length check. The file value read
             ' below feeds the "valore raccomandato" one.
-            Dim pendenza_max_raccordo_raccomandata As Double = leggeXML(NE, "VERIFICAFERROVIARIA", "Pendenza_max_raccordo_sopraelevazione", "")
+            Dim pendenza_max_raccordo_limite As Double = leggeXML(NE, "VERIFICAFERROVIARIA", "Pendenza_max_raccordo_sopraelevazione", "")
             Dim Pendenza_max_raccordo_sopraelevazione2 As Double = 0
             ' Speed bands: up to 75 reads v75, above 75 up to 100 reads v100, and anything higher
             ' reads v500.
@@ -172,11 +172,11 @@ Partial Public Class mirafen
                 Case Else
                     Pendenza_max_raccordo_sopraelevazione2 = leggeXML(NE, "VERIFICAFERROVIARIA", "Pendenza_max_raccordo_sopraelevazione2", "v500")
             End Select
-            Dim tassoπ As Double = 0
+            Dim tassoMaxI As Double = 0
             If Vmax <= 200 Then
-                tassoπ = leggeXML(NE, "VERIFICAFERROVIARIA", "Rapporto_variazione_insufficienza_sopraelevazione", "v200")
+                tassoMaxI = leggeXML(NE, "VERIFICAFERROVIARIA", "Rapporto_variazione_insufficienza_sopraelevazione", "v200")
             Else
-                tassoπ = leggeXML(NE, "VERIFICAFERROVIARIA", "Rapporto_variazione_insufficienza_sopraelevazione", "v500")
+                tassoMaxI = leggeXML(NE, "VERIFICAFERROVIARIA", "Rapporto_variazione_insufficienza_sopraelevazione", "v500")
             End If
 
             ' The editable length keeps one decimal, while the report and verifiche use four.
@@ -194,7 +194,7 @@ Partial Public Class mirafen
                 datiIn.verifiche.Add("Lunghezza in funzione del rapporto di variazione della sopraelevazione", New List(Of String) From {"KO", Math.Round(Lunghezza, 4) & "m", Math.Round(L_min_variazione_sopraelevazione, 4) & "m"})
                 IconaNodoErrore(cNodo, "STOP")
             End If
-            Dim L_min_pendenza_raccordo_limite As Double = (ΔD) * (pendenza_max_raccordo_raccomandata ^ -1)
+            Dim L_min_pendenza_raccordo_limite As Double = (ΔD) * (pendenza_max_raccordo_limite ^ -1)
             If Lunghezza >= L_min_pendenza_raccordo_limite Then
                 writer.WriteLine("       > Lunghezza in funzione della pendenza del raccordo (valore limite) OK (lunghezza maggiore di " & Math.Round(L_min_pendenza_raccordo_limite, 4) & "m)")
                 datiIn.verifiche.Add("Lunghezza in funzione della pendenza del raccordo (valore limite)", New List(Of String) From {"OK", Math.Round(Lunghezza, 4) & "m", Math.Round(L_min_pendenza_raccordo_limite, 4) & "m"})
@@ -212,7 +212,7 @@ Partial Public Class mirafen
                 datiIn.verifiche.Add("Lunghezza in funzione della pendenza del raccordo (valore raccomandato)", New List(Of String) From {"KO", Math.Round(Lunghezza, 4) & "m", Math.Round(L_min_pendenza_raccordo_raccomandata, 4) & "m"})
                 IconaNodoErrore(cNodo, "STOP")
             End If
-            Dim L_min_variazione_insufficienza_sopraelevazione As Double = ((Vmax * ΔI) / 3.6) * (tassoπ ^ -1)
+            Dim L_min_variazione_insufficienza_sopraelevazione As Double = ((Vmax * ΔI) / 3.6) * (tassoMaxI ^ -1)
             If Lunghezza >= L_min_variazione_insufficienza_sopraelevazione Then
                 writer.WriteLine("       > Lunghezza in funzione del rapporto di variazione dell'insufficienza di sopraelevazione OK (lunghezza maggiore di " & Math.Round(L_min_variazione_insufficienza_sopraelevazione, 4) & "m)")
                 datiIn.verifiche.Add("Lunghezza in funzione del rapporto di variazione dell'insufficienza di sopraelevazione", New List(Of String) From {"OK", Math.Round(Lunghezza, 4) & "m", Math.Round(L_min_variazione_insufficienza_sopraelevazione, 4) & "m"})
@@ -237,7 +237,7 @@ Partial Public Class mirafen
                 datiIn.verifiche.Add("Rollio", New List(Of String) From {"KO", Math.Round(ω, 4) & "rad/s", "", Math.Round(rollio, 4) & "rad/s"})
                 IconaNodoErrore(cNodo, "STOP")
             End If
-            Dim pendenza As Double = pendenza_max_raccordo_raccomandata
+            Dim pendenza As Double = pendenza_max_raccordo_limite
             If P <= pendenza Then
                 writer.WriteLine("       > Pendenza del raccordo di sopraelevazione - valore limite OK (minore di " & Math.Round(pendenza, 0) & "mm/m)")
                 datiIn.verifiche.Add("Pendenza del raccordo di sopraelevazione - valore limite", New List(Of String) From {"OK", Math.Round(P, 0) & "mm/m", "", Math.Round(pendenza, 0) & "mm/m"})

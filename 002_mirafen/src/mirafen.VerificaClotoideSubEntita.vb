@@ -164,13 +164,13 @@ Partial Public Class mirafen
 
             writer.WriteLine("       > Pendenza del raccordo dD/dL = " & CStr(Math.Round(dPendenzaRaccordo, 0)) & "mm/m")
             ' Example: ΔD=100 mm, V=100, L=80 gives 10000/288 ≈ 34.7 mm/s.
-            Dim dvaraZ As Double = dVarSopraelevazione * Vmax / (3.6 * lunghSpirale)
-            oDati.progressive.Add("Rapporto di variazione di sopraelevazione dD/dt", CStr(Math.Round(dvaraZ, 0)) & "mm/s")
-            writer.WriteLine("       > Rapporto di variazione di sopraelevazione dD/dt = " & CStr(Math.Round(dvaraZ, 0)) & "mm/s")
+            Dim dRapVarSopraelevazione As Double = dVarSopraelevazione * Vmax / (3.6 * lunghSpirale)
+            oDati.progressive.Add("Rapporto di variazione di sopraelevazione dD/dt", CStr(Math.Round(dRapVarSopraelevazione, 0)) & "mm/s")
+            writer.WriteLine("       > Rapporto di variazione di sopraelevazione dD/dt = " & CStr(Math.Round(dRapVarSopraelevazione, 0)) & "mm/s")
 
-            Dim dvariaAlpha As Double = dVarInsufficienzaSopraelevazione * Vmax / (3.6 * lunghSpirale)
-            oDati.progressive.Add("Rapporto di variazione dell'insufficienza di sopraelevazione dI/dt", CStr(Math.Round(dvariaAlpha, 0)) & "mm/s")
-            writer.WriteLine("       > Rapporto di variazione dell'insufficienza di sopraelevazione dI/dt = " & CStr(Math.Round(dvariaAlpha, 0)) & "mm/s")
+            Dim dRapVarInsufficienza As Double = dVarInsufficienzaSopraelevazione * Vmax / (3.6 * lunghSpirale)
+            oDati.progressive.Add("Rapporto di variazione dell'insufficienza di sopraelevazione dI/dt", CStr(Math.Round(dRapVarInsufficienza, 0)) & "mm/s")
+            writer.WriteLine("       > Rapporto di variazione dell'insufficienza di sopraelevazione dI/dt = " & CStr(Math.Round(dRapVarInsufficienza, 0)) & "mm/s")
             writer.WriteLine("Verifica Normativa")
 
             Dim MaxRapVarSopraElevazione As Double = 0
@@ -181,7 +181,7 @@ Partial Public Class mirafen
             Else
                 MaxRapVarSopraElevazione = leggeXML(NE, "VERIFICAFERROVIARIA", "Rapporto_variazione_sopraelevazione", "v500")
             End If
-            Dim MaxRampenadelRard As Double = leggeXML(NE, "VERIFICAFERROVIARIA", "Pendenza_max_raccordo_sopraelevazione", "")
+            Dim MaxPendenzaRaccordoLimite As Double = leggeXML(NE, "VERIFICAFERROVIARIA", "Pendenza_max_raccordo_sopraelevazione", "")
             Dim Pendenzadelraccordomax As Double = 0
 
             ' First match wins, so the bands are V≤75, 75<V≤100 and V>100. Reordering the cases
@@ -221,7 +221,7 @@ Partial Public Class mirafen
             End If
 
             ' Example: ΔD=100 mm with a limit of 2 mm/m needs at least 50 m.
-            Dim lennorma2 = dVarSopraelevazione * MaxRampenadelRard ^ -1
+            Dim lennorma2 = dVarSopraelevazione * MaxPendenzaRaccordoLimite ^ -1
             If lunghSpirale >= lennorma2 Then
                 writer.WriteLine("       > Lunghezza in funzione della pendenza del raccordo (valore limite) OK (lunghezza maggiore di " & CStr(Math.Round(lennorma2, 4)) & "m)")
                 oDati.verifiche.Add("Lunghezza in funzione della pendenza del raccordo (valore limite)", New List(Of String) From {"OK", CStr(Math.Round(lunghSpirale, 4)) + "m", CStr(Math.Round(lennorma2, 4)) + "m"})
@@ -273,7 +273,7 @@ Partial Public Class mirafen
 
             ' The configured limit of the length check above. Math.Round(2.25, 0) prints 2, while
             ' the comparison still uses 2.25.
-            Dim MaxPendenzadelraccordo As Double = MaxRampenadelRard
+            Dim MaxPendenzadelraccordo As Double = MaxPendenzaRaccordoLimite
             If dPendenzaRaccordo <= MaxPendenzadelraccordo Then
                 writer.WriteLine("       > Pendenza del raccordo di sopraelevazione - valore limite OK (minore di " & CStr(Math.Round(MaxPendenzadelraccordo, 0)) & "mm/m)")
                 oDati.verifiche.Add("Pendenza del raccordo di sopraelevazione - valore limite", New List(Of String) From {"OK", CStr(Math.Round(dPendenzaRaccordo, 0)) + "mm/m", "", CStr(Math.Round(MaxPendenzadelraccordo, 0)) + "mm/m"})
