@@ -19,25 +19,25 @@ Partial Public Class mirafen
     ''' m_listaDati gets no entry.
     ''' </summary>
     Private Sub verificaClotoideM(ByVal pos As Integer, ByVal subentity As Integer, ByVal oC As AlignmentSubEntitySpiral, ByVal nodi As TreeNodeCollection, ByVal writer As StreamWriter, ByVal Vmax As Double, ByVal Vmin As Double)
-        Dim legth As Double
+        Dim lunghezza As Double
         Dim aNodo As TreeNode = Nothing
 
         Try
 
             ' A zero length does not throw. The double divisions below give Infinity or NaN.
-            legth = oC.EndStation - oC.StartStation
+            lunghezza = oC.EndStation - oC.StartStation
             Dim IN1 As Double = oC.RadiusIn
             Dim OUT1 As Double = oC.RadiusOut
 
             ' Every limit below is read from this string through leggeXML.
             Dim NE As String = ReadObjectXDATA("NE")
-            Dim datoStazione As New datiEnt
+            Dim oDati As New datiEnt
 
             ' Each key below is added once. A repeated Add would throw, and the Catch would drop
             ' the whole element.
-            datoStazione.progressive = New Generic.Dictionary(Of String, String)
-            datoStazione.verifiche = New Generic.Dictionary(Of String, List(Of String))
-            datoStazione.editabili = New Generic.Dictionary(Of String, String)
+            oDati.progressive = New Generic.Dictionary(Of String, String)
+            oDati.verifiche = New Generic.Dictionary(Of String, List(Of String))
+            oDati.editabili = New Generic.Dictionary(Of String, String)
 
             'LETTURA DATI DEL TRATTO
             Dim DeltaD As Double = 0.0
@@ -90,7 +90,7 @@ Partial Public Class mirafen
             End If
 
             writer.WriteLine()
-            writer.WriteLine("ID=" & pos + 1 & "." & subentity & " Curva a raggio variabile, da progressiva " & ScriviProgressiva(oC.StartStation) & " a " & ScriviProgressiva(oC.EndStation) & " [Lunghezza=" & Math.Round(legth, 4) & "m, Raggio=" & Math.Round(R, 4) & "m, Variazione sopraelevazione=" & Math.Round(DeltaD, 0) & "mm]" & "")
+            writer.WriteLine("ID=" & pos + 1 & "." & subentity & " Curva a raggio variabile, da progressiva " & ScriviProgressiva(oC.StartStation) & " a " & ScriviProgressiva(oC.EndStation) & " [Lunghezza=" & Math.Round(lunghezza, 4) & "m, Raggio=" & Math.Round(R, 4) & "m, Variazione sopraelevazione=" & Math.Round(DeltaD, 0) & "mm]" & "")
 
             writer.WriteLine("       > VMax = " & Math.Round(Vmax, 2) & "Km/h")
             writer.WriteLine("       > VMin = " & Math.Round(Vmin, 2) & "Km/h")
@@ -104,63 +104,57 @@ Partial Public Class mirafen
             ' resets it.
             IconaNodo(aNodo, "OK")
 
-            datoStazione.pos = (pos + 1).ToString & "." & subentity
-            datoStazione.tipo = "Curva a raggio variabile"
-            datoStazione.progressive.Add("Iniziale", ScriviProgressiva(oC.StartStation))
-            datoStazione.progressive.Add("Finale", ScriviProgressiva(oC.EndStation))
-            datoStazione.progressive.Add("Vmax", Math.Round(Vmax, 2) & "Km/h")
-            datoStazione.progressive.Add("VMin", Math.Round(Vmin, 2) & "Km/h")
+            oDati.pos = (pos + 1).ToString & "." & subentity
+            oDati.tipo = "Curva a raggio variabile"
+            oDati.progressive.Add("Iniziale", ScriviProgressiva(oC.StartStation))
+            oDati.progressive.Add("Finale", ScriviProgressiva(oC.EndStation))
+            oDati.progressive.Add("Vmax", Math.Round(Vmax, 2) & "Km/h")
+            oDati.progressive.Add("VMin", Math.Round(Vmin, 2) & "Km/h")
 
-            datoStazione.progressive.Add("Lunghezza", Math.Round(legth, 4) & "m")
-            datoStazione.progressive.Add("Raggio", Math.Round(R, 4) & "m")
+            oDati.progressive.Add("Lunghezza", Math.Round(lunghezza, 4) & "m")
+            oDati.progressive.Add("Raggio", Math.Round(R, 4) & "m")
 
             'punti iniziale e finale
-            Dim punto1 As Point2d
-            punto1 = oC.StartPoint
-
-            Dim punto2 As Point2d
-            punto2 = oC.EndPoint
-
-            ScriviPuntoInizialeFinale(punto1, punto2, datoStazione.progressive, writer)
+            ScriviPuntoInizialeFinale(oC.StartPoint, oC.EndPoint, oDati.progressive, writer)
 
             writer.WriteLine("Parametri Cinematici")
 
-            datoStazione.progressive.Add("Variazione sopraelevazione ΔD", Math.Round(DeltaD, 0) & "mm")
+            oDati.progressive.Add("Variazione sopraelevazione ΔD", Math.Round(DeltaD, 0) & "mm")
             writer.WriteLine("       > Variazione sopraelevazione ΔD = " & Math.Round(DeltaD, 0) & "mm")
 
-            datoStazione.progressive.Add("Variazione dell'insufficienza di sopraelevazione ΔI", Math.Round(DeltaI, 0) & "mm")
+            oDati.progressive.Add("Variazione dell'insufficienza di sopraelevazione ΔI", Math.Round(DeltaI, 0) & "mm")
             writer.WriteLine("       > Variazione dell'insufficienza di sopraelevazione ΔI = " & Math.Round(DeltaI, 0) & "mm")
 
             ' ΔI/153 turns the deficiency change into m/s². V/(3.6·L) is 1 over the transit time.
             ' For example, ΔI=100, V=100, L=60 give 0.6536·0.4630 ≈ 0.3026.
-            Dim contraccolpo As Double = DeltaI / 153 * Vmax / (3.6 * legth)
-            datoStazione.progressive.Add("Contraccolpo Ψ", Math.Round(contraccolpo, 4) & "m/s2")
+            Dim contraccolpo As Double = DeltaI / 153 * Vmax / (3.6 * lunghezza)
+            oDati.progressive.Add("Contraccolpo Ψ", Math.Round(contraccolpo, 4) & "m/s2")
             writer.WriteLine("       > Contraccolpo Ψ = " & Math.Round(contraccolpo, 4) & "m/s2")
 
             ' 5400 = 3.6 × 1500, so this is dD/dt divided by 1500. For example, ΔD=120, V=100,
             ' L=60 give 0.0370.
-            Dim rollio As Double = DeltaD * Vmax / (5400 * legth)
-            datoStazione.progressive.Add("Rollio ω", Math.Round(rollio, 4) & "rad/s")
+            Dim rollio As Double = DeltaD * Vmax / (5400 * lunghezza)
+            oDati.progressive.Add("Rollio ω", Math.Round(rollio, 4) & "rad/s")
             writer.WriteLine("       > Rollio ω = " & Math.Round(rollio, 4) & "rad/s")
 
             ' Cant change over the transit time, in mm/s. For example, ΔD=120, V=100, L=60 give
             ' about 55.6.
-            Dim velSollev As Double = DeltaD * Vmax / (3.6 * legth)
-            datoStazione.progressive.Add("Velocità sollevamento", Math.Round(velSollev, 0) & "mm/s")
+            Dim velSollev As Double = DeltaD * Vmax / (3.6 * lunghezza)
+            oDati.progressive.Add("Velocità sollevamento", Math.Round(velSollev, 0) & "mm/s")
             writer.WriteLine("       > Velocità sollevamento = " & Math.Round(velSollev, 0) & "mm/s")
 
             ' For example, 120 mm over 60 m gives 2 mm/m.
-            Dim pendenzaRacc As Double = DeltaD / legth
-            datoStazione.progressive.Add("Pendenza del raccordo dD/dL", Math.Round(pendenzaRacc, 0) & "mm/m")
+            Dim pendenzaRacc As Double = DeltaD / lunghezza
+            oDati.progressive.Add("Pendenza del raccordo dD/dL", Math.Round(pendenzaRacc, 0) & "mm/m")
             writer.WriteLine("       > Pendenza del raccordo dD/dL = " & Math.Round(pendenzaRacc, 0) & "mm/m")
 
             ' For example, ΔD=120, V=100, L=60 give 120·100/216 ≈ 55.6 mm/s.
-            Dim rapSoprelevazione As Double = DeltaD * Vmax / (3.6 * legth)
-            datoStazione.progressive.Add("Rapporto di variazione di sopraelevazione dD/dt", Math.Round(rapSoprelevazione, 0) & "mm/s")
+            Dim rapSoprelevazione As Double = DeltaD * Vmax / (3.6 * lunghezza)
+            oDati.progressive.Add("Rapporto di variazione di sopraelevazione dD/dt", Math.Round(rapSoprelevazione, 0) & "mm/s")
             writer.WriteLine("       > Rapporto di variazione di sopraelevazione dD/dt = " & Math.Round(rapSoprelevazione, 0) & "mm/s")
 
-            Dim rapInsufficienza As Double = DeltaI * Vmax / (3.6 * legth)
-            datoStazione.progressive.Add("Rapporto di variazione dell'insufficienza di sopraelevazione dI/dt", Math.Round(rapInsufficienza, 0) & "mm/s")
+            Dim rapInsufficienza As Double = DeltaI * Vmax / (3.6 * lunghezza)
+            oDati.progressive.Add("Rapporto di variazione dell'insufficienza di sopraelevazione dI/dt", Math.Round(rapInsufficienza, 0) & "mm/s")
             writer.WriteLine("       > Rapporto di variazione dell'insufficienza di sopraelevazione dI/dt = " & Math.Round(rapInsufficienza, 0) & "mm/s")
 
 
@@ -200,53 +194,53 @@ Partial Public Class mirafen
             End If
 
             'lunghezza minore minimo
-            datoStazione.editabili.Add("Lunghezza", legth.ToString("0.0"))
+            oDati.editabili.Add("Lunghezza", lunghezza.ToString("0.0"))
 
             ' (x)^-1 is the reciprocal, so the minimum length is V·ΔD/(3.6·limit). A zero limit
             ' gives Infinity, or NaN when ΔD is 0. Both make the comparison false, so the check
             ' fails.
             Dim TransitoDeltaD As Double = (Vmax * DeltaD / 3.6) * (rapSop) ^ -1
-            If (legth >= TransitoDeltaD) Then
+            If (lunghezza >= TransitoDeltaD) Then
                 writer.WriteLine("       > Lunghezza in funzione del rapporto di variazione della sopraelevazione OK (lunghezza maggiore di " & Math.Round(TransitoDeltaD, 4) & "m)")
                 ' Entry layout is status, actual value, required minimum.
-                datoStazione.verifiche.Add("Lunghezza in funzione del rapporto di variazione della sopraelevazione", New List(Of String)({"OK", Math.Round(legth, 4) & "m", Math.Round(TransitoDeltaD, 4) & "m"}))
+                oDati.verifiche.Add("Lunghezza in funzione del rapporto di variazione della sopraelevazione", New List(Of String)({"OK", Math.Round(lunghezza, 4) & "m", Math.Round(TransitoDeltaD, 4) & "m"}))
             Else
                 writer.WriteLine("       > Lunghezza in funzione del rapporto di variazione della sopraelevazione NON verificato (lunghezza minore di " & Math.Round(TransitoDeltaD, 4) & "m)")
-                datoStazione.verifiche.Add("Lunghezza in funzione del rapporto di variazione della sopraelevazione", New List(Of String)({"KO", Math.Round(legth, 4) & "m", Math.Round(TransitoDeltaD, 4) & "m"}))
+                oDati.verifiche.Add("Lunghezza in funzione del rapporto di variazione della sopraelevazione", New List(Of String)({"KO", Math.Round(lunghezza, 4) & "m", Math.Round(TransitoDeltaD, 4) & "m"}))
                 IconaNodoErrore(aNodo, "STOP")
             End If
 
             ' The configured limit, 2.25 mm/m in the standard file. For example, ΔD=120 needs
             ' L ≥ 53.33 m.
             Dim Ldtval As Double = (DeltaD * (pendVal) ^ -1)
-            If (legth >= Ldtval) Then
+            If (lunghezza >= Ldtval) Then
                 writer.WriteLine("       > Lunghezza in funzione della pendenza del raccordo (valore limite) OK (lunghezza maggiore di " & Math.Round(Ldtval, 4) & "m)")
-                datoStazione.verifiche.Add("Lunghezza in funzione della pendenza del raccordo (valore limite)", New List(Of String)({"OK", Math.Round(legth, 4) & "m", Math.Round(Ldtval, 4) & "m"}))
+                oDati.verifiche.Add("Lunghezza in funzione della pendenza del raccordo (valore limite)", New List(Of String)({"OK", Math.Round(lunghezza, 4) & "m", Math.Round(Ldtval, 4) & "m"}))
             Else
                 writer.WriteLine("       > Lunghezza in funzione della pendenza del raccordo (valore limite) NON verificato (lunghezza minore di " & Math.Round(Ldtval, 4) & "m)")
-                datoStazione.verifiche.Add("Lunghezza in funzione della pendenza del raccordo (valore limite)", New List(Of String)({"KO", Math.Round(legth, 4) & "m", Math.Round(Ldtval, 4) & "m"}))
+                oDati.verifiche.Add("Lunghezza in funzione della pendenza del raccordo (valore limite)", New List(Of String)({"KO", Math.Round(lunghezza, 4) & "m", Math.Round(Ldtval, 4) & "m"}))
                 IconaNodoErrore(aNodo, "STOP")
             End If
 
             ' pend2 comes from the same keys as pend3 below, so this check and the
             ' recommended-gradient check always agree.
             Dim Ldtval2 As Double = (DeltaD * (pend2) ^ -1)
-            If (legth >= Ldtval2) Then
+            If (lunghezza >= Ldtval2) Then
                 writer.WriteLine("       > Lunghezza in funzione della pendenza del raccordo (valore raccomandato) OK (lunghezza maggiore di " & Math.Round(Ldtval2, 4) & "m)")
-                datoStazione.verifiche.Add("Lunghezza in funzione della pendenza del raccordo (valore raccomandato)", New List(Of String)({"OK", Math.Round(legth, 4) & "m", Math.Round(Ldtval2, 4) & "m"}))
+                oDati.verifiche.Add("Lunghezza in funzione della pendenza del raccordo (valore raccomandato)", New List(Of String)({"OK", Math.Round(lunghezza, 4) & "m", Math.Round(Ldtval2, 4) & "m"}))
             Else
                 writer.WriteLine("       > Lunghezza in funzione della pendenza del raccordo (valore raccomandato) NON verificato (lunghezza minore di " & Math.Round(Ldtval2, 4) & "m)")
-                datoStazione.verifiche.Add("Lunghezza in funzione della pendenza del raccordo (valore raccomandato)", New List(Of String)({"KO", Math.Round(legth, 4) & "m", Math.Round(Ldtval2, 4) & "m"}))
+                oDati.verifiche.Add("Lunghezza in funzione della pendenza del raccordo (valore raccomandato)", New List(Of String)({"KO", Math.Round(lunghezza, 4) & "m", Math.Round(Ldtval2, 4) & "m"}))
                 IconaNodoErrore(aNodo, "STOP")
             End If
 
             Dim TransitoDeltaI As Double = (Vmax * DeltaI / 3.6) * (varInsuff) ^ -1
-            If (legth >= TransitoDeltaI) Then
+            If (lunghezza >= TransitoDeltaI) Then
                 writer.WriteLine("       > Lunghezza in funzione del rapporto di variazione dell'insufficienza di sopraelevazione OK (lunghezza maggiore di " & Math.Round(TransitoDeltaI, 4) & "m)")
-                datoStazione.verifiche.Add("Lunghezza in funzione del rapporto di variazione dell'insufficienza di sopraelevazione", New List(Of String)({"OK", Math.Round(legth, 4) & "m", Math.Round(TransitoDeltaI, 4) & "m"}))
+                oDati.verifiche.Add("Lunghezza in funzione del rapporto di variazione dell'insufficienza di sopraelevazione", New List(Of String)({"OK", Math.Round(lunghezza, 4) & "m", Math.Round(TransitoDeltaI, 4) & "m"}))
             Else
                 writer.WriteLine("       > Lunghezza in funzione del rapporto di variazione dell'insufficienza di sopraelevazione NON verificato (lunghezza minore di " & Math.Round(TransitoDeltaI, 4) & "m)")
-                datoStazione.verifiche.Add("Lunghezza in funzione del rapporto di variazione dell'insufficienza di sopraelevazione", New List(Of String)({"KO", Math.Round(legth, 4) & "m", Math.Round(TransitoDeltaI, 4) & "m"}))
+                oDati.verifiche.Add("Lunghezza in funzione del rapporto di variazione dell'insufficienza di sopraelevazione", New List(Of String)({"KO", Math.Round(lunghezza, 4) & "m", Math.Round(TransitoDeltaI, 4) & "m"}))
                 IconaNodoErrore(aNodo, "STOP")
             End If
 
@@ -260,10 +254,10 @@ Partial Public Class mirafen
             If (rollio <= rollVal) Then
                 writer.WriteLine("       > Rollio OK (minore di " & Math.Round(rollVal, 4) & "rad/s)")
                 ' The empty third slot keeps the limit at index 3 for the limit-type checks.
-                datoStazione.verifiche.Add("Rollio", New List(Of String)({"OK", Math.Round(rollio, 4) & "rad/s", "", Math.Round(rollVal, 4) & "rad/s"}))
+                oDati.verifiche.Add("Rollio", New List(Of String)({"OK", Math.Round(rollio, 4) & "rad/s", "", Math.Round(rollVal, 4) & "rad/s"}))
             Else
                 writer.WriteLine("       > Rollio NON verificato (maggiore di " & Math.Round(rollVal, 4) & "rad/s)")
-                datoStazione.verifiche.Add("Rollio", New List(Of String)({"KO", Math.Round(rollio, 4) & "rad/s", "", Math.Round(rollVal, 4) & "rad/s"}))
+                oDati.verifiche.Add("Rollio", New List(Of String)({"KO", Math.Round(rollio, 4) & "rad/s", "", Math.Round(rollVal, 4) & "rad/s"}))
                 IconaNodoErrore(aNodo, "STOP")
             End If
 
@@ -274,10 +268,10 @@ Partial Public Class mirafen
             'pendenza del raccordo di sopraelevazione - valore limite
             If (pendenzaRacc <= pendVal2) Then
                 writer.WriteLine("       > Pendenza del raccordo di sopraelevazione - valore limite OK (minore di " & Math.Round(pendVal2, 0) & "mm/m)")
-                datoStazione.verifiche.Add("Pendenza del raccordo di sopraelevazione - valore limite", New List(Of String)({"OK", Math.Round(pendenzaRacc, 0) & "mm/m", "", Math.Round(pendVal2, 0) & "mm/m"}))
+                oDati.verifiche.Add("Pendenza del raccordo di sopraelevazione - valore limite", New List(Of String)({"OK", Math.Round(pendenzaRacc, 0) & "mm/m", "", Math.Round(pendVal2, 0) & "mm/m"}))
             Else
                 writer.WriteLine("       > Pendenza del raccordo di sopraelevazione - valore limite NON verificato (maggiore di " & Math.Round(pendVal2, 0) & "mm/m)")
-                datoStazione.verifiche.Add("Pendenza del raccordo di sopraelevazione - valore limite", New List(Of String)({"KO", Math.Round(pendenzaRacc, 0) & "mm/m", "", Math.Round(pendVal2, 0) & "mm/m"}))
+                oDati.verifiche.Add("Pendenza del raccordo di sopraelevazione - valore limite", New List(Of String)({"KO", Math.Round(pendenzaRacc, 0) & "mm/m", "", Math.Round(pendVal2, 0) & "mm/m"}))
                 IconaNodoErrore(aNodo, "STOP")
             End If
 
@@ -292,10 +286,10 @@ Partial Public Class mirafen
             End Select
             If (pendenzaRacc <= pend3) Then
                 writer.WriteLine("       > Pendenza del raccordo di sopraelevazione - valore raccomandato OK (minore di " & Math.Round(pend3, 0) & "mm/m)")
-                datoStazione.verifiche.Add("Pendenza del raccordo di sopraelevazione - valore raccomandato", New List(Of String)({"OK", Math.Round(pendenzaRacc, 0) & "mm/m", "", Math.Round(pend3, 0) & "mm/m"}))
+                oDati.verifiche.Add("Pendenza del raccordo di sopraelevazione - valore raccomandato", New List(Of String)({"OK", Math.Round(pendenzaRacc, 0) & "mm/m", "", Math.Round(pend3, 0) & "mm/m"}))
             Else
                 writer.WriteLine("       > Pendenza del raccordo di sopraelevazione - valore raccomandato NON verificato (maggiore di " & Math.Round(pend3, 0) & "mm/m)")
-                datoStazione.verifiche.Add("Pendenza del raccordo di sopraelevazione - valore raccomandato", New List(Of String)({"KO", Math.Round(pendenzaRacc, 0) & "mm/m", "", Math.Round(pend3, 0) & "mm/m"}))
+                oDati.verifiche.Add("Pendenza del raccordo di sopraelevazione - valore raccomandato", New List(Of String)({"KO", Math.Round(pendenzaRacc, 0) & "mm/m", "", Math.Round(pend3, 0) & "mm/m"}))
                 IconaNodoErrore(aNodo, "STOP")
             End If
 
@@ -308,15 +302,15 @@ Partial Public Class mirafen
             End If
             If (contraccolpo <= contraccolpoVal) Then
                 writer.WriteLine("       > Contraccolpo Ψ OK (minore di " & Math.Round(contraccolpoVal, 4) & "m/s2)")
-                datoStazione.verifiche.Add("Contraccolpo", New List(Of String)({"OK", Math.Round(contraccolpo, 4) & "m/s2", "", Math.Round(contraccolpoVal, 4) & "m/s2"}))
+                oDati.verifiche.Add("Contraccolpo", New List(Of String)({"OK", Math.Round(contraccolpo, 4) & "m/s2", "", Math.Round(contraccolpoVal, 4) & "m/s2"}))
             Else
                 writer.WriteLine("       > Contraccolpo Ψ NON verificato (maggiore di " & Math.Round(contraccolpoVal, 4) & "m/s2)")
-                datoStazione.verifiche.Add("Contraccolpo", New List(Of String)({"KO", Math.Round(contraccolpo, 4) & "m/s2", "", Math.Round(contraccolpoVal, 4) & "m/s2"}))
+                oDati.verifiche.Add("Contraccolpo", New List(Of String)({"KO", Math.Round(contraccolpo, 4) & "m/s2", "", Math.Round(contraccolpoVal, 4) & "m/s2"}))
                 IconaNodoErrore(aNodo, "STOP")
             End If
 
             ' The entry is added only when every step above completed without an exception.
-            m_listaDati.Add(datoStazione)
+            m_listaDati.Add(oDati)
         Catch ex As System.Exception
             writer.WriteLine("       > Errore di sistema - " & ex.Message)
             If aNodo IsNot Nothing Then IconaNodoErrore(aNodo, "STOP")
