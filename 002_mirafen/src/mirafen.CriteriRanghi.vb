@@ -136,10 +136,10 @@ Partial Public Class mirafen
 											' checked as "f". Otherwise, one before an arc enters
 											' it and is checked as "i". When both hold, the
 											' previous-arc test wins.
-											If i > 0 AndAlso CType(m_Alignment.Entities.GetEntityByOrder(i - 1), AlignmentEntity).EntityType = AlignmentEntityType.Arc Then
+											If i > 0 AndAlso m_Alignment.Entities.GetEntityByOrder(i - 1).EntityType = AlignmentEntityType.Arc Then
 												Dim vmaxClotoide = calcolaVmax(aeSC, Vmaxstrada, coef, DI, "f", tipoTratta)
 												If vmaxClotoide < verificaCriteriRanghi Then verificaCriteriRanghi = vmaxClotoide
-											ElseIf i < lastSegment AndAlso CType(m_Alignment.Entities.GetEntityByOrder(i + 1), AlignmentEntity).EntityType = AlignmentEntityType.Arc Then
+											ElseIf i < lastSegment AndAlso m_Alignment.Entities.GetEntityByOrder(i + 1).EntityType = AlignmentEntityType.Arc Then
 												Dim vmaxClotoide = calcolaVmax(aeSC, Vmaxstrada, coef, DI, "i", tipoTratta)
 												If vmaxClotoide < verificaCriteriRanghi Then verificaCriteriRanghi = vmaxClotoide
 											End If

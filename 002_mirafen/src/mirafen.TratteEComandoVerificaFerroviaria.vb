@@ -463,7 +463,7 @@ Partial Public Class mirafen
                     ' wins, and if none matches, the last alignment read stays selected.
                     For Each tracID In iTracciati
                         m_Alignment = trans.GetObject(tracID, OpenMode.ForRead)
-                        If CType(m_Alignment, Autodesk.Civil.DatabaseServices.Entity).Name = form1.ComboTracciato.Text Then Exit For
+                        If m_Alignment.Name = form1.ComboTracciato.Text Then Exit For
                     Next
                 Else
                     m_Alignment = trans.GetObject(iTracciati(0), OpenMode.ForRead)

@@ -107,7 +107,7 @@ Partial Public Class mirafen
             End If
 
             ' Stored with one decimal, formatted with the current culture's decimal separator.
-            ent.editabili.Add("Raggio", CStr(raggio.ToString("0.0")))
+            ent.editabili.Add("Raggio", raggio.ToString("0.0"))
             'verifico raggio minimo (art.5.2.7 D.M. 05-11-2001 n.6792)
             Dim RMin As Double = (Vmax ^ 2) * CDbl(leggeXML(NE, "VERIFICAALTIMETRICAFERR", "Raggio_minimo_curve_altimetriche_fattore", If(oC.CurveType = VerticalCurveType.Crest, "dossi", "sacche")))
             ' RMin is Vmax squared times the configured factor, raised to the configured floor
@@ -268,7 +268,7 @@ Partial Public Class mirafen
                 IconaNodoErrore(node, "STOP")
             End If
 
-            ent.editabili.Add("Raggio", CStr(raggio.ToString("0.0")))
+            ent.editabili.Add("Raggio", raggio.ToString("0.0"))
             'verifico raggio minimo (art.5.2.7 D.M. 05-11-2001 n.6792)
             Dim RMin As Double = (Vmax ^ 2) * CDbl(leggeXML(NE, "VERIFICAALTIMETRICAFERR", "Raggio_minimo_curve_altimetriche_fattore", If(oC.CurveType = VerticalCurveType.Crest, "dossi", "sacche")))
             If RMin < CDbl(leggeXML(NE, "VERIFICAALTIMETRICAFERR", "Raggio_minimo_curve_altimetriche", If(oC.CurveType = VerticalCurveType.Crest, "dossi", "sacche"))) Then

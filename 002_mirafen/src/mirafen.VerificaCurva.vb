@@ -28,7 +28,7 @@ Partial Public Class mirafen
             Dim lunghezza As Double = oC.EndStation - oC.StartStation
 
             Dim raggio As Double = oC.Radius
-            ' The norms file path and the Imax, Emax and Dmax limits come from the drawing's
+            ' The NE value and the Imax, Emax and Dmax limits come from the drawing's
             ' XDATA. Imax, Emax and Dmax are converted from String to Double when assigned, so a
             ' non-numeric value throws and ends this curve's check.
             Dim NE As String = ReadObjectXDATA("NE")
@@ -40,14 +40,14 @@ Partial Public Class mirafen
             nuovaCurva.verifiche = New Dictionary(Of String, List(Of String))
             nuovaCurva.editabili = New Dictionary(Of String, String)
             Dim sopraeleveazioneCurva As Double = 0
-            Dim CescH As CANTCriticalStation
+            Dim oCriticalStation As CANTCriticalStation
             ' Cant is only taken from a critical station within 0.1 of the arc start. If none is
             ' found, the curve is treated as uncanted (0 mm) in every check below.
-            CescH = m_Alignment.CANTCriticalStaitons.GetCriticalStationAt(oC.StartStation, 0.1)
-            If CescH IsNot Nothing Then
+            oCriticalStation = m_Alignment.CANTCriticalStaitons.GetCriticalStationAt(oC.StartStation, 0.1)
+            If oCriticalStation IsNot Nothing Then
                 ' Scaled by 1000 so the cant is in millimetres, the unit used by the report and by
                 ' the mm limits below.
-                sopraeleveazioneCurva = CescH.AppliedCANT * 1000
+                sopraeleveazioneCurva = oCriticalStation.AppliedCANT * 1000
             End If
 
 
@@ -56,7 +56,7 @@ Partial Public Class mirafen
             writer.WriteLine("       > Vmax = " & Math.Round(Vmax, 2) & "Km/h")
             writer.WriteLine("       > VMin = " & Math.Round(Vmin, 2) & "Km/h")
             nodoCurva = nodi.Add(Convert.ToString(pos + 1), Convert.ToString(pos + 1) & " - Curva circolare")
-            nodoCurva.Tag = CStr((pos + 1).ToString)
+            nodoCurva.Tag = (pos + 1).ToString
             ' The node starts as OK. Any failing check below switches it to STOP, so the order of
             ' checks does not change the final icon.
             IconaNodo(nodoCurva, "OK")
@@ -93,7 +93,7 @@ Partial Public Class mirafen
             Dim a_vmax = (Vmax ^ 2) / raggio
             Dim a_vmin = (Vmin ^ 2) / raggio
             ' Example: Vmax = 100 and Dmax + Imax = 260 gives 11.8 / 260 * 10000 = 453.8462 m.
-            Dim racciooMin As Double = 11.8 / (Dmax + Imax) * (Vmax ^ 2)
+            Dim raggioMin As Double = 11.8 / (Dmax + Imax) * (Vmax ^ 2)
             Dim raggioMaxOMIN_VMAX_VMIN As Double = 11.8 / (Dmax - Emax) * (Vmin ^ 2)
             Dim raggioMaxOMIN_VMAX_GT_VMIN As Double = (11.8 * (Vmax ^ 2 - Vmin ^ 2)) / (Emax + Imax)
             ' When Vmax equals Vmin the division gives +Infinity rather than an exception, so the
@@ -102,14 +102,14 @@ Partial Public Class mirafen
             ' This value selects the check: above 160 the radius must lie between the two bounds,
             ' otherwise it only has a lower bound.
             If controlloVvalue > 160 Then
-                If (raggio >= racciooMin And raggio <= raggioMaxOMIN_VMAX_VMIN) Then
-                    writer.WriteLine("       > Raggio della curva OK (compreso tra " & Math.Round(racciooMin, 4) & "m e " & Math.Round(raggioMaxOMIN_VMAX_VMIN, 4) & "m)")
+                If (raggio >= raggioMin And raggio <= raggioMaxOMIN_VMAX_VMIN) Then
+                    writer.WriteLine("       > Raggio della curva OK (compreso tra " & Math.Round(raggioMin, 4) & "m e " & Math.Round(raggioMaxOMIN_VMAX_VMIN, 4) & "m)")
                     ' The list layout is status, radius, lower bound, upper bound. The
                     ' single-bound branch omits the upper bound.
-                    nuovaCurva.verifiche.Add("Raggio della curva", New List(Of String) From {"OK", Math.Round(raggio, 4) & "m", Math.Round(racciooMin, 4) & "m", Math.Round(raggioMaxOMIN_VMAX_VMIN, 4) & "m"})
+                    nuovaCurva.verifiche.Add("Raggio della curva", New List(Of String) From {"OK", Math.Round(raggio, 4) & "m", Math.Round(raggioMin, 4) & "m", Math.Round(raggioMaxOMIN_VMAX_VMIN, 4) & "m"})
                 Else
-                    writer.WriteLine("       > Raggio della curva NON verificato (non compreso tra " & Math.Round(racciooMin, 4) & "m e " & Math.Round(raggioMaxOMIN_VMAX_VMIN, 4) & "m)")
-                    nuovaCurva.verifiche.Add("Raggio della curva", New List(Of String) From {"KO", Math.Round(raggio, 4) & "m", Math.Round(racciooMin, 4) & "m", Math.Round(raggioMaxOMIN_VMAX_VMIN, 4) & "m"})
+                    writer.WriteLine("       > Raggio della curva NON verificato (non compreso tra " & Math.Round(raggioMin, 4) & "m e " & Math.Round(raggioMaxOMIN_VMAX_VMIN, 4) & "m)")
+                    nuovaCurva.verifiche.Add("Raggio della curva", New List(Of String) From {"KO", Math.Round(raggio, 4) & "m", Math.Round(raggioMin, 4) & "m", Math.Round(raggioMaxOMIN_VMAX_VMIN, 4) & "m"})
                     IconaNodoErrore(nodoCurva, "STOP")
                 End If
             Else
@@ -123,26 +123,26 @@ Partial Public Class mirafen
                 End If
             End If
 
-            Dim lungiezzaMINCurva As Double = 0
+            Dim lunghezzaMinCurva As Double = 0
             ' The bands are Vmax <= 70, 70 < Vmax <= 200 and Vmax > 200. Each divides Vmax by a
             ' divisor read from the norms file, and only the lowest band has a 20 m floor.
             If Vmax <= 70 Then
-                lungiezzaMINCurva = Vmax / leggeXML(NE, "VERIFICAFERROVIARIA", "Lunghezza_minima_curve", "v70")
-                If lungiezzaMINCurva < 20 Then
-                    lungiezzaMINCurva = 20
+                lunghezzaMinCurva = Vmax / leggeXML(NE, "VERIFICAFERROVIARIA", "Lunghezza_minima_curve", "v70")
+                If lunghezzaMinCurva < 20 Then
+                    lunghezzaMinCurva = 20
                 End If
             ElseIf Vmax > 70 And Vmax <= 200 Then
-                lungiezzaMINCurva = Vmax / leggeXML(NE, "VERIFICAFERROVIARIA", "Lunghezza_minima_curve", "v200")
+                lunghezzaMinCurva = Vmax / leggeXML(NE, "VERIFICAFERROVIARIA", "Lunghezza_minima_curve", "v200")
             ElseIf Vmax > 200 Then
-                lungiezzaMINCurva = Vmax / leggeXML(NE, "VERIFICAFERROVIARIA", "Lunghezza_minima_curve", "v500")
+                lunghezzaMinCurva = Vmax / leggeXML(NE, "VERIFICAFERROVIARIA", "Lunghezza_minima_curve", "v500")
             End If
 
-            If (lunghezza >= lungiezzaMINCurva) Then
-                writer.WriteLine("       > Lunghezza MIN della curva OK (maggiore di " & lungiezzaMINCurva & "m a " & Vmax & "Km/h)")
-                nuovaCurva.verifiche.Add("Lunghezza minima della curva", New List(Of String) From {"OK", Math.Round(lunghezza, 4) & "m", Math.Round(lungiezzaMINCurva, 4) & "m"})
+            If (lunghezza >= lunghezzaMinCurva) Then
+                writer.WriteLine("       > Lunghezza MIN della curva OK (maggiore di " & lunghezzaMinCurva & "m a " & Vmax & "Km/h)")
+                nuovaCurva.verifiche.Add("Lunghezza minima della curva", New List(Of String) From {"OK", Math.Round(lunghezza, 4) & "m", Math.Round(lunghezzaMinCurva, 4) & "m"})
             Else
-                writer.WriteLine("       > Lunghezza MIN della curva NON verificata (minore di " & lungiezzaMINCurva & "m a " & Vmax & "Km/h)")
-                nuovaCurva.verifiche.Add("Lunghezza minima della curva", New List(Of String) From {"KO", Math.Round(lunghezza, 4) & "m", Math.Round(lungiezzaMINCurva, 4) & "m"})
+                writer.WriteLine("       > Lunghezza MIN della curva NON verificata (minore di " & lunghezzaMinCurva & "m a " & Vmax & "Km/h)")
+                nuovaCurva.verifiche.Add("Lunghezza minima della curva", New List(Of String) From {"KO", Math.Round(lunghezza, 4) & "m", Math.Round(lunghezzaMinCurva, 4) & "m"})
                 IconaNodoErrore(nodoCurva, "STOP")
             End If
 

@@ -305,8 +305,8 @@ Partial Public Class mirafen
                                             ' here. A spiral that is not next to any arc is not
                                             ' checked either.
                                             If Not (seg > 0 AndAlso seg < lastSeg AndAlso
-                                              CType(m_Alignment.Entities.GetEntityByOrder(seg - 1), AlignmentEntity).EntityType = AlignmentEntityType.Arc AndAlso
-                                              CType(m_Alignment.Entities.GetEntityByOrder(seg + 1), AlignmentEntity).EntityType = AlignmentEntityType.Arc) Then
+                                              m_Alignment.Entities.GetEntityByOrder(seg - 1).EntityType = AlignmentEntityType.Arc AndAlso
+                                              m_Alignment.Entities.GetEntityByOrder(seg + 1).EntityType = AlignmentEntityType.Arc) Then
 
                                                 ' If the previous entity is an arc, the spiral is
                                                 ' checked as "f", meaning it comes after the curve.
@@ -314,10 +314,10 @@ Partial Public Class mirafen
                                                 ' checked as "i". The next entity is only looked at
                                                 ' when seg < lastSeg, so the last entity is never
                                                 ' tagged "i".
-                                                If seg > 0 AndAlso (CType(m_Alignment.Entities.GetEntityByOrder(seg - 1), AlignmentEntity).EntityType) = AlignmentEntityType.Arc Then
+                                                If seg > 0 AndAlso (m_Alignment.Entities.GetEntityByOrder(seg - 1).EntityType) = AlignmentEntityType.Arc Then
                                                     verificaRanghiClotoide(CInt(seg), "f", ClotoideLegacy, myPalette.TreeView1.Nodes,
                                                                            txtfile, ver, rangoSel)
-                                                ElseIf seg < lastSeg AndAlso (CType(m_Alignment.Entities.GetEntityByOrder(seg + 1), AlignmentEntity).EntityType) = AlignmentEntityType.Arc Then
+                                                ElseIf seg < lastSeg AndAlso (m_Alignment.Entities.GetEntityByOrder(seg + 1).EntityType) = AlignmentEntityType.Arc Then
                                                     verificaRanghiClotoide(CInt(seg), "i", ClotoideLegacy, myPalette.TreeView1.Nodes,
                                                                            txtfile, ver, rangoSel)
                                                 End If
