@@ -194,7 +194,7 @@ Partial Public Class mirafen
                             Exit Sub
                         End If
                     Catch ex As System.Exception
-                        MsgBox("Selezione tracciato - " & ex.Message, 16, "ERRORE")
+                        MsgBox("Selezione tracciato - " & ex.Message, MsgBoxStyle.Critical, "ERRORE")
                         Exit Sub
                     End Try
                     ' If no name matches the combo text, m_Alignment is left on the last alignment
@@ -236,8 +236,7 @@ Partial Public Class mirafen
                         frmT.txtPrgStart.Text = Math.Round(m_Alignment.StartingStation, 2).ToString
                         frmT.txtPrgEnd.Text = Math.Round(m_Alignment.EndingStation, 2).ToString
                     End Using
-                    ' 1 is DialogResult.OK.
-                    If frmT.ShowDialog = 1 Then
+                    If frmT.ShowDialog = DialogResult.OK Then
                         ' NE is stored, and the check run, only when storing Traffico succeeded.
                         If WriteObjectXDATA("Traffico", frmT.cmbTraffico.SelectedItem) Then
                             WriteObjectXDATA("NE", frmT.cmbNE.SelectedItem)
@@ -252,12 +251,12 @@ Partial Public Class mirafen
                         End If
                     End If
                 Else
-                    MsgBox("ERRORE: tipologia tracciato e\o tratte non configurate", 16, "Verifica Altimetrica")
+                    MsgBox("ERRORE: tipologia tracciato e\o tratte non configurate", MsgBoxStyle.Critical, "Verifica Altimetrica")
                 End If
             End If
 
         Catch ex As System.Exception
-            MsgBox("ERRORE nella procedura di verifica - " & ex.Message, 16, "Verifica Altimetrica")
+            MsgBox("ERRORE nella procedura di verifica - " & ex.Message, MsgBoxStyle.Critical, "Verifica Altimetrica")
         End Try
     End Sub
 
@@ -276,7 +275,7 @@ Partial Public Class mirafen
                 Try
                     f = New StreamWriter(fs)
                 Catch ex As System.Exception
-                    MsgBox("ERRORE: non riesco a creare il file di output '" & fs & "'", 16, "ERRORE")
+                    MsgBox("ERRORE: non riesco a creare il file di output '" & fs & "'", MsgBoxStyle.Critical, "ERRORE")
                     Exit Sub
                 End Try
 
@@ -389,14 +388,14 @@ Partial Public Class mirafen
 
                 Catch ex As System.Exception
                     Dim frase As String = "Errore di sistema - " & ex.Message
-                    MsgBox("Segmento[" & NSegment & "] - " & frase, 16, "Verifica altimetrica")
+                    MsgBox("Segmento[" & NSegment & "] - " & frase, MsgBoxStyle.Critical, "Verifica altimetrica")
                     f.Close()
                     Exit Sub
                 End Try
                 tr.Abort()
             End Using
         Else
-            MsgBox("Nessun Tracciato Selezionato", 16, "Verifica altimetrica")
+            MsgBox("Nessun Tracciato Selezionato", MsgBoxStyle.Critical, "Verifica altimetrica")
         End If
     End Sub
 

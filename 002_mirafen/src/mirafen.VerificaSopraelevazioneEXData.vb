@@ -48,7 +48,7 @@ Partial Public Class mirafen
                 Dim elencoTracciati As ObjectIdCollection = m_doc.GetAlignmentIds
                 ' Exit Sub inside Using still disposes the transaction.
                 If elencoTracciati.Count = 0 Then
-                    MsgBox("Non è presente nessun tracciato da analizzare!", 48, "SELEZIONE TRACCIATO")
+                    MsgBox("Non è presente nessun tracciato da analizzare!", MsgBoxStyle.Exclamation, "SELEZIONE TRACCIATO")
                     Exit Sub
                 End If
 
@@ -69,12 +69,12 @@ Partial Public Class mirafen
                         Autodesk.AutoCAD.ApplicationServices.Application.ShowModalDialog(form)
 
                         If form.DialogResult <> DialogResult.OK Then
-                            MsgBox("Selezione del tracciato annullata", 48, "SELEZIONE TRACCIATO")
+                            MsgBox("Selezione del tracciato annullata", MsgBoxStyle.Exclamation, "SELEZIONE TRACCIATO")
                             Exit Sub
                         End If
 
                     Catch ex As System.Exception
-                        MsgBox("Selezione tracciato - " & ex.Message, 16, "ERRORE")
+                        MsgBox("Selezione tracciato - " & ex.Message, MsgBoxStyle.Critical, "ERRORE")
                         Exit Sub
                     End Try
 
