@@ -214,17 +214,17 @@ Partial Public Class mirafen
             End Using
 
             If m_Alignment <> Nothing Then
-                Dim tipog As String = ReadObjectXDATA("T")
+                Dim tipologia As String = ReadObjectXDATA("T")
                 Dim tipoNE As String = ReadObjectXDATA("NE")
                 Dim frmT As New FormAltimetria
                 ' Without the "T" XDATA on the alignment the check does not run.
-                If tipog <> "" Then
+                If tipologia <> "" Then
                     frmT.tema = m_tema
                     Dim Traffico As String = ReadObjectXDATA("Traffico")
                     If Traffico <> "" Then
                         frmT.cmbTraffico.SelectedItem = Traffico
                     End If
-                    frmT.txtTipo.Text = tipog
+                    frmT.txtTipo.Text = tipologia
                     If tipoNE <> "" Then
                         frmT.cmbNE.SelectedItem = tipoNE
                     End If
@@ -334,7 +334,7 @@ Partial Public Class mirafen
 
 
                     Dim id As Integer = m_Profile.Entities.FirstEntity
-                    Dim apicalType As ProfileEntityType
+                    Dim tipoEntita As ProfileEntityType
                     Dim J As Integer = 0
                     ' Ids are followed through EntityAfter, with 0 as the stop marker set after
                     ' LastEntity. J is the zero-based position passed to each check.
@@ -342,8 +342,8 @@ Partial Public Class mirafen
                         ' Kept so the error message can name the entity that failed.
                         NSegment = J
                         Dim o As ProfileEntity = m_Profile.Entities.EntityAtId(id)
-                        apicalType = o.EntityType
-                        Select Case apicalType
+                        tipoEntita = o.EntityType
+                        Select Case tipoEntita
                             Case ProfileEntityType.Tangent
                                 Dim t As ProfileTangent = o
                                 verificaAltimetricaRettifilo(J, t, myPalette.TreeView1.Nodes, f, Vmax, Vmin)

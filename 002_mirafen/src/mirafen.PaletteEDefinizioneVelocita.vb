@@ -155,11 +155,11 @@ Partial Public Class mirafen
     Public Shared Function AssemblyName() As String
         ' The assembly name is cached with a trailing dot, ready to be used as the manifest
         ' resource prefix.
-        If g Is Nothing Then _
-            g = Reflection.Assembly.GetExecutingAssembly().GetName().Name & "."
-        Return g
+        If m_AssemblyName Is Nothing Then _
+            m_AssemblyName = Reflection.Assembly.GetExecutingAssembly().GetName().Name & "."
+        Return m_AssemblyName
     End Function
-    Private Shared g As String
+    Private Shared m_AssemblyName As String
 
     Public Function GetIcon(ByVal IconName As String) As Icon
         Dim assem As System.Reflection.Assembly = Reflection.Assembly.GetExecutingAssembly()
@@ -175,17 +175,17 @@ Partial Public Class mirafen
 
     Public Shared Sub ZoomToSegment(nodo As TreeNode)
         Try
-            Dim nodoDx As TreeNode = nodo
+            Dim nodoRadice As TreeNode = nodo
             ' Climbs to the root node, so a click on any child zooms to the whole segment.
-            While nodoDx.Level > 0
-                nodoDx = nodoDx.Parent
+            While nodoRadice.Level > 0
+                nodoRadice = nodoRadice.Parent
             End While
             ' Both P1 and P2 are searched through the whole tree under the root node. Their Tag
             ' values must hold Point2d.
-            If Not nodoDx.Nodes.Find("P1", True).FirstOrDefault Is Nothing And Not nodoDx.Nodes.Find("P2", True).FirstOrDefault Is Nothing Then
-                Dim PointA As Autodesk.AutoCAD.Geometry.Point2d = nodoDx.Nodes.Find("P1", True)(0).Tag
+            If Not nodoRadice.Nodes.Find("P1", True).FirstOrDefault Is Nothing And Not nodoRadice.Nodes.Find("P2", True).FirstOrDefault Is Nothing Then
+                Dim PointA As Autodesk.AutoCAD.Geometry.Point2d = nodoRadice.Nodes.Find("P1", True)(0).Tag
 
-                Dim PointB As Autodesk.AutoCAD.Geometry.Point2d = nodoDx.Nodes.Find("P2", True)(0).Tag
+                Dim PointB As Autodesk.AutoCAD.Geometry.Point2d = nodoRadice.Nodes.Find("P2", True)(0).Tag
 
                 ZoomToWindow(PointA, PointB)
             End If
@@ -251,17 +251,17 @@ Partial Public Class mirafen
                 ElseIf aliColl.Count > 1 Then
                     ' A selection dialog is shown only when there are several alignments. A single
                     ' one is taken directly.
-                    Dim li As New FormSelezioneTracciato
+                    Dim frm As New FormSelezioneTracciato
                     For Each aliId In aliColl
                         m_Alignment = myT.GetObject(aliId, OpenMode.ForRead)
-                        li.FormPopulateCombo(m_Alignment)
+                        frm.FormPopulateCombo(m_Alignment)
                     Next
-                    li.ComboTracciato.SelectedIndex = 0
-                    li.tema = m_tema
+                    frm.ComboTracciato.SelectedIndex = 0
+                    frm.tema = m_tema
                     'showModal sospende il comando
                     Try
-                        Autodesk.AutoCAD.ApplicationServices.Application.ShowModalDialog(li)
-                        If li.DialogResult <> DialogResult.OK Then
+                        Autodesk.AutoCAD.ApplicationServices.Application.ShowModalDialog(frm)
+                        If frm.DialogResult <> DialogResult.OK Then
                             MsgBox("Selezione del tracciato annullata", MsgBoxStyle.Exclamation + MsgBoxStyle.OkOnly, "SELEZIONE TRACCIATO")
                             Exit Sub
                         End If
@@ -274,7 +274,7 @@ Partial Public Class mirafen
                     ' selected.
                     For Each aliId In aliColl
                         m_Alignment = myT.GetObject(aliId, OpenMode.ForRead)
-                        If m_Alignment.Name = li.ComboTracciato.Text Then Exit For
+                        If m_Alignment.Name = frm.ComboTracciato.Text Then Exit For
                     Next
                 Else
                     m_Alignment = myT.GetObject(aliColl(0), OpenMode.ForRead)

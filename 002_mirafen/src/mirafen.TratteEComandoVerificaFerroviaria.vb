@@ -34,10 +34,10 @@ Partial Public Class mirafen
                 Try
                     Dim DesignSpeedSDC As Autodesk.Civil.DatabaseServices.DesignSpeedCollection = m_Alignment.DesignSpeeds
                     For i As Object = 0 To m_Alignment.Entities.Count - 1
-                        Dim MioAllineamento As Autodesk.Civil.DatabaseServices.AlignmentEntity = m_Alignment.Entities.GetEntityByOrder(CInt(i))
+                        Dim entita As Autodesk.Civil.DatabaseServices.AlignmentEntity = m_Alignment.Entities.GetEntityByOrder(CInt(i))
                         ' The first sub-entity's start station is taken as the start of the whole
                         ' element.
-                        Dim inizioAllineamento As Double = MioAllineamento.Item(0).StartStation
+                        Dim inizioAllineamento As Double = entita.Item(0).StartStation
 
                         ' A station without a design speed makes GetDesignSpeed fail, and the
                         ' error is ignored so the scan goes on.
@@ -46,9 +46,9 @@ Partial Public Class mirafen
                         Catch
                         End Try
 
-                        Select Case MioAllineamento.EntityType
+                        Select Case entita.EntityType
                             Case AlignmentEntityType.Line
-                                Dim retta As Autodesk.Civil.DatabaseServices.AlignmentLine = CType(MioAllineamento, Autodesk.Civil.DatabaseServices.AlignmentLine)
+                                Dim retta As Autodesk.Civil.DatabaseServices.AlignmentLine = CType(entita, Autodesk.Civil.DatabaseServices.AlignmentLine)
 
                                 ' cerca la velocita
                                 Dim TempIniziale As Integer = 0
@@ -93,7 +93,7 @@ Partial Public Class mirafen
                                 End If
 
                             Case AlignmentEntityType.Arc
-                                Dim arc As Autodesk.Civil.DatabaseServices.AlignmentArc = CType(MioAllineamento, Autodesk.Civil.DatabaseServices.AlignmentArc)
+                                Dim arc As Autodesk.Civil.DatabaseServices.AlignmentArc = CType(entita, Autodesk.Civil.DatabaseServices.AlignmentArc)
 
                                 ' cerca la velocita
                                 Dim TempIniziale As Integer = 0
@@ -135,7 +135,7 @@ Partial Public Class mirafen
                                 ' fails, the Catch handles it as a spiral-curve-spiral group, and
                                 ' that Catch also takes any error raised by the first loop.
                                 Try
-                                    cv = CType(MioAllineamento, Autodesk.Civil.DatabaseServices.AlignmentSpiral)
+                                    cv = CType(entita, Autodesk.Civil.DatabaseServices.AlignmentSpiral)
                                     For ix As Integer = 0 To DesignSpeedSDC.Count - 2
                                         If cv.StartStation >= DesignSpeedSDC(ix).Station And cv.StartStation <= DesignSpeedSDC(ix + 1).Station Then
                                             TempIniziale = DesignSpeedSDC(ix).SpeedNumber
@@ -146,7 +146,7 @@ Partial Public Class mirafen
                                         End If
                                     Next
                                 Catch
-                                    sc = CType(MioAllineamento, Autodesk.Civil.DatabaseServices.AlignmentSCS)
+                                    sc = CType(entita, Autodesk.Civil.DatabaseServices.AlignmentSCS)
                                     ' cerca la velocita
                                     For ix As Integer = 0 To DesignSpeedSDC.Count - 2
                                         If sc.StartStation >= DesignSpeedSDC(ix).Station And sc.StartStation <= DesignSpeedSDC(ix + 1).Station Then
@@ -176,7 +176,7 @@ Partial Public Class mirafen
 
                             Case AlignmentEntityType.SpiralCurveSpiral, AlignmentEntityType.SpiralCurve, AlignmentEntityType.CurveSpiral
                                 ' identifica gli estremi della progressiva
-                                Dim sc As Autodesk.Civil.DatabaseServices.AlignmentCurve = CType(MioAllineamento, Autodesk.Civil.DatabaseServices.AlignmentCurve)
+                                Dim sc As Autodesk.Civil.DatabaseServices.AlignmentCurve = CType(entita, Autodesk.Civil.DatabaseServices.AlignmentCurve)
 
                                 ' cerca la velocita
                                 Dim TempIniziale As Integer = 0
@@ -211,7 +211,7 @@ Partial Public Class mirafen
 
                             Case AlignmentEntityType.SpiralCurveSpiralSpiralCurveSpiral
                                 ' identifica gli estremi della progressiva
-                                Dim sc As Autodesk.Civil.DatabaseServices.AlignmentSCSSCS = CType(MioAllineamento, Autodesk.Civil.DatabaseServices.AlignmentSCSSCS)
+                                Dim sc As Autodesk.Civil.DatabaseServices.AlignmentSCSSCS = CType(entita, Autodesk.Civil.DatabaseServices.AlignmentSCSSCS)
                                 ' cerca la velocita
                                 Dim TempIniziale As Integer = 0
                                 Dim TempFinale As Integer = 0
@@ -243,7 +243,7 @@ Partial Public Class mirafen
 
                             Case AlignmentEntityType.SpiralCurveSpiralCurveSpiral
                                 ' identifica gli estremi della progressiva
-                                Dim sc As Autodesk.Civil.DatabaseServices.AlignmentSCSCS = CType(MioAllineamento, Autodesk.Civil.DatabaseServices.AlignmentSCSCS)
+                                Dim sc As Autodesk.Civil.DatabaseServices.AlignmentSCSCS = CType(entita, Autodesk.Civil.DatabaseServices.AlignmentSCSCS)
                                 ' cerca la velocita
                                 Dim TempIniziale As Integer = 0
                                 Dim TempFinale As Integer = 0
@@ -276,7 +276,7 @@ Partial Public Class mirafen
                             Case AlignmentEntityType.SpiralLineSpiral, AlignmentEntityType.SpiralLine, AlignmentEntityType.LineSpiral
                                 Dim sts As Autodesk.Civil.DatabaseServices.AlignmentCurve = Nothing
                                 ' identifica gli estremi della progressiva
-                                sts = CType(MioAllineamento, Autodesk.Civil.DatabaseServices.AlignmentCurve)
+                                sts = CType(entita, Autodesk.Civil.DatabaseServices.AlignmentCurve)
                                 ' cerca la velocita
                                 Dim TempIniziale As Integer = 0
                                 Dim TempFinale As Integer = 0

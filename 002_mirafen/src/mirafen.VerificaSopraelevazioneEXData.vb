@@ -429,15 +429,15 @@ Partial Public Class mirafen
     Public Function ScriviProgressiva(ByVal p As Double) As String
         Dim prog As String
         'progressiva al metro e non al centimetro
-        Dim ProgressivaMetri As Double = Math.Round(p, 2) / 1000
+        Dim ProgressivaKm As Double = Math.Round(p, 2) / 1000
         ' The metres past the kilometre, rounded to the centimetre, as five digits. Example: p 2500
         ' gives "50000", then "2+500.00". p 3000 gives "3+000.00", p -50 gives "-0+050.00".
-        Dim decimale As String = Math.Abs(Math.Round(p, 2) - Math.Truncate(ProgressivaMetri) * 1000).ToString("000.00", Globalization.CultureInfo.InvariantCulture).Replace(".", "")
+        Dim decimale As String = Math.Abs(Math.Round(p, 2) - Math.Truncate(ProgressivaKm) * 1000).ToString("000.00", Globalization.CultureInfo.InvariantCulture).Replace(".", "")
 
         If p >= 0 Then
-            prog = (Convert.ToString(Math.Abs(Math.Truncate(ProgressivaMetri))) & "+" & decimale.Substring(0, 3) + "." + decimale.Substring(3, 2))
+            prog = (Convert.ToString(Math.Abs(Math.Truncate(ProgressivaKm))) & "+" & decimale.Substring(0, 3) + "." + decimale.Substring(3, 2))
         Else
-            prog = ("-" & Convert.ToString(Math.Abs(Math.Truncate(ProgressivaMetri))) & "+" & decimale.Substring(0, 3) + "." + decimale.Substring(3, 2))
+            prog = ("-" & Convert.ToString(Math.Abs(Math.Truncate(ProgressivaKm))) & "+" & decimale.Substring(0, 3) + "." + decimale.Substring(3, 2))
         End If
         Return prog
     End Function
