@@ -54,7 +54,7 @@ Partial Public Class mirafen
             ' datiT must hold at least four comma-separated numbers. With fewer, or with
             ' non-numeric text, the exception ends the method in the Catch, which writes it to the
             ' report.
-            Dim NomiParametri() As String = datiT.Split({","c}, StringSplitOptions.None)
+            Dim vel() As String = datiT.Split({","c}, StringSplitOptions.None)
 
             ' Selects the project whose settings leggeXML reads below.
             Dim NE As String = ReadObjectXDATA("NE")
@@ -74,10 +74,10 @@ Partial Public Class mirafen
                              " Curva a raggio variabile, da progressiva " & ScriviProgressiva(oC.StartStation) & " a " & ScriviProgressiva(oC.EndStation) &
                              " [Lunghezza=" & Math.Round(lP, 4).ToString & "m, Raggio=" & Math.Round(Rad, 4).ToString &
                              "m, Variazione sopraelevazione=" & Math.Round(DeltaD, 0).ToString & "mm]")
-            writer.WriteLine("       > A = " & Math.Round(CDbl(NomiParametri(0)), 2).ToString & "Km/h")
-            writer.WriteLine("       > B = " & Math.Round(CDbl(NomiParametri(1)), 2).ToString & "Km/h")
-            writer.WriteLine("       > C = " & Math.Round(CDbl(NomiParametri(2)), 2).ToString & "Km/h")
-            writer.WriteLine("       > P = " & Math.Round(CDbl(NomiParametri(3)), 2).ToString & "Km/h")
+            writer.WriteLine("       > A = " & Math.Round(CDbl(vel(0)), 2).ToString & "Km/h")
+            writer.WriteLine("       > B = " & Math.Round(CDbl(vel(1)), 2).ToString & "Km/h")
+            writer.WriteLine("       > C = " & Math.Round(CDbl(vel(2)), 2).ToString & "Km/h")
+            writer.WriteLine("       > P = " & Math.Round(CDbl(vel(3)), 2).ToString & "Km/h")
 
             nodo1 = nodi.Add((pos + 1).ToString, (pos + 1).ToString & " - Curva a raggio variabile")
             nodo1.Tag = (pos + 1).ToString
@@ -90,7 +90,7 @@ Partial Public Class mirafen
 
 
             Dim indice As Integer = 0
-            ' indice counts every rank, not only the matching one, so NomiParametri(indice) is the
+            ' indice counts every rank, not only the matching one, so vel(indice) is the
             ' speed at the same position as the rank in nomiRanghi. The order of datiT must match
             ' the order of nomiRanghi.
             For Each nomerango In nomiRanghi
@@ -109,7 +109,7 @@ Partial Public Class mirafen
 
                     SingoloEL.progressive.Add("Iniziale", ScriviProgressiva(oC.StartStation))
                     SingoloEL.progressive.Add("Finale", ScriviProgressiva(oC.EndStation))
-                    SingoloEL.progressive.Add(nomerango, Math.Round(CDbl(NomiParametri(indice)), 2).ToString & "Km/h")
+                    SingoloEL.progressive.Add(nomerango, Math.Round(CDbl(vel(indice)), 2).ToString & "Km/h")
                     SingoloEL.progressive.Add("Lunghezza", Math.Round(lP, 4).ToString & "m")
                     SingoloEL.progressive.Add("Raggio", Math.Round(Rad, 4).ToString & "m")
                     SingoloEL.progressive.Add("Punto Iniziale", Math.Round(oC.StartPoint.X, 3).ToString & "," & Math.Round(oC.StartPoint.Y, 3).ToString)
@@ -117,7 +117,7 @@ Partial Public Class mirafen
 
                     writer.WriteLine("Rango " & nomerango)
                     'PARAMETRI CINEMATICI
-                    Dim V As Double = CDbl(NomiParametri(indice))
+                    Dim V As Double = CDbl(vel(indice))
                     ' If either end has no cant critical station within 0.1, DeltaD and Deltai
                     ' stay 0, every required length below is 0 and the length checks pass.
                     ' Both branches compute Deltai the same way, with RadiusIn at the start and

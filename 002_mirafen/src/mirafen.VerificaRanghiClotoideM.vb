@@ -40,7 +40,7 @@ Partial Public Class mirafen
             ' datiT holds one speed per rank in km/h, separated by commas. A speed written with a
             ' decimal comma would therefore split into two fields and shift every later rank's
             ' speed.
-            Dim posDati() As String = datiT.Split(",")
+            Dim vel() As String = datiT.Split(",")
 
             'lettura Norma corrente
             Dim norma As String = ReadObjectXDATA("NE")
@@ -59,10 +59,10 @@ Partial Public Class mirafen
             writer.WriteLine()
             writer.WriteLine("ID=" & pos + 1 & "." & subentity & " " & "Curva a raggio variabile, da progressiva " & ScriviProgressiva(oC.StartStation) & " a " & ScriviProgressiva(oC.EndStation) & " [Lunghezza=" & Math.Round(lungh, 4) & "m, Raggio=" & Math.Round(R, 4) & "m, Variazione sopraelevazione=" & Math.Round(delta_D, 0) & "mm]")
 
-            writer.WriteLine("       > A = " & Math.Round(CDbl(posDati(0)), 2) & "Km/h")
-            writer.WriteLine("       > B = " & Math.Round(CDbl(posDati(1)), 2) & "Km/h")
-            writer.WriteLine("       > C = " & Math.Round(CDbl(posDati(2)), 2) & "Km/h")
-            writer.WriteLine("       > P = " & Math.Round(CDbl(posDati(3)), 2) & "Km/h")
+            writer.WriteLine("       > A = " & Math.Round(CDbl(vel(0)), 2) & "Km/h")
+            writer.WriteLine("       > B = " & Math.Round(CDbl(vel(1)), 2) & "Km/h")
+            writer.WriteLine("       > C = " & Math.Round(CDbl(vel(2)), 2) & "Km/h")
+            writer.WriteLine("       > P = " & Math.Round(CDbl(vel(3)), 2) & "Km/h")
 
             ' The node key and tag use the 1-based position, matching the ID written to the
             ' report.
@@ -82,7 +82,7 @@ Partial Public Class mirafen
             Dim pos2 As Integer = 0
 
             ' pos2 advances for every rank, not only the selected one (see the end of the loop).
-            ' So posDati(pos2) is the speed at the same index as the rank's position in
+            ' So vel(pos2) is the speed at the same index as the rank's position in
             ' nomiRanghi, and the order of nomiRanghi must match the order of speeds in datiT.
             For Each iRange As String In nomiRanghi
                 If iRange = rangosel Then
@@ -96,7 +96,7 @@ Partial Public Class mirafen
                     dati.tipo = "Curva a raggio variabile"
                     dati.progressive.Add("Iniziale", ScriviProgressiva(oC.StartStation))
                     dati.progressive.Add("Finale", ScriviProgressiva(oC.EndStation))
-                    dati.progressive.Add(iRange, Math.Round(CDbl(posDati(pos2)), 2) & "Km/h")
+                    dati.progressive.Add(iRange, Math.Round(CDbl(vel(pos2)), 2) & "Km/h")
                     dati.progressive.Add("Lunghezza", Math.Round(lungh, 4) & "m")
                     dati.progressive.Add("Raggio", Math.Round(R, 4) & "m")
                     dati.progressive.Add("Punto Iniziale", Math.Round(oC.StartPoint.X, 3) & "," & Math.Round(oC.StartPoint.Y, 3))
@@ -109,7 +109,7 @@ Partial Public Class mirafen
 
                     ' The speed for this rank, in km/h, drives every kinematic value and the slope
                     ' band.
-                    Dim Cs_start As Double = CDbl(posDati(pos2))
+                    Dim Cs_start As Double = CDbl(vel(pos2))
                     Dim Cs_ As Double = Cs_start
 
                     ' A cant critical station is looked up within 0.1 of each end station. If

@@ -36,7 +36,7 @@ Partial Public Class mirafen
             Dim rC2 As Double = oC.RadiusOut
             ' Empty fields are kept, so positions stay aligned with nomiRanghi. The header lines
             ' need at least four fields; fewer ends the method before any rank is checked.
-            Dim c() As String = datiT.Split({","c}, StringSplitOptions.None)
+            Dim vel() As String = datiT.Split({","c}, StringSplitOptions.None)
             Dim NE As String = ReadObjectXDATA("NE")
 
             Dim varSopra As Double = 0
@@ -56,10 +56,10 @@ Partial Public Class mirafen
             Dim valD2 As String
 
             writer.WriteLine("ID=" + (pos + 1).ToString + "." + subentity.ToString + " Curva a raggio variabile, da progressiva " + ScriviProgressiva(oC.StartStation) + " a " + ScriviProgressiva(oC.EndStation) + " [Lunghezza=" + Math.Round(lunghezza, 4).ToString + "m, " + "Raggio=" + Math.Round(oldRaggio, 4).ToString + "m, " + "Variazione sopraelevazione=" + Math.Round(varSopra).ToString + "mm]")
-            writer.WriteLine("       > A = " + Math.Round(CDbl(c(0)), 2).ToString + "Km/h")
-            writer.WriteLine("       > B = " + Math.Round(CDbl(c(1)), 2).ToString + "Km/h")
-            writer.WriteLine("       > C = " + Math.Round(CDbl(c(2)), 2).ToString + "Km/h")
-            writer.WriteLine("       > P = " + Math.Round(CDbl(c(3)), 2).ToString + "Km/h")
+            writer.WriteLine("       > A = " + Math.Round(CDbl(vel(0)), 2).ToString + "Km/h")
+            writer.WriteLine("       > B = " + Math.Round(CDbl(vel(1)), 2).ToString + "Km/h")
+            writer.WriteLine("       > C = " + Math.Round(CDbl(vel(2)), 2).ToString + "Km/h")
+            writer.WriteLine("       > P = " + Math.Round(CDbl(vel(3)), 2).ToString + "Km/h")
             newNode1 = nodi.Add(Convert.ToString(pos + 1) + "." + subentity.ToString, Convert.ToString(pos + 1) + "." + subentity.ToString + " - " + "Curva a raggio variabile")
             newNode1.Tag = (pos + 1).ToString + "." + subentity.ToString
             ' Starts as OK; any failed check below calls IconaNodoErrore on this node.
@@ -76,7 +76,7 @@ Partial Public Class mirafen
             Dim index As Integer = 0
 
             ' Only the rank equal to rangoSel is checked, but index advances on every name. So the
-            ' speed read from c(index) is the field at the rank's position in nomiRanghi, and the
+            ' speed read from vel(index) is the field at the rank's position in nomiRanghi, and the
             ' two lists must keep the same order.
             For Each sel As String In nomiRanghi
                 If sel = rangoSel Then
@@ -90,7 +90,7 @@ Partial Public Class mirafen
                     datoEnt.progressive.Add("Finale", ScriviProgressiva(oC.EndStation))
                     ' Keyed by the rank name, so a rank named like another key here (for example
                     ' "Lunghezza") makes Add throw, and the catch drops the rank.
-                    datoEnt.progressive.Add(sel, Math.Round(CDbl(c(index)), 2).ToString + "Km/h")
+                    datoEnt.progressive.Add(sel, Math.Round(CDbl(vel(index)), 2).ToString + "Km/h")
                     datoEnt.progressive.Add("Lunghezza", Math.Round(lunghezza, 4).ToString + "m")
                     datoEnt.progressive.Add("Raggio", Math.Round(oldRaggio, 4).ToString + "m")
 
@@ -98,7 +98,7 @@ Partial Public Class mirafen
                     datoEnt.progressive.Add("Punto Finale", Math.Round(oC.EndPoint.X, 3).ToString + "," + Math.Round(oC.EndPoint.Y, 3).ToString)
 
                     writer.WriteLine("Rango " + sel)
-                    Dim velModello As Double = CDbl(c(index))
+                    Dim velModello As Double = CDbl(vel(index))
 
                     Dim somInsSopra As Double
                     Dim insufSopra As Double
@@ -169,16 +169,16 @@ Partial Public Class mirafen
                     datoEnt.progressive.Add("Variazione dell'insufficienza di sopraelevazione ΔI", Math.Round(varInsSopra, 0).ToString + "mm")
                     writer.WriteLine("       > Variazione dell'insufficienza di sopraelevazione ΔI = " + Math.Round(varInsSopra, 0).ToString + "mm")
                     ' With ΔI = 136 mm, V = 100 km/h and L = 100 m: 136/153 · 100/360 ≈ 0.247.
-                    Dim contraccolpo As Double = (varInsSopra / 153) * CDbl(c(index)) / (3.6 * lunghezza)
+                    Dim contraccolpo As Double = (varInsSopra / 153) * CDbl(vel(index)) / (3.6 * lunghezza)
                     datoEnt.progressive.Add("Contraccolpo Ψ", Math.Round(contraccolpo, 4).ToString + "m/s2")
                     writer.WriteLine("       > Contraccolpo Ψ = " + Math.Round(contraccolpo, 4).ToString + "m/s2")
 
                     ' With ΔD = 100 mm, V = 100 km/h and L = 100 m: 100·100/540000 ≈ 0.0185 rad/s.
-                    Dim rollio As Double = (varSopra * CDbl(c(index))) / (5400 * lunghezza)
+                    Dim rollio As Double = (varSopra * CDbl(vel(index))) / (5400 * lunghezza)
                     datoEnt.progressive.Add("Rollio ω", Math.Round(rollio, 4).ToString + "rad/s")
                     writer.WriteLine("       > Rollio ω = " + Math.Round(rollio, 4).ToString + "rad/s")
 
-                    Dim velocitaSollev As Double = (varSopra * CDbl(c(index))) / (3.6 * lunghezza)
+                    Dim velocitaSollev As Double = (varSopra * CDbl(vel(index))) / (3.6 * lunghezza)
                     datoEnt.progressive.Add("Velocità sollevamento", Math.Round(velocitaSollev, 0).ToString + "mm/s")
                     writer.WriteLine("       > Velocità sollevamento = " + Math.Round(velocitaSollev, 0).ToString + "mm/s")
 
@@ -191,11 +191,11 @@ Partial Public Class mirafen
 
                     ' With the same inputs, 100·100/360 ≈ 27.8 mm/s; the rank's dD/dt limit bounds
                     ' this rate through the minimum length check.
-                    Dim ratioSopra As Double = (varSopra * CDbl(c(index))) / (3.6 * lunghezza)
+                    Dim ratioSopra As Double = (varSopra * CDbl(vel(index))) / (3.6 * lunghezza)
                     datoEnt.progressive.Add("Rapporto di variazione di sopraelevazione dD/dt", Math.Round(ratioSopra, 0).ToString + "mm/s")
                     writer.WriteLine("       > Rapporto di variazione di sopraelevazione dD/dt = " + Math.Round(ratioSopra, 0).ToString + "mm/s")
 
-                    Dim ratioInsufSopra As Double = (varInsSopra * CDbl(c(index))) / (3.6 * lunghezza)
+                    Dim ratioInsufSopra As Double = (varInsSopra * CDbl(vel(index))) / (3.6 * lunghezza)
                     datoEnt.progressive.Add("Rapporto di variazione dell'insufficienza di sopraelevazione dI/dt", Math.Round(ratioInsufSopra, 0).ToString + "mm/s")
                     writer.WriteLine("       > Rapporto di variazione dell'insufficienza di sopraelevazione dI/dt = " + Math.Round(ratioInsufSopra, 0).ToString + "mm/s")
 

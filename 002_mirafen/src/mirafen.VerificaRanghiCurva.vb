@@ -38,7 +38,7 @@ Partial Public Class mirafen
             ' The length is taken as the station difference along the alignment.
             Arc_Lunghezza = oC.EndStation - oC.StartStation
             Arc_Raggio = oC.Radius
-            Dim values As String() = datiT.Split(",")
+            Dim vel As String() = datiT.Split(",")
 
             NE = ReadObjectXDATA("NE")
 
@@ -62,10 +62,10 @@ Partial Public Class mirafen
 
             'Scrive i dati nella relazione
             writer.WriteLine("ID=" & pos + 1 & " Curva circolare, da progressiva " & ScriviProgressiva(oC.StartStation) & " a " & ScriviProgressiva(oC.EndStation) & " [Lunghezza=" & Math.Round(Arc_Lunghezza, 4) & "m, Raggio=" & Math.Round(oC.Radius, 4) & "m, Sopraelevazione=" & Math.Round(sopraelevazione, 0) & "mm]")
-            writer.WriteLine("       > A = " & Math.Round(CDbl(values(0)), 2) & "Km/h")
-            writer.WriteLine("       > B = " & Math.Round(CDbl(values(1)), 2) & "Km/h")
-            writer.WriteLine("       > C = " & Math.Round(CDbl(values(2)), 2) & "Km/h")
-            writer.WriteLine("       > P = " & Math.Round(CDbl(values(3)), 2) & "Km/h")
+            writer.WriteLine("       > A = " & Math.Round(CDbl(vel(0)), 2) & "Km/h")
+            writer.WriteLine("       > B = " & Math.Round(CDbl(vel(1)), 2) & "Km/h")
+            writer.WriteLine("       > C = " & Math.Round(CDbl(vel(2)), 2) & "Km/h")
+            writer.WriteLine("       > P = " & Math.Round(CDbl(vel(3)), 2) & "Km/h")
 
             nodoalignment = nodi.Add(Convert.ToString(pos + 1), Convert.ToString(pos + 1) & " - Curva circolare")
             ' The tag holds the 1-based position as text, the same value used as the node key.
@@ -95,7 +95,7 @@ Partial Public Class mirafen
 
                     ' The speed is stored under the rank name itself. Dictionary.Add throws if
                     ' that name equals one of the other keys added here.
-                    oTemp.progressive.Add(rango, Math.Round(CDbl(values(cont)), 2) & "Km/h")
+                    oTemp.progressive.Add(rango, Math.Round(CDbl(vel(cont)), 2) & "Km/h")
                     oTemp.progressive.Add("Lunghezza", Math.Round(Arc_Lunghezza, 4) & "m")
                     oTemp.progressive.Add("Raggio", Math.Round(oC.Radius, 4) & "m")
                     oTemp.progressive.Add("Punto Iniziale", Math.Round(oC.StartPoint.X, 3) & "," & Math.Round(oC.StartPoint.Y, 3))
@@ -107,7 +107,7 @@ Partial Public Class mirafen
                     'Velocità imposta
                     Dim vi, vf, Vd As Double
 
-                    vi = CDbl(values(cont))
+                    vi = CDbl(vel(cont))
                     ' The cant excess is that of the slowest trains, at the minimum speed.
                     vf = Vmin
                     Vd = vi
@@ -270,7 +270,7 @@ Partial Public Class mirafen
                     ' partial entry in the list.
                     Me.m_listaDati.Add(oTemp)
                 End If
-                ' The index advances for every rank, not just the selected one, so values(cont) is
+                ' The index advances for every rank, not just the selected one, so vel(cont) is
                 ' the speed at that rank's position in nomiRanghi. The order of datiT must
                 ' therefore match nomiRanghi.
                 cont += 1

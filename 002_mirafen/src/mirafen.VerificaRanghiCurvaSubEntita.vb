@@ -51,7 +51,7 @@ Partial Public Class mirafen
             ' needs at least as many comma-separated values as nomiRanghi has entries, in the same
             ' order. Because the split is on commas, a speed cannot use a comma as its decimal
             ' separator.
-            Dim vTempi As String() = datiT.Split(",")
+            Dim vel As String() = datiT.Split(",")
 
             Dim NE As String = ReadObjectXDATA("NE")
             Dim emax As Double = ReadObjectXDATA("Emax")
@@ -70,10 +70,10 @@ Partial Public Class mirafen
 
             writer.WriteLine()
             writer.WriteLine("ID=" & pos + 1 & "." & subentity & " Curva circolare, da progressiva " & ScriviProgressiva(oC.StartStation) & " a " & ScriviProgressiva(oC.EndStation) & " [Lunghezza=" & Math.Round(lunghezza, 4) & "m, Raggio=" & Math.Round(oC.Radius, 4) & "m, Sopraelevazione=" & Math.Round(sopraelevazione, 0) & "mm]")
-            writer.WriteLine("       > A = " & Math.Round(CDbl(vTempi(0)), 2) & "Km/h")
-            writer.WriteLine("       > B = " & Math.Round(CDbl(vTempi(1)), 2) & "Km/h")
-            writer.WriteLine("       > C = " & Math.Round(CDbl(vTempi(2)), 2) & "Km/h")
-            writer.WriteLine("       > P = " & Math.Round(CDbl(vTempi(3)), 2) & "Km/h")
+            writer.WriteLine("       > A = " & Math.Round(CDbl(vel(0)), 2) & "Km/h")
+            writer.WriteLine("       > B = " & Math.Round(CDbl(vel(1)), 2) & "Km/h")
+            writer.WriteLine("       > C = " & Math.Round(CDbl(vel(2)), 2) & "Km/h")
+            writer.WriteLine("       > P = " & Math.Round(CDbl(vel(3)), 2) & "Km/h")
             tn = nodi.Add(Convert.ToString(pos + 1) & "." & subentity, Convert.ToString(pos + 1) & "." & subentity & " - Curva circolare")
             tn.Tag = (pos + 1).ToString & "." & subentity
             ' The node starts as OK, and each failing check below switches it to STOP; nothing
@@ -99,14 +99,14 @@ Partial Public Class mirafen
                     dati.tipo = "Curva circolare"
                     dati.progressive.Add("Iniziale", ScriviProgressiva(oC.StartStation))
                     dati.progressive.Add("Finale", ScriviProgressiva(oC.EndStation))
-                    dati.progressive.Add(rango, Math.Round(CDbl(vTempi(j)), 2) & "Km/h")
+                    dati.progressive.Add(rango, Math.Round(CDbl(vel(j)), 2) & "Km/h")
                     dati.progressive.Add("Lunghezza", Math.Round(lunghezza, 4) & "m")
                     dati.progressive.Add("Raggio", Math.Round(oC.Radius, 4) & "m")
                     dati.progressive.Add("Punto Iniziale", Math.Round(oC.StartPoint.X, 3) & "," & Math.Round(oC.StartPoint.Y, 3))
                     dati.progressive.Add("Punto Finale", Math.Round(oC.EndPoint.X, 3) & "," & Math.Round(oC.EndPoint.Y, 3))
 
                     writer.WriteLine("Rango " & rango)
-                    Dim VC As Double = vTempi(j)
+                    Dim VC As Double = vel(j)
                     ' The excess and the overcompensated acceleration are those of the slowest
                     ' trains, at the minimum speed.
                     Dim VCC As Double = Vmin
