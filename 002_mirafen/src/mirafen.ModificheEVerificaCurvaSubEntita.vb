@@ -102,9 +102,9 @@ Partial Public Class mirafen
             Dim lunghezza As Double = oC.EndStation - oC.StartStation
             Dim raggio As Double = oC.Radius
             Dim NE As String = ReadObjectXDATA("NE")
-            Dim IAmax As Double = ReadObjectXDATA("Imax")
-            Dim EAmax As Double = ReadObjectXDATA("Emax")
-            Dim DAmax As Double = ReadObjectXDATA("Dmax")
+            Dim Imax As Double = ReadObjectXDATA("Imax")
+            Dim Emax As Double = ReadObjectXDATA("Emax")
+            Dim Dmax As Double = ReadObjectXDATA("Dmax")
             Dim dato As New datiEnt
             dato.progressive = New Dictionary(Of String, String)
             dato.verifiche = New Dictionary(Of String, List(Of String))
@@ -174,24 +174,24 @@ Partial Public Class mirafen
             ' Verifica normativa
             writer.WriteLine("Verifica Normativa")
             dato.editabili.Add("Raggio", raggio.ToString("0.0"))
-            Dim rmax = Vmax ^ 2 / raggio
-            Dim rmin = Vmin ^ 2 / raggio
+            Dim a_vmax = Vmax ^ 2 / raggio
+            Dim a_vmin = Vmin ^ 2 / raggio
             ' Calcolo raggio MIN e MAX ammissibili
-            Dim rRmin As Double = 11.8 / (DAmax + IAmax) * Vmax ^ 2
-            ' This is the largest radius at which the maximum cant leaves no more than EAmax
-            ' of excess at Vmin. If DAmax equals EAmax the result is infinite and the upper
-            ' bound never fails; if DAmax is smaller the result is negative and the range
+            Dim rRmin As Double = 11.8 / (Dmax + Imax) * Vmax ^ 2
+            ' This is the largest radius at which the maximum cant leaves no more than Emax
+            ' of excess at Vmin. If Dmax equals Emax the result is infinite and the upper
+            ' bound never fails; if Dmax is smaller the result is negative and the range
             ' check always fails.
-            Dim rRmax As Double = 11.8 / (DAmax - EAmax) * Vmin ^ 2
-            ' From 11.8*Vmax^2/R - IAmax <= D <= 11.8*Vmin^2/R + EAmax, a common cant D exists
-            ' only when R >= 11.8*(Vmax^2 - Vmin^2)/(EAmax + IAmax).
-            Dim rRass As Double = 11.8 * (Vmax ^ 2 - Vmin ^ 2) / (EAmax + IAmax)
+            Dim rRmax As Double = 11.8 / (Dmax - Emax) * Vmin ^ 2
+            ' From 11.8*Vmax^2/R - Imax <= D <= 11.8*Vmin^2/R + Emax, a common cant D exists
+            ' only when R >= 11.8*(Vmax^2 - Vmin^2)/(Emax + Imax).
+            Dim rRass As Double = 11.8 * (Vmax ^ 2 - Vmin ^ 2) / (Emax + Imax)
             ' This ratio is the cant needed at radius rRass, where one cant meets both the
             ' deficiency limit at Vmax and the excess limit at Vmin. A cant above 160 mm is
             ' not allowed, so in that case the radius must instead fall between rRmin and
             ' rRmax. With Vmax equal to Vmin the denominator is zero, and this branch is taken
             ' whenever the numerator is positive.
-            If (IAmax * Vmin ^ 2 + EAmax * Vmax ^ 2) / (Vmax ^ 2 - Vmin ^ 2) > 160 Then
+            If (Imax * Vmin ^ 2 + Emax * Vmax ^ 2) / (Vmax ^ 2 - Vmin ^ 2) > 160 Then
                 If raggio >= rRmin And raggio <= rRmax Then
                     writer.WriteLine("       > Raggio della curva OK (compreso tra " & Math.Round(rRmin, 4) & "m e " & Math.Round(rRmax, 4) & "m)")
                     ' Entry layout is status, measured value, then limits. The radius range
@@ -253,12 +253,12 @@ Partial Public Class mirafen
             '------------------------------------
             ' VERIFICA INSUFFICIENZA SOPRAELEVAZIONE MASSIMA
             '------------------------------------
-            If inufficienzaSopraelevazione <= IAmax Then
-                writer.WriteLine("       > Insufficienza di sopraelevazione OK (minore di " & IAmax & "mm)")
-                dato.verifiche.Add("Insufficienza di sopraelevazione massima", New List(Of String) From {"OK", Math.Round(inufficienzaSopraelevazione, 0) & "mm", "", Math.Round(IAmax, 0) & "mm"})
+            If inufficienzaSopraelevazione <= Imax Then
+                writer.WriteLine("       > Insufficienza di sopraelevazione OK (minore di " & Imax & "mm)")
+                dato.verifiche.Add("Insufficienza di sopraelevazione massima", New List(Of String) From {"OK", Math.Round(inufficienzaSopraelevazione, 0) & "mm", "", Math.Round(Imax, 0) & "mm"})
             Else
-                writer.WriteLine("       > Insufficienza di sopraelevazione NON verificata (maggiore di " & IAmax & "mm)")
-                dato.verifiche.Add("Insufficienza di sopraelevazione massima", New List(Of String) From {"KO", Math.Round(inufficienzaSopraelevazione, 0) & "mm", "", Math.Round(IAmax, 0) & "mm"})
+                writer.WriteLine("       > Insufficienza di sopraelevazione NON verificata (maggiore di " & Imax & "mm)")
+                dato.verifiche.Add("Insufficienza di sopraelevazione massima", New List(Of String) From {"KO", Math.Round(inufficienzaSopraelevazione, 0) & "mm", "", Math.Round(Imax, 0) & "mm"})
                 IconaNodoErrore(node, "STOP")
             End If
             '------------------------------------
@@ -285,7 +285,7 @@ Partial Public Class mirafen
             '------------------------------------
             ' VERIFICA ECCESSO SOPRAELEVAZIONE MASSIMA
             '------------------------------------
-            Dim eccAmax As Double = EAmax
+            Dim eccAmax As Double = Emax
             If eccessoSopraelevazione <= eccAmax Then
                 writer.WriteLine("       > Eccesso sopraeleveazione massimo OK (minore di " & eccAmax & "mm)")
                 dato.verifiche.Add("Eccesso sopraeleveazione massimo", New List(Of String) From {"OK", Math.Round(eccessoSopraelevazione, 0) & "mm", "", Math.Round(eccAmax, 0) & "mm"})

@@ -62,9 +62,9 @@ Partial Public Class mirafen
             ' Cant is read only at the curve's start station, within 0.1 of it, and stays 0 if no
             ' critical station is found there. The factor 1000 treats AppliedCANT as metres, so
             ' the rest of the method works in mm.
-            Dim isdxc As CANTCriticalStation = m_Alignment.CANTCriticalStaitons.GetCriticalStationAt(oC.StartStation, 0.1)
-            If Not IsNothing(isdxc) Then
-                sopraelevazione = isdxc.AppliedCANT * 1000
+            Dim oCriticalStation As CANTCriticalStation = m_Alignment.CANTCriticalStaitons.GetCriticalStationAt(oC.StartStation, 0.1)
+            If Not IsNothing(oCriticalStation) Then
+                sopraelevazione = oCriticalStation.AppliedCANT * 1000
             End If
 
 
