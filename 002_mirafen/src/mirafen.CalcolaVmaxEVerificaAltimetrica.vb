@@ -354,11 +354,11 @@ Partial Public Class mirafen
 
                             Case ProfileEntityType.ParabolaAsymmetric
                                 Dim t As ProfileParabolaAsymmetric = o
-                                verificaAltimetricaParabola(J, t, myPalette.TreeView1.Nodes, f, Vmax, Vmin)
+                                verificaAltimetricaParabolaAsimmetrica(J, t, myPalette.TreeView1.Nodes, f, Vmax, Vmin)
 
                             Case ProfileEntityType.ParabolaSymmetric
                                 Dim t As ProfileParabolaSymmetric = o
-                                verificaAltimetricaParabola2(J, t, myPalette.TreeView1.Nodes, f, Vmax, Vmin)
+                                verificaAltimetricaParabolaSimmetrica(J, t, myPalette.TreeView1.Nodes, f, Vmax, Vmin)
 
                             Case Else
                                 ' altro elemento

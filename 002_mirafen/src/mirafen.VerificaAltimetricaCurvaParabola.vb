@@ -202,7 +202,7 @@ Partial Public Class mirafen
     ''' Same checks as verificaAltimetricaCurva for an asymmetric parabola, using the radius derived
     ''' from K.
     ''' </summary>
-    Private Sub verificaAltimetricaParabola(pos As Integer, oC As ProfileParabolaAsymmetric, nodi As TreeNodeCollection, writer As StreamWriter, Vmax As Double, Vmin As Double)
+    Private Sub verificaAltimetricaParabolaAsimmetrica(pos As Integer, oC As ProfileParabolaAsymmetric, nodi As TreeNodeCollection, writer As StreamWriter, Vmax As Double, Vmin As Double)
         Dim node As TreeNode = Nothing
         Try
 

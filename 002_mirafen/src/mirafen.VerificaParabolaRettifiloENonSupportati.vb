@@ -13,7 +13,7 @@ Partial Public Class mirafen
     Implements IExtensionApplication
 
     'Verifica raccordo Altimetrico Parabolico
-    Private Sub verificaAltimetricaParabola2(ByVal pos As Integer, ByVal oC As ProfileParabolaSymmetric, ByVal nodi As TreeNodeCollection, ByVal writer As IO.StreamWriter, ByVal Vmax As Double, ByVal Vmin As Double)
+    Private Sub verificaAltimetricaParabolaSimmetrica(ByVal pos As Integer, ByVal oC As ProfileParabolaSymmetric, ByVal nodi As TreeNodeCollection, ByVal writer As IO.StreamWriter, ByVal Vmax As Double, ByVal Vmin As Double)
         ' Any exception is written to the report and marks the tree node, but the datiEnt is never
         ' added to m_listaDati.
         Dim n As TreeNode = Nothing
@@ -24,7 +24,7 @@ Partial Public Class mirafen
             Dim RaggioRC As Double = oC.Radius
 
             Dim dati As datiEnt
-            Dim normativa As String = ReadObjectXdata("NE")
+            Dim normativa As String = ReadObjectXDATA("NE")
 
             ' Only the first cant curve starting within 0.1 of the parabola start is considered.
             ' The loop ends there whether or not a matching critical station exists.
@@ -216,10 +216,10 @@ Partial Public Class mirafen
             Dim Lunghezza As Double = oLine.EndStation - oLine.StartStation
 
             Dim dati As datiEnt
-            Dim normativa As String = ReadObjectXdata("NE")
+            Dim normativa As String = ReadObjectXDATA("NE")
             ' Only the exact text "Traffico Misto" selects the mixed-traffic gradient limit; any
             ' other value uses the passenger limit.
-            Dim tipoTraffico As String = ReadObjectXdata("Traffico")
+            Dim tipoTraffico As String = ReadObjectXDATA("Traffico")
 
             'Setta la pendenza del tangente
             Dim pendenza As Double = oLine.Grade * 1000
@@ -383,7 +383,7 @@ Partial Public Class mirafen
             'recupera pk iniziale e finale elemento
             Dim Lunghezza As Double = oLine.EndStation - oLine.StartStation
 
-            Dim normativa As String = ReadObjectXdata("NE")
+            Dim normativa As String = ReadObjectXDATA("NE")
 
             Dim dati As New datiEnt
             dati.progressive = New Dictionary(Of String, String)
