@@ -30,7 +30,7 @@ Partial Public Class mirafen
                 ' m_Alignment must already be set, as VerificaFerroviaria does, and it is reopened
                 ' in this transaction before any read.
                 m_Alignment = myT.GetObject(m_Alignment.ObjectId, OpenMode.ForRead)
-                Dim DisSpeedLoc As Double = 0
+                Dim velocitaProgetto As Double = 0
                 Try
                     Dim DesignSpeedSDC As Autodesk.Civil.DatabaseServices.DesignSpeedCollection = m_Alignment.DesignSpeeds
                     For i As Object = 0 To m_Alignment.Entities.Count - 1
@@ -42,7 +42,7 @@ Partial Public Class mirafen
                         ' A station without a design speed makes GetDesignSpeed fail, and the
                         ' error is ignored so the scan goes on.
                         Try
-                            DisSpeedLoc = DesignSpeedSDC.GetDesignSpeed(inizioAllineamento).Value
+                            velocitaProgetto = DesignSpeedSDC.GetDesignSpeed(inizioAllineamento).Value
                         Catch
                         End Try
 
@@ -51,8 +51,8 @@ Partial Public Class mirafen
                                 Dim retta As Autodesk.Civil.DatabaseServices.AlignmentLine = CType(entita, Autodesk.Civil.DatabaseServices.AlignmentLine)
 
                                 ' cerca la velocita
-                                Dim TempIniziale As Integer = 0
-                                Dim TempFinale As Integer = 0
+                                Dim trattaIniziale As Integer = 0
+                                Dim trattaFinale As Integer = 0
 
                                 ' Consecutive segment stations bound each speed segment, and a
                                 ' station on a shared boundary matches two pairs. The start keeps
@@ -62,10 +62,10 @@ Partial Public Class mirafen
                                 ' 200.
                                 For ix As Integer = 0 To DesignSpeedSDC.Count - 2
                                     If retta.StartStation >= DesignSpeedSDC(ix).Station And retta.StartStation <= DesignSpeedSDC(ix + 1).Station Then
-                                        TempIniziale = DesignSpeedSDC(ix).SpeedNumber
+                                        trattaIniziale = DesignSpeedSDC(ix).SpeedNumber
                                     End If
                                     If retta.EndStation >= DesignSpeedSDC(ix).Station And retta.EndStation <= DesignSpeedSDC(ix + 1).Station Then
-                                        TempFinale = DesignSpeedSDC(ix).SpeedNumber
+                                        trattaFinale = DesignSpeedSDC(ix).SpeedNumber
                                         Exit For
                                     End If
                                 Next
@@ -73,21 +73,21 @@ Partial Public Class mirafen
                                 ' the last segment's start, or there is only one segment and the
                                 ' loop never ran, so the last segment is taken. On an empty
                                 ' collection this throws and the outer Catch shows the message.
-                                If TempIniziale = 0 Then
-                                    TempIniziale = DesignSpeedSDC.Last.SpeedNumber
+                                If trattaIniziale = 0 Then
+                                    trattaIniziale = DesignSpeedSDC.Last.SpeedNumber
                                 End If
-                                If TempFinale = 0 Then
-                                    TempFinale = DesignSpeedSDC.Last.SpeedNumber
+                                If trattaFinale = 0 Then
+                                    trattaFinale = DesignSpeedSDC.Last.SpeedNumber
                                 End If
                                 ' Only elements that start and end in different speed segments
                                 ' count. Both segment numbers are kept once each, in the order
                                 ' first met.
-                                If TempIniziale <> TempFinale Then
-                                    If Not tratte.Contains(TempIniziale) Then
-                                        tratte.Add(TempIniziale)
+                                If trattaIniziale <> trattaFinale Then
+                                    If Not tratte.Contains(trattaIniziale) Then
+                                        tratte.Add(trattaIniziale)
                                     End If
-                                    If Not tratte.Contains(TempFinale) Then
-                                        tratte.Add(TempFinale)
+                                    If Not tratte.Contains(trattaFinale) Then
+                                        tratte.Add(trattaFinale)
                                     End If
 
                                 End If
@@ -96,30 +96,30 @@ Partial Public Class mirafen
                                 Dim arc As Autodesk.Civil.DatabaseServices.AlignmentArc = CType(entita, Autodesk.Civil.DatabaseServices.AlignmentArc)
 
                                 ' cerca la velocita
-                                Dim TempIniziale As Integer = 0
-                                Dim TempFinale As Integer = 0
+                                Dim trattaIniziale As Integer = 0
+                                Dim trattaFinale As Integer = 0
 
                                 For ix As Integer = 0 To DesignSpeedSDC.Count - 2
                                     If arc.StartStation >= DesignSpeedSDC(ix).Station And arc.StartStation <= DesignSpeedSDC(ix + 1).Station Then
-                                        TempIniziale = DesignSpeedSDC(ix).SpeedNumber
+                                        trattaIniziale = DesignSpeedSDC(ix).SpeedNumber
                                     End If
                                     If arc.EndStation >= DesignSpeedSDC(ix).Station And arc.EndStation <= DesignSpeedSDC(ix + 1).Station Then
-                                        TempFinale = DesignSpeedSDC(ix).SpeedNumber
+                                        trattaFinale = DesignSpeedSDC(ix).SpeedNumber
                                         Exit For
                                     End If
                                 Next
-                                If TempIniziale = 0 Then
-                                    TempIniziale = DesignSpeedSDC.Last.SpeedNumber
+                                If trattaIniziale = 0 Then
+                                    trattaIniziale = DesignSpeedSDC.Last.SpeedNumber
                                 End If
-                                If TempFinale = 0 Then
-                                    TempFinale = DesignSpeedSDC.Last.SpeedNumber
+                                If trattaFinale = 0 Then
+                                    trattaFinale = DesignSpeedSDC.Last.SpeedNumber
                                 End If
-                                If TempIniziale <> TempFinale Then
-                                    If Not tratte.Contains(TempIniziale) Then
-                                        tratte.Add(TempIniziale)
+                                If trattaIniziale <> trattaFinale Then
+                                    If Not tratte.Contains(trattaIniziale) Then
+                                        tratte.Add(trattaIniziale)
                                     End If
-                                    If Not tratte.Contains(TempFinale) Then
-                                        tratte.Add(TempFinale)
+                                    If Not tratte.Contains(trattaFinale) Then
+                                        tratte.Add(trattaFinale)
                                     End If
                                 End If
 
@@ -129,8 +129,8 @@ Partial Public Class mirafen
                                 Dim cv As Autodesk.Civil.DatabaseServices.AlignmentSpiral = Nothing
 
                                 ' identifica gli estremi della progressiva
-                                Dim TempIniziale As Integer = 0
-                                Dim TempFinale As Integer = 0
+                                Dim trattaIniziale As Integer = 0
+                                Dim trattaFinale As Integer = 0
                                 ' The entity is first treated as a single spiral. If the cast
                                 ' fails, the Catch handles it as a spiral-curve-spiral group, and
                                 ' that Catch also takes any error raised by the first loop.
@@ -138,10 +138,10 @@ Partial Public Class mirafen
                                     cv = CType(entita, Autodesk.Civil.DatabaseServices.AlignmentSpiral)
                                     For ix As Integer = 0 To DesignSpeedSDC.Count - 2
                                         If cv.StartStation >= DesignSpeedSDC(ix).Station And cv.StartStation <= DesignSpeedSDC(ix + 1).Station Then
-                                            TempIniziale = DesignSpeedSDC(ix).SpeedNumber
+                                            trattaIniziale = DesignSpeedSDC(ix).SpeedNumber
                                         End If
                                         If cv.EndStation >= DesignSpeedSDC(ix).Station And cv.EndStation <= DesignSpeedSDC(ix + 1).Station Then
-                                            TempFinale = DesignSpeedSDC(ix).SpeedNumber
+                                            trattaFinale = DesignSpeedSDC(ix).SpeedNumber
                                             Exit For
                                         End If
                                     Next
@@ -150,27 +150,27 @@ Partial Public Class mirafen
                                     ' cerca la velocita
                                     For ix As Integer = 0 To DesignSpeedSDC.Count - 2
                                         If sc.StartStation >= DesignSpeedSDC(ix).Station And sc.StartStation <= DesignSpeedSDC(ix + 1).Station Then
-                                            TempIniziale = DesignSpeedSDC(ix).SpeedNumber
+                                            trattaIniziale = DesignSpeedSDC(ix).SpeedNumber
 
                                         End If
                                         If sc.EndStation >= DesignSpeedSDC(ix).Station And sc.EndStation <= DesignSpeedSDC(ix + 1).Station Then
-                                            TempFinale = DesignSpeedSDC(ix).SpeedNumber
+                                            trattaFinale = DesignSpeedSDC(ix).SpeedNumber
                                             Exit For
                                         End If
                                     Next
                                 End Try
-                                If TempIniziale = 0 Then
-                                    TempIniziale = DesignSpeedSDC.Last.SpeedNumber
+                                If trattaIniziale = 0 Then
+                                    trattaIniziale = DesignSpeedSDC.Last.SpeedNumber
                                 End If
-                                If TempFinale = 0 Then
-                                    TempFinale = DesignSpeedSDC.Last.SpeedNumber
+                                If trattaFinale = 0 Then
+                                    trattaFinale = DesignSpeedSDC.Last.SpeedNumber
                                 End If
-                                If TempIniziale <> TempFinale Then
-                                    If Not tratte.Contains(TempIniziale) Then
-                                        tratte.Add(TempIniziale)
+                                If trattaIniziale <> trattaFinale Then
+                                    If Not tratte.Contains(trattaIniziale) Then
+                                        tratte.Add(trattaIniziale)
                                     End If
-                                    If Not tratte.Contains(TempFinale) Then
-                                        tratte.Add(TempFinale)
+                                    If Not tratte.Contains(trattaFinale) Then
+                                        tratte.Add(trattaFinale)
                                     End If
                                 End If
 
@@ -179,32 +179,32 @@ Partial Public Class mirafen
                                 Dim sc As Autodesk.Civil.DatabaseServices.AlignmentCurve = CType(entita, Autodesk.Civil.DatabaseServices.AlignmentCurve)
 
                                 ' cerca la velocita
-                                Dim TempIniziale As Integer = 0
-                                Dim TempFinale As Integer = 0
+                                Dim trattaIniziale As Integer = 0
+                                Dim trattaFinale As Integer = 0
 
                                 For ix As Integer = 0 To DesignSpeedSDC.Count - 2
 
                                     If sc.StartStation >= DesignSpeedSDC(ix).Station And sc.StartStation <= DesignSpeedSDC(ix + 1).Station Then
-                                        TempIniziale = DesignSpeedSDC(ix).SpeedNumber
+                                        trattaIniziale = DesignSpeedSDC(ix).SpeedNumber
 
                                     End If
                                     If sc.EndStation >= DesignSpeedSDC(ix).Station And sc.EndStation <= DesignSpeedSDC(ix + 1).Station Then
-                                        TempFinale = DesignSpeedSDC(ix).SpeedNumber
+                                        trattaFinale = DesignSpeedSDC(ix).SpeedNumber
                                         Exit For
                                     End If
                                 Next
-                                If TempIniziale = 0 Then
-                                    TempIniziale = DesignSpeedSDC.Last.SpeedNumber
+                                If trattaIniziale = 0 Then
+                                    trattaIniziale = DesignSpeedSDC.Last.SpeedNumber
                                 End If
-                                If TempFinale = 0 Then
-                                    TempFinale = DesignSpeedSDC.Last.SpeedNumber
+                                If trattaFinale = 0 Then
+                                    trattaFinale = DesignSpeedSDC.Last.SpeedNumber
                                 End If
-                                If TempIniziale <> TempFinale Then
-                                    If Not tratte.Contains(TempIniziale) Then
-                                        tratte.Add(TempIniziale)
+                                If trattaIniziale <> trattaFinale Then
+                                    If Not tratte.Contains(trattaIniziale) Then
+                                        tratte.Add(trattaIniziale)
                                     End If
-                                    If Not tratte.Contains(TempFinale) Then
-                                        tratte.Add(TempFinale)
+                                    If Not tratte.Contains(trattaFinale) Then
+                                        tratte.Add(trattaFinale)
                                     End If
                                 End If
 
@@ -213,31 +213,31 @@ Partial Public Class mirafen
                                 ' identifica gli estremi della progressiva
                                 Dim sc As Autodesk.Civil.DatabaseServices.AlignmentSCSSCS = CType(entita, Autodesk.Civil.DatabaseServices.AlignmentSCSSCS)
                                 ' cerca la velocita
-                                Dim TempIniziale As Integer = 0
-                                Dim TempFinale As Integer = 0
+                                Dim trattaIniziale As Integer = 0
+                                Dim trattaFinale As Integer = 0
 
                                 For ix As Integer = 0 To DesignSpeedSDC.Count - 2
                                     If sc.StartStation >= DesignSpeedSDC(ix).Station And sc.StartStation <= DesignSpeedSDC(ix + 1).Station Then
-                                        TempIniziale = DesignSpeedSDC(ix).SpeedNumber
+                                        trattaIniziale = DesignSpeedSDC(ix).SpeedNumber
 
                                     End If
                                     If sc.EndStation >= DesignSpeedSDC(ix).Station And sc.EndStation <= DesignSpeedSDC(ix + 1).Station Then
-                                        TempFinale = DesignSpeedSDC(ix).SpeedNumber
+                                        trattaFinale = DesignSpeedSDC(ix).SpeedNumber
                                         Exit For
                                     End If
                                 Next
-                                If TempIniziale = 0 Then
-                                    TempIniziale = DesignSpeedSDC.Last.SpeedNumber
+                                If trattaIniziale = 0 Then
+                                    trattaIniziale = DesignSpeedSDC.Last.SpeedNumber
                                 End If
-                                If TempFinale = 0 Then
-                                    TempFinale = DesignSpeedSDC.Last.SpeedNumber
+                                If trattaFinale = 0 Then
+                                    trattaFinale = DesignSpeedSDC.Last.SpeedNumber
                                 End If
-                                If TempIniziale <> TempFinale Then
-                                    If Not tratte.Contains(TempIniziale) Then
-                                        tratte.Add(TempIniziale)
+                                If trattaIniziale <> trattaFinale Then
+                                    If Not tratte.Contains(trattaIniziale) Then
+                                        tratte.Add(trattaIniziale)
                                     End If
-                                    If Not tratte.Contains(TempFinale) Then
-                                        tratte.Add(TempFinale)
+                                    If Not tratte.Contains(trattaFinale) Then
+                                        tratte.Add(trattaFinale)
                                     End If
                                 End If
 
@@ -245,31 +245,31 @@ Partial Public Class mirafen
                                 ' identifica gli estremi della progressiva
                                 Dim sc As Autodesk.Civil.DatabaseServices.AlignmentSCSCS = CType(entita, Autodesk.Civil.DatabaseServices.AlignmentSCSCS)
                                 ' cerca la velocita
-                                Dim TempIniziale As Integer = 0
-                                Dim TempFinale As Integer = 0
+                                Dim trattaIniziale As Integer = 0
+                                Dim trattaFinale As Integer = 0
 
                                 For ix As Integer = 0 To DesignSpeedSDC.Count - 2
                                     If sc.StartStation >= DesignSpeedSDC(ix).Station And sc.StartStation <= DesignSpeedSDC(ix + 1).Station Then
-                                        TempIniziale = DesignSpeedSDC(ix).SpeedNumber
+                                        trattaIniziale = DesignSpeedSDC(ix).SpeedNumber
 
                                     End If
                                     If sc.EndStation >= DesignSpeedSDC(ix).Station And sc.EndStation <= DesignSpeedSDC(ix + 1).Station Then
-                                        TempFinale = DesignSpeedSDC(ix).SpeedNumber
+                                        trattaFinale = DesignSpeedSDC(ix).SpeedNumber
                                         Exit For
                                     End If
                                 Next
-                                If TempIniziale = 0 Then
-                                    TempIniziale = DesignSpeedSDC.Last.SpeedNumber
+                                If trattaIniziale = 0 Then
+                                    trattaIniziale = DesignSpeedSDC.Last.SpeedNumber
                                 End If
-                                If TempFinale = 0 Then
-                                    TempFinale = DesignSpeedSDC.Last.SpeedNumber
+                                If trattaFinale = 0 Then
+                                    trattaFinale = DesignSpeedSDC.Last.SpeedNumber
                                 End If
-                                If TempIniziale <> TempFinale Then
-                                    If Not tratte.Contains(TempIniziale) Then
-                                        tratte.Add(TempIniziale)
+                                If trattaIniziale <> trattaFinale Then
+                                    If Not tratte.Contains(trattaIniziale) Then
+                                        tratte.Add(trattaIniziale)
                                     End If
-                                    If Not tratte.Contains(TempFinale) Then
-                                        tratte.Add(TempFinale)
+                                    If Not tratte.Contains(trattaFinale) Then
+                                        tratte.Add(trattaFinale)
                                     End If
                                 End If
 
@@ -278,31 +278,31 @@ Partial Public Class mirafen
                                 ' identifica gli estremi della progressiva
                                 sts = CType(entita, Autodesk.Civil.DatabaseServices.AlignmentCurve)
                                 ' cerca la velocita
-                                Dim TempIniziale As Integer = 0
-                                Dim TempFinale As Integer = 0
+                                Dim trattaIniziale As Integer = 0
+                                Dim trattaFinale As Integer = 0
 
                                 For ix As Integer = 0 To DesignSpeedSDC.Count - 2
                                     If sts.StartStation >= DesignSpeedSDC(ix).Station And sts.StartStation <= DesignSpeedSDC(ix + 1).Station Then
-                                        TempIniziale = DesignSpeedSDC(ix).SpeedNumber
+                                        trattaIniziale = DesignSpeedSDC(ix).SpeedNumber
 
                                     End If
                                     If sts.EndStation >= DesignSpeedSDC(ix).Station And sts.EndStation <= DesignSpeedSDC(ix + 1).Station Then
-                                        TempFinale = DesignSpeedSDC(ix).SpeedNumber
+                                        trattaFinale = DesignSpeedSDC(ix).SpeedNumber
                                         Exit For
                                     End If
                                 Next
-                                If TempIniziale = 0 Then
-                                    TempIniziale = DesignSpeedSDC.Last.SpeedNumber
+                                If trattaIniziale = 0 Then
+                                    trattaIniziale = DesignSpeedSDC.Last.SpeedNumber
                                 End If
-                                If TempFinale = 0 Then
-                                    TempFinale = DesignSpeedSDC.Last.SpeedNumber
+                                If trattaFinale = 0 Then
+                                    trattaFinale = DesignSpeedSDC.Last.SpeedNumber
                                 End If
-                                If TempIniziale <> TempFinale Then
-                                    If Not tratte.Contains(TempIniziale) Then
-                                        tratte.Add(TempIniziale)
+                                If trattaIniziale <> trattaFinale Then
+                                    If Not tratte.Contains(trattaIniziale) Then
+                                        tratte.Add(trattaIniziale)
                                     End If
-                                    If Not tratte.Contains(TempFinale) Then
-                                        tratte.Add(TempFinale)
+                                    If Not tratte.Contains(trattaFinale) Then
+                                        tratte.Add(trattaFinale)
                                     End If
                                 End If
 
