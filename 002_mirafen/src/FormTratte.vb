@@ -38,103 +38,103 @@ Public Class FormTratte
     Private Sub FormTratte_Load(sender As Object, e As EventArgs) Handles MyBase.Load
         If tema = 0 Then
             ' Dark theme: the form background is 33,40,48 and every label is white.
-            Me.BackColor = System.Drawing.Color.FromArgb(CType(CType(33, Byte), Integer), CType(CType(40, Byte), Integer), CType(CType(48, Byte), Integer))
-            label1.ForeColor = System.Drawing.Color.FromArgb(CType(CType(255, Byte), Integer), CType(CType(255, Byte), Integer), CType(CType(255, Byte), Integer))
-            Label2.ForeColor = System.Drawing.Color.FromArgb(CType(CType(255, Byte), Integer), CType(CType(255, Byte), Integer), CType(CType(255, Byte), Integer))
-            Label3.ForeColor = System.Drawing.Color.FromArgb(CType(CType(255, Byte), Integer), CType(CType(255, Byte), Integer), CType(CType(255, Byte), Integer))
-            Label4.ForeColor = System.Drawing.Color.FromArgb(CType(CType(255, Byte), Integer), CType(CType(255, Byte), Integer), CType(CType(255, Byte), Integer))
-            Label5.ForeColor = System.Drawing.Color.FromArgb(CType(CType(255, Byte), Integer), CType(CType(255, Byte), Integer), CType(CType(255, Byte), Integer))
-            Label6.ForeColor = System.Drawing.Color.FromArgb(CType(CType(255, Byte), Integer), CType(CType(255, Byte), Integer), CType(CType(255, Byte), Integer))
-            Label7.ForeColor = System.Drawing.Color.FromArgb(CType(CType(255, Byte), Integer), CType(CType(255, Byte), Integer), CType(CType(255, Byte), Integer))
-            Label8.ForeColor = System.Drawing.Color.FromArgb(CType(CType(255, Byte), Integer), CType(CType(255, Byte), Integer), CType(CType(255, Byte), Integer))
-            Label9.ForeColor = System.Drawing.Color.FromArgb(CType(CType(255, Byte), Integer), CType(CType(255, Byte), Integer), CType(CType(255, Byte), Integer))
-            Label10.ForeColor = System.Drawing.Color.FromArgb(CType(CType(255, Byte), Integer), CType(CType(255, Byte), Integer), CType(CType(255, Byte), Integer))
+            Me.BackColor = System.Drawing.Color.FromArgb(33, 40, 48)
+            label1.ForeColor = System.Drawing.Color.FromArgb(255, 255, 255)
+            Label2.ForeColor = System.Drawing.Color.FromArgb(255, 255, 255)
+            Label3.ForeColor = System.Drawing.Color.FromArgb(255, 255, 255)
+            Label4.ForeColor = System.Drawing.Color.FromArgb(255, 255, 255)
+            Label5.ForeColor = System.Drawing.Color.FromArgb(255, 255, 255)
+            Label6.ForeColor = System.Drawing.Color.FromArgb(255, 255, 255)
+            Label7.ForeColor = System.Drawing.Color.FromArgb(255, 255, 255)
+            Label8.ForeColor = System.Drawing.Color.FromArgb(255, 255, 255)
+            Label9.ForeColor = System.Drawing.Color.FromArgb(255, 255, 255)
+            Label10.ForeColor = System.Drawing.Color.FromArgb(255, 255, 255)
 
             ' The button and all inputs share a lighter slate, 59,68,83, so they stand out from
             ' the 33,40,48 form background.
-            btSalva.BackColor = System.Drawing.Color.FromArgb(CType(CType(59, Byte), Integer), CType(CType(68, Byte), Integer), CType(CType(83, Byte), Integer))
-            btSalva.ForeColor = System.Drawing.Color.FromArgb(CType(CType(255, Byte), Integer), CType(CType(255, Byte), Integer), CType(CType(255, Byte), Integer))
+            btSalva.BackColor = System.Drawing.Color.FromArgb(59, 68, 83)
+            btSalva.ForeColor = System.Drawing.Color.FromArgb(255, 255, 255)
 
-            cmbNE.BackColor = System.Drawing.Color.FromArgb(CType(CType(59, Byte), Integer), CType(CType(68, Byte), Integer), CType(CType(83, Byte), Integer))
-            cmbNE.ForeColor = System.Drawing.Color.FromArgb(CType(CType(255, Byte), Integer), CType(CType(255, Byte), Integer), CType(CType(255, Byte), Integer))
+            cmbNE.BackColor = System.Drawing.Color.FromArgb(59, 68, 83)
+            cmbNE.ForeColor = System.Drawing.Color.FromArgb(255, 255, 255)
 
-            cmbTipo.BackColor = System.Drawing.Color.FromArgb(CType(CType(59, Byte), Integer), CType(CType(68, Byte), Integer), CType(CType(83, Byte), Integer))
-            cmbTipo.ForeColor = System.Drawing.Color.FromArgb(CType(CType(255, Byte), Integer), CType(CType(255, Byte), Integer), CType(CType(255, Byte), Integer))
+            cmbTipo.BackColor = System.Drawing.Color.FromArgb(59, 68, 83)
+            cmbTipo.ForeColor = System.Drawing.Color.FromArgb(255, 255, 255)
 
             ' The read-only boxes are included because the designer gives them SystemColors.Window
             ' with no border. Without this line they would keep that color on the dark form.
-            txtNomeTracciato.BackColor = System.Drawing.Color.FromArgb(CType(CType(59, Byte), Integer), CType(CType(68, Byte), Integer), CType(CType(83, Byte), Integer))
-            txtNomeTracciato.ForeColor = System.Drawing.Color.FromArgb(CType(CType(255, Byte), Integer), CType(CType(255, Byte), Integer), CType(CType(255, Byte), Integer))
+            txtNomeTracciato.BackColor = System.Drawing.Color.FromArgb(59, 68, 83)
+            txtNomeTracciato.ForeColor = System.Drawing.Color.FromArgb(255, 255, 255)
 
 
-            txtPrgEnd.BackColor = System.Drawing.Color.FromArgb(CType(CType(59, Byte), Integer), CType(CType(68, Byte), Integer), CType(CType(83, Byte), Integer))
-            txtPrgEnd.ForeColor = System.Drawing.Color.FromArgb(CType(CType(255, Byte), Integer), CType(CType(255, Byte), Integer), CType(CType(255, Byte), Integer))
+            txtPrgEnd.BackColor = System.Drawing.Color.FromArgb(59, 68, 83)
+            txtPrgEnd.ForeColor = System.Drawing.Color.FromArgb(255, 255, 255)
 
-            txtPrgStart.BackColor = System.Drawing.Color.FromArgb(CType(CType(59, Byte), Integer), CType(CType(68, Byte), Integer), CType(CType(83, Byte), Integer))
-            txtPrgStart.ForeColor = System.Drawing.Color.FromArgb(CType(CType(255, Byte), Integer), CType(CType(255, Byte), Integer), CType(CType(255, Byte), Integer))
+            txtPrgStart.BackColor = System.Drawing.Color.FromArgb(59, 68, 83)
+            txtPrgStart.ForeColor = System.Drawing.Color.FromArgb(255, 255, 255)
 
-            txtVmin.BackColor = System.Drawing.Color.FromArgb(CType(CType(59, Byte), Integer), CType(CType(68, Byte), Integer), CType(CType(83, Byte), Integer))
-            txtVmin.ForeColor = System.Drawing.Color.FromArgb(CType(CType(255, Byte), Integer), CType(CType(255, Byte), Integer), CType(CType(255, Byte), Integer))
+            txtVmin.BackColor = System.Drawing.Color.FromArgb(59, 68, 83)
+            txtVmin.ForeColor = System.Drawing.Color.FromArgb(255, 255, 255)
 
-            txtVmax.BackColor = System.Drawing.Color.FromArgb(CType(CType(59, Byte), Integer), CType(CType(68, Byte), Integer), CType(CType(83, Byte), Integer))
-            txtVmax.ForeColor = System.Drawing.Color.FromArgb(CType(CType(255, Byte), Integer), CType(CType(255, Byte), Integer), CType(CType(255, Byte), Integer))
+            txtVmax.BackColor = System.Drawing.Color.FromArgb(59, 68, 83)
+            txtVmax.ForeColor = System.Drawing.Color.FromArgb(255, 255, 255)
 
-            txtImax.BackColor = System.Drawing.Color.FromArgb(CType(CType(59, Byte), Integer), CType(CType(68, Byte), Integer), CType(CType(83, Byte), Integer))
-            txtImax.ForeColor = System.Drawing.Color.FromArgb(CType(CType(255, Byte), Integer), CType(CType(255, Byte), Integer), CType(CType(255, Byte), Integer))
+            txtImax.BackColor = System.Drawing.Color.FromArgb(59, 68, 83)
+            txtImax.ForeColor = System.Drawing.Color.FromArgb(255, 255, 255)
 
 
-            txtEmax.BackColor = System.Drawing.Color.FromArgb(CType(CType(59, Byte), Integer), CType(CType(68, Byte), Integer), CType(CType(83, Byte), Integer))
-            txtEmax.ForeColor = System.Drawing.Color.FromArgb(CType(CType(255, Byte), Integer), CType(CType(255, Byte), Integer), CType(CType(255, Byte), Integer))
+            txtEmax.BackColor = System.Drawing.Color.FromArgb(59, 68, 83)
+            txtEmax.ForeColor = System.Drawing.Color.FromArgb(255, 255, 255)
 
         Else
             ' Every tema other than 0 ends up here. The background is 245 gray and all labels are
             ' black.
-            Me.BackColor = System.Drawing.Color.FromArgb(CType(CType(245, Byte), Integer), CType(CType(245, Byte), Integer), CType(CType(245, Byte), Integer))
-            label1.ForeColor = System.Drawing.Color.FromArgb(CType(CType(0, Byte), Integer), CType(CType(0, Byte), Integer), CType(CType(0, Byte), Integer))
-            Label2.ForeColor = System.Drawing.Color.FromArgb(CType(CType(0, Byte), Integer), CType(CType(0, Byte), Integer), CType(CType(0, Byte), Integer))
-            Label3.ForeColor = System.Drawing.Color.FromArgb(CType(CType(0, Byte), Integer), CType(CType(0, Byte), Integer), CType(CType(0, Byte), Integer))
-            Label4.ForeColor = System.Drawing.Color.FromArgb(CType(CType(0, Byte), Integer), CType(CType(0, Byte), Integer), CType(CType(0, Byte), Integer))
-            Label5.ForeColor = System.Drawing.Color.FromArgb(CType(CType(0, Byte), Integer), CType(CType(0, Byte), Integer), CType(CType(0, Byte), Integer))
-            Label6.ForeColor = System.Drawing.Color.FromArgb(CType(CType(0, Byte), Integer), CType(CType(0, Byte), Integer), CType(CType(0, Byte), Integer))
-            Label7.ForeColor = System.Drawing.Color.FromArgb(CType(CType(0, Byte), Integer), CType(CType(0, Byte), Integer), CType(CType(0, Byte), Integer))
-            Label8.ForeColor = System.Drawing.Color.FromArgb(CType(CType(0, Byte), Integer), CType(CType(0, Byte), Integer), CType(CType(0, Byte), Integer))
-            Label9.ForeColor = System.Drawing.Color.FromArgb(CType(CType(0, Byte), Integer), CType(CType(0, Byte), Integer), CType(CType(0, Byte), Integer))
-            Label10.ForeColor = System.Drawing.Color.FromArgb(CType(CType(0, Byte), Integer), CType(CType(0, Byte), Integer), CType(CType(0, Byte), Integer))
+            Me.BackColor = System.Drawing.Color.FromArgb(245, 245, 245)
+            label1.ForeColor = System.Drawing.Color.FromArgb(0, 0, 0)
+            Label2.ForeColor = System.Drawing.Color.FromArgb(0, 0, 0)
+            Label3.ForeColor = System.Drawing.Color.FromArgb(0, 0, 0)
+            Label4.ForeColor = System.Drawing.Color.FromArgb(0, 0, 0)
+            Label5.ForeColor = System.Drawing.Color.FromArgb(0, 0, 0)
+            Label6.ForeColor = System.Drawing.Color.FromArgb(0, 0, 0)
+            Label7.ForeColor = System.Drawing.Color.FromArgb(0, 0, 0)
+            Label8.ForeColor = System.Drawing.Color.FromArgb(0, 0, 0)
+            Label9.ForeColor = System.Drawing.Color.FromArgb(0, 0, 0)
+            Label10.ForeColor = System.Drawing.Color.FromArgb(0, 0, 0)
 
             ' The button uses the same 245 gray as the form, so only its border and text set it
             ' apart.
-            btSalva.BackColor = System.Drawing.Color.FromArgb(CType(CType(245, Byte), Integer), CType(CType(245, Byte), Integer), CType(CType(245, Byte), Integer))
-            btSalva.ForeColor = System.Drawing.Color.FromArgb(CType(CType(0, Byte), Integer), CType(CType(0, Byte), Integer), CType(CType(0, Byte), Integer))
+            btSalva.BackColor = System.Drawing.Color.FromArgb(245, 245, 245)
+            btSalva.ForeColor = System.Drawing.Color.FromArgb(0, 0, 0)
 
             ' Inputs, including the borderless read-only boxes, are pure white so they contrast
             ' with the 245 background.
-            cmbNE.BackColor = System.Drawing.Color.FromArgb(CType(CType(255, Byte), Integer), CType(CType(255, Byte), Integer), CType(CType(255, Byte), Integer))
-            cmbNE.ForeColor = System.Drawing.Color.FromArgb(CType(CType(0, Byte), Integer), CType(CType(0, Byte), Integer), CType(CType(0, Byte), Integer))
+            cmbNE.BackColor = System.Drawing.Color.FromArgb(255, 255, 255)
+            cmbNE.ForeColor = System.Drawing.Color.FromArgb(0, 0, 0)
 
-            cmbTipo.BackColor = System.Drawing.Color.FromArgb(CType(CType(255, Byte), Integer), CType(CType(255, Byte), Integer), CType(CType(255, Byte), Integer))
-            cmbTipo.ForeColor = System.Drawing.Color.FromArgb(CType(CType(0, Byte), Integer), CType(CType(0, Byte), Integer), CType(CType(0, Byte), Integer))
+            cmbTipo.BackColor = System.Drawing.Color.FromArgb(255, 255, 255)
+            cmbTipo.ForeColor = System.Drawing.Color.FromArgb(0, 0, 0)
 
-            txtNomeTracciato.BackColor = System.Drawing.Color.FromArgb(CType(CType(255, Byte), Integer), CType(CType(255, Byte), Integer), CType(CType(255, Byte), Integer))
-            txtNomeTracciato.ForeColor = System.Drawing.Color.FromArgb(CType(CType(0, Byte), Integer), CType(CType(0, Byte), Integer), CType(CType(0, Byte), Integer))
+            txtNomeTracciato.BackColor = System.Drawing.Color.FromArgb(255, 255, 255)
+            txtNomeTracciato.ForeColor = System.Drawing.Color.FromArgb(0, 0, 0)
 
-            txtPrgEnd.BackColor = System.Drawing.Color.FromArgb(CType(CType(255, Byte), Integer), CType(CType(255, Byte), Integer), CType(CType(255, Byte), Integer))
-            txtPrgEnd.ForeColor = System.Drawing.Color.FromArgb(CType(CType(0, Byte), Integer), CType(CType(0, Byte), Integer), CType(CType(0, Byte), Integer))
+            txtPrgEnd.BackColor = System.Drawing.Color.FromArgb(255, 255, 255)
+            txtPrgEnd.ForeColor = System.Drawing.Color.FromArgb(0, 0, 0)
 
-            txtPrgStart.BackColor = System.Drawing.Color.FromArgb(CType(CType(255, Byte), Integer), CType(CType(255, Byte), Integer), CType(CType(255, Byte), Integer))
-            txtPrgStart.ForeColor = System.Drawing.Color.FromArgb(CType(CType(0, Byte), Integer), CType(CType(0, Byte), Integer), CType(CType(0, Byte), Integer))
+            txtPrgStart.BackColor = System.Drawing.Color.FromArgb(255, 255, 255)
+            txtPrgStart.ForeColor = System.Drawing.Color.FromArgb(0, 0, 0)
 
-            txtVmin.BackColor = System.Drawing.Color.FromArgb(CType(CType(255, Byte), Integer), CType(CType(255, Byte), Integer), CType(CType(255, Byte), Integer))
-            txtVmin.ForeColor = System.Drawing.Color.FromArgb(CType(CType(0, Byte), Integer), CType(CType(0, Byte), Integer), CType(CType(0, Byte), Integer))
+            txtVmin.BackColor = System.Drawing.Color.FromArgb(255, 255, 255)
+            txtVmin.ForeColor = System.Drawing.Color.FromArgb(0, 0, 0)
 
-            txtVmax.BackColor = System.Drawing.Color.FromArgb(CType(CType(255, Byte), Integer), CType(CType(255, Byte), Integer), CType(CType(255, Byte), Integer))
-            txtVmax.ForeColor = System.Drawing.Color.FromArgb(CType(CType(0, Byte), Integer), CType(CType(0, Byte), Integer), CType(CType(0, Byte), Integer))
+            txtVmax.BackColor = System.Drawing.Color.FromArgb(255, 255, 255)
+            txtVmax.ForeColor = System.Drawing.Color.FromArgb(0, 0, 0)
 
-            txtImax.BackColor = System.Drawing.Color.FromArgb(CType(CType(255, Byte), Integer), CType(CType(255, Byte), Integer), CType(CType(255, Byte), Integer))
-            txtImax.ForeColor = System.Drawing.Color.FromArgb(CType(CType(0, Byte), Integer), CType(CType(0, Byte), Integer), CType(CType(0, Byte), Integer))
+            txtImax.BackColor = System.Drawing.Color.FromArgb(255, 255, 255)
+            txtImax.ForeColor = System.Drawing.Color.FromArgb(0, 0, 0)
 
 
-            txtEmax.BackColor = System.Drawing.Color.FromArgb(CType(CType(255, Byte), Integer), CType(CType(255, Byte), Integer), CType(CType(255, Byte), Integer))
-            txtEmax.ForeColor = System.Drawing.Color.FromArgb(CType(CType(0, Byte), Integer), CType(CType(0, Byte), Integer), CType(CType(0, Byte), Integer))
+            txtEmax.BackColor = System.Drawing.Color.FromArgb(255, 255, 255)
+            txtEmax.ForeColor = System.Drawing.Color.FromArgb(0, 0, 0)
         End If
     End Sub
 End Class
