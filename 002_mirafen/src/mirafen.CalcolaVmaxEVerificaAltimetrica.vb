@@ -387,8 +387,7 @@ Partial Public Class mirafen
                     FormRisultatiAnalisi_Mostra()
 
                 Catch ex As System.Exception
-                    Dim frase As String = "Errore di sistema - " & ex.Message
-                    MsgBox("Segmento[" & NSegment & "] - " & frase, MsgBoxStyle.Critical, "Verifica altimetrica")
+                    MsgBox("Segmento[" & NSegment & "] - Errore di sistema - " & ex.Message, MsgBoxStyle.Critical, "Verifica altimetrica")
                     f.Close()
                     Exit Sub
                 End Try

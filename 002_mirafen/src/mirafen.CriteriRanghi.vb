@@ -335,8 +335,7 @@ Partial Public Class mirafen
 
 					' n is the index of the element being processed. The scan stops there, and the
 					' minimum found so far is returned.
-					Dim msg As String = "Errore di sistema - " & ex.Message
-					MsgBox("Segmento[" & n & "] - " & msg, MsgBoxStyle.Critical + MsgBoxStyle.OkOnly, "Verifica normativa")
+					MsgBox("Segmento[" & n & "] - Errore di sistema - " & ex.Message, MsgBoxStyle.Critical + MsgBoxStyle.OkOnly, "Verifica normativa")
 
 				End Try
 				' Nothing is written to the drawing, so the transaction is aborted rather than

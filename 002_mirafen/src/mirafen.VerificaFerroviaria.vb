@@ -398,10 +398,9 @@ Partial Public Class mirafen
                     'possibili errori 
                 Catch ex As Exception
                     'errori generici
-                    Dim ss As String = "Errore di sistema - " & ex.Message
                     ' This reports which entity index failed. The report file keeps whatever was
                     ' written before the error.
-                    MsgBox("Segmento[" & i & "] - " & ss, vbCritical, "Verifica normativa")
+                    MsgBox("Segmento[" & i & "] - Errore di sistema - " & ex.Message, vbCritical, "Verifica normativa")
                     writer.Close()
                     Exit Sub
                 End Try

@@ -599,8 +599,7 @@ Partial Public Class mirafen
                     ' apre la finestra se è la prima volta o la seleziona se già attiva
                     FormRisultatiAnalisi_Mostra()
                 Catch ex As System.Exception
-                    Dim msg As String = "Errore di sistema - " & ex.Message
-                    MsgBox("Segmento[" & i & "] - " & msg, MsgBoxStyle.Critical, "Verifica normativa")
+                    MsgBox("Segmento[" & i & "] - Errore di sistema - " & ex.Message, MsgBoxStyle.Critical, "Verifica normativa")
                     txtfile.Close()
                     Return
                 End Try
