@@ -41,21 +41,21 @@ Partial Public Class mirafen
 
             Dim varSopra As Double = 0
             Dim varInsSopra As Double = 0
-            Dim oldRaggio As Double = 0
+            Dim raggio As Double = 0
 
             ' Critical stations are matched to the spiral's start and end stations within a
             ' tolerance of 0.1. The radius and cant change of the header are taken from them here;
             ' the rank's check below computes the same values again.
             Dim sezioneIniz As CANTCriticalStation = m_Alignment.CANTCriticalStaitons.GetCriticalStationAt(oC.StartStation, 0.1)
             Dim sezioneFin As CANTCriticalStation = m_Alignment.CANTCriticalStaitons.GetCriticalStationAt(oC.EndStation, 0.1)
-            If Not sezioneIniz Is Nothing And Not sezioneFin Is Nothing Then varSopra = Math.Abs((sezioneIniz.AppliedCANT - sezioneFin.AppliedCANT)) * 1000 : oldRaggio = If(posIF = "i", oC.RadiusOut, oC.RadiusIn)
+            If Not sezioneIniz Is Nothing And Not sezioneFin Is Nothing Then varSopra = Math.Abs((sezioneIniz.AppliedCANT - sezioneFin.AppliedCANT)) * 1000 : raggio = If(posIF = "i", oC.RadiusOut, oC.RadiusIn)
 
             writer.WriteLine()
 
-            Dim valD As String
-            Dim valD2 As String
+            Dim stPt As String
+            Dim endPt As String
 
-            writer.WriteLine("ID=" + (pos + 1).ToString + "." + subentity.ToString + " Curva a raggio variabile, da progressiva " + ScriviProgressiva(oC.StartStation) + " a " + ScriviProgressiva(oC.EndStation) + " [Lunghezza=" + Math.Round(lunghezza, 4).ToString + "m, " + "Raggio=" + Math.Round(oldRaggio, 4).ToString + "m, " + "Variazione sopraelevazione=" + Math.Round(varSopra).ToString + "mm]")
+            writer.WriteLine("ID=" + (pos + 1).ToString + "." + subentity.ToString + " Curva a raggio variabile, da progressiva " + ScriviProgressiva(oC.StartStation) + " a " + ScriviProgressiva(oC.EndStation) + " [Lunghezza=" + Math.Round(lunghezza, 4).ToString + "m, " + "Raggio=" + Math.Round(raggio, 4).ToString + "m, " + "Variazione sopraelevazione=" + Math.Round(varSopra).ToString + "mm]")
             writer.WriteLine("       > A = " + Math.Round(CDbl(vel(0)), 2).ToString + "Km/h")
             writer.WriteLine("       > B = " + Math.Round(CDbl(vel(1)), 2).ToString + "Km/h")
             writer.WriteLine("       > C = " + Math.Round(CDbl(vel(2)), 2).ToString + "Km/h")
@@ -65,13 +65,13 @@ Partial Public Class mirafen
             ' Starts as OK; any failed check below calls IconaNodoErrore on this node.
             IconaNodo(newNode1, "OK")
 
-            valD = "Punto Iniziale = ("
-            valD = valD + Math.Round(oC.StartPoint.X, 3).ToString + "," + Math.Round(oC.StartPoint.Y, 3).ToString
-            valD = valD + ")"
-            valD2 = "Punto Finale = ("
-            valD2 = valD2 + Math.Round(oC.EndPoint.X, 3).ToString + "," + Math.Round(oC.EndPoint.Y, 3).ToString
-            valD2 = valD2 + ")"
-            writer.WriteLine("       > " & valD & ", " & valD2)
+            stPt = "Punto Iniziale = ("
+            stPt = stPt + Math.Round(oC.StartPoint.X, 3).ToString + "," + Math.Round(oC.StartPoint.Y, 3).ToString
+            stPt = stPt + ")"
+            endPt = "Punto Finale = ("
+            endPt = endPt + Math.Round(oC.EndPoint.X, 3).ToString + "," + Math.Round(oC.EndPoint.Y, 3).ToString
+            endPt = endPt + ")"
+            writer.WriteLine("       > " & stPt & ", " & endPt)
 
             Dim index As Integer = 0
 
@@ -92,7 +92,7 @@ Partial Public Class mirafen
                     ' "Lunghezza") makes Add throw, and the catch drops the rank.
                     datoEnt.progressive.Add(sel, Math.Round(CDbl(vel(index)), 2).ToString + "Km/h")
                     datoEnt.progressive.Add("Lunghezza", Math.Round(lunghezza, 4).ToString + "m")
-                    datoEnt.progressive.Add("Raggio", Math.Round(oldRaggio, 4).ToString + "m")
+                    datoEnt.progressive.Add("Raggio", Math.Round(raggio, 4).ToString + "m")
 
                     datoEnt.progressive.Add("Punto Iniziale", Math.Round(oC.StartPoint.X, 3).ToString + "," + Math.Round(oC.StartPoint.Y, 3).ToString)
                     datoEnt.progressive.Add("Punto Finale", Math.Round(oC.EndPoint.X, 3).ToString + "," + Math.Round(oC.EndPoint.Y, 3).ToString)
@@ -113,7 +113,7 @@ Partial Public Class mirafen
                             varSopra = Math.Abs((sezioneIniz.AppliedCANT - sezioneFin.AppliedCANT)) * 1000
                             ' The two branches differ only here: with posIF "i" the reported
                             ' radius is the outgoing one, otherwise the incoming one.
-                            oldRaggio = oC.RadiusOut
+                            raggio = oC.RadiusOut
                             Dim sopra As Double = sezioneIniz.AppliedCANT
                             Dim r As Double = oC.RadiusIn
 
@@ -143,7 +143,7 @@ Partial Public Class mirafen
                             varSopra = Math.Abs((sezioneIniz.AppliedCANT - sezioneFin.AppliedCANT)) * 1000
 
 
-                            oldRaggio = oC.RadiusIn
+                            raggio = oC.RadiusIn
                             Dim sopra As Double = sezioneIniz.AppliedCANT
                             Dim r As Double = oC.RadiusIn
                             Dim is1 As Double = 0
