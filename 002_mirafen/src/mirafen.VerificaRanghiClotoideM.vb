@@ -73,30 +73,30 @@ Partial Public Class mirafen
             IconaNodo(nodoVERIFICA, "OK")
 
             'punto iniziale e finale
-            Dim pIns1, pIns2 As String
-            pIns1 = "Punto Iniziale = (" & Math.Round(oC.StartPoint.X, 3) & "," & Math.Round(oC.StartPoint.Y, 3) & ")"
-            pIns2 = "Punto Finale = (" & Math.Round(oC.EndPoint.X, 3) & "," & Math.Round(oC.EndPoint.Y, 3) & ")"
-            writer.WriteLine("       > " & pIns1 & ", " & pIns2)
+            Dim stPt, endPt As String
+            stPt = "Punto Iniziale = (" & Math.Round(oC.StartPoint.X, 3) & "," & Math.Round(oC.StartPoint.Y, 3) & ")"
+            endPt = "Punto Finale = (" & Math.Round(oC.EndPoint.X, 3) & "," & Math.Round(oC.EndPoint.Y, 3) & ")"
+            writer.WriteLine("       > " & stPt & ", " & endPt)
 
 
-            Dim pos2 As Integer = 0
+            Dim index As Integer = 0
 
-            ' pos2 advances for every rank, not only the selected one (see the end of the loop).
-            ' So vel(pos2) is the speed at the same index as the rank's position in
+            ' index advances for every rank, not only the selected one (see the end of the loop).
+            ' So vel(index) is the speed at the same index as the rank's position in
             ' nomiRanghi, and the order of nomiRanghi must match the order of speeds in datiT.
-            For Each iRange As String In nomiRanghi
-                If iRange = rangosel Then
+            For Each rango As String In nomiRanghi
+                If rango = rangosel Then
                     Dim dati As New datiEnt 'crea nuovo ente per lista di verifica
                     dati.progressive = New Dictionary(Of String, String)
                     dati.verifiche = New Dictionary(Of String, List(Of String))
                     dati.editabili = New Dictionary(Of String, String)
                     ' The rank name is appended without a separator, e.g. "3.2A", so keys stay
                     ' unique per rank.
-                    dati.pos = (pos + 1).ToString() & "." & subentity & iRange
+                    dati.pos = (pos + 1).ToString() & "." & subentity & rango
                     dati.tipo = "Curva a raggio variabile"
                     dati.progressive.Add("Iniziale", ScriviProgressiva(oC.StartStation))
                     dati.progressive.Add("Finale", ScriviProgressiva(oC.EndStation))
-                    dati.progressive.Add(iRange, Math.Round(CDbl(vel(pos2)), 2) & "Km/h")
+                    dati.progressive.Add(rango, Math.Round(CDbl(vel(index)), 2) & "Km/h")
                     dati.progressive.Add("Lunghezza", Math.Round(lungh, 4) & "m")
                     dati.progressive.Add("Raggio", Math.Round(R, 4) & "m")
                     dati.progressive.Add("Punto Iniziale", Math.Round(oC.StartPoint.X, 3) & "," & Math.Round(oC.StartPoint.Y, 3))
@@ -105,11 +105,11 @@ Partial Public Class mirafen
                     '==========================================================================
                     '============NUOVA VERIFICA================================================
                     '==========================================================================
-                    writer.WriteLine("Rango " & iRange)
+                    writer.WriteLine("Rango " & rango)
 
                     ' The speed for this rank, in km/h, drives every kinematic value and the slope
                     ' band.
-                    Dim Cs_start As Double = CDbl(vel(pos2))
+                    Dim Cs_start As Double = CDbl(vel(index))
                     Dim Cs_ As Double = Cs_start
 
                     ' A cant critical station is looked up within 0.1 of each end station. If
@@ -190,7 +190,7 @@ Partial Public Class mirafen
                     ' ANALISI NORMATIVE
 
                     ' Valori da normativa
-                    Dim rapportovar_sopr_limite As Double = CDbl(leggeXML(norma, "VERIFICARANGHI", "Rapporto_variazione_sopraelevazione_ranghi", iRange)) 'rapporto variazione della sopraelevazione [mm/s]
+                    Dim rapportovar_sopr_limite As Double = CDbl(leggeXML(norma, "VERIFICARANGHI", "Rapporto_variazione_sopraelevazione_ranghi", rango)) 'rapporto variazione della sopraelevazione [mm/s]
                     Dim pendenza_max_raccordo_sopr As Double = CDbl(leggeXML(norma, "VERIFICAFERROVIARIA", "Pendenza_max_raccordo_sopraelevazione", ""))
                     Dim pendenza_max_raccordo_sopr2 As Double = 0
 
@@ -206,7 +206,7 @@ Partial Public Class mirafen
                             pendenza_max_raccordo_sopr2 = CDbl(leggeXML(norma, "VERIFICAFERROVIARIA", "Pendenza_max_raccordo_sopraelevazione2", "v500"))
                     End Select
 
-                    Dim rapportoinsuff_sopr_limite As Double = CDbl(leggeXML(norma, "VERIFICARANGHI", "Rapporto_variazione_insufficienza_sopraelevazione_ranghi", iRange)) 'rapporto variazione della insufficienza di sopraelevazione [mm/s]
+                    Dim rapportoinsuff_sopr_limite As Double = CDbl(leggeXML(norma, "VERIFICARANGHI", "Rapporto_variazione_insufficienza_sopraelevazione_ranghi", rango)) 'rapporto variazione della insufficienza di sopraelevazione [mm/s]
 
                     ' The editable length is kept with one decimal, while reported lengths use
                     ' four.
@@ -261,7 +261,7 @@ Partial Public Class mirafen
                     End If
 
                     '=====VERIFICA ROLLIO
-                    Dim omega_lim As Double = CDbl(leggeXML(norma, "VERIFICARANGHI", "Rollio_ranghi", iRange)) 'omega limite in [rad/s]
+                    Dim omega_lim As Double = CDbl(leggeXML(norma, "VERIFICARANGHI", "Rollio_ranghi", rango)) 'omega limite in [rad/s]
 
                     ' A value equal to the limit passes.
                     If omega <= omega_lim Then
@@ -307,7 +307,7 @@ Partial Public Class mirafen
 
 
                     '=====VERIFICA CONTRACCOLPO
-                    Dim contraccolpo_lim As Double = CDbl(leggeXML(norma, "VERIFICARANGHI", "Contraccolpo_ranghi", iRange)) 'contraccolpo limite in [m/s2]
+                    Dim contraccolpo_lim As Double = CDbl(leggeXML(norma, "VERIFICARANGHI", "Contraccolpo_ranghi", rango)) 'contraccolpo limite in [m/s2]
 
                     If contraccolpo <= contraccolpo_lim Then
                         writer.WriteLine("       > Contraccolpo Ψ OK (minore di " & Math.Round(contraccolpo_lim, 4) & "m/s2)")
@@ -325,7 +325,7 @@ Partial Public Class mirafen
 
                 End If
 
-                pos2 += 1
+                index += 1
             Next
 
         Catch ex As System.Exception
