@@ -56,7 +56,7 @@ Partial Public Class mirafen
             ' report.
             Dim vel() As String = datiT.Split({","c}, StringSplitOptions.None)
 
-            ' Selects the project whose settings leggeXML reads below.
+            ' Selects the section (nuovi or esistenti) whose limits leggeXML reads below.
             Dim NE As String = ReadObjectXDATA("NE")
 
             Dim DeltaD As Double = 0
@@ -83,10 +83,10 @@ Partial Public Class mirafen
             nodo1.Tag = (pos + 1).ToString
             IconaNodo(nodo1, "OK")
 
-            Dim Sp1, Sp2 As String
-            Sp1 = "Punto Iniziale = (" & Math.Round(oC.StartPoint.X, 3).ToString & "," & Math.Round(oC.StartPoint.Y, 3).ToString & ")"
-            Sp2 = "Punto Finale = (" & Math.Round(oC.EndPoint.X, 3).ToString & "," & Math.Round(oC.EndPoint.Y, 3).ToString & ")"
-            writer.WriteLine("       > " & Sp1 & ", " & Sp2)
+            Dim stPt, endPt As String
+            stPt = "Punto Iniziale = (" & Math.Round(oC.StartPoint.X, 3).ToString & "," & Math.Round(oC.StartPoint.Y, 3).ToString & ")"
+            endPt = "Punto Finale = (" & Math.Round(oC.EndPoint.X, 3).ToString & "," & Math.Round(oC.EndPoint.Y, 3).ToString & ")"
+            writer.WriteLine("       > " & stPt & ", " & endPt)
 
 
             Dim indice As Integer = 0
