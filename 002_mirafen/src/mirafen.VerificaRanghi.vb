@@ -327,18 +327,18 @@ Partial Public Class mirafen
 
                                 ' caso TRANSIZIONI ORIZZONTALI'
                                 Case AlignmentEntityType.SpiralCurveSpiral, AlignmentEntityType.SpiralCurve, AlignmentEntityType.CurveSpiral
-                                    Dim AlignmentSpiral As AlignmentSCS = objEnt
+                                    Dim entitaComposta As AlignmentSCS = objEnt
                                     Dim velInit% = 0, velFin% = 0
                                     ' ciclo sulle velocità
                                     For id% = 0 To myDesignSpeeds.Count - 2      ' appunto -2
-                                        If AlignmentSpiral.StartStation >= myDesignSpeeds(id).Station And
-                                    AlignmentSpiral.StartStation <= myDesignSpeeds(id + 1).Station Then
+                                        If entitaComposta.StartStation >= myDesignSpeeds(id).Station And
+                                    entitaComposta.StartStation <= myDesignSpeeds(id + 1).Station Then
                                             ' Trovata la velocità iniziale del rettifilo
                                             velInit = myDesignSpeeds(id).SpeedNumber
                                         End If
 
-                                        If AlignmentSpiral.EndStation >= myDesignSpeeds(id).Station And
-                                    AlignmentSpiral.EndStation <= myDesignSpeeds(id + 1).Station Then
+                                        If entitaComposta.EndStation >= myDesignSpeeds(id).Station And
+                                    entitaComposta.EndStation <= myDesignSpeeds(id + 1).Station Then
                                             ' Trovata la velocità finale del rettifilo
                                             velFin = myDesignSpeeds(id).SpeedNumber
                                             Exit For
@@ -359,13 +359,13 @@ Partial Public Class mirafen
                                                 objEnt.EntityType = AlignmentEntityType.SpiralCurve Then
 
                                                 'verifico la prima clotoide quindi i
-                                                Dim alignmentSpiralTmp As AlignmentSubEntitySpiral = AlignmentSpiral.SpiralIn
+                                                Dim alignmentSpiralTmp As AlignmentSubEntitySpiral = entitaComposta.SpiralIn
                                                 verificaRanghiClotoide(CInt(seg), SubEnt, "i", alignmentSpiralTmp,
                                                                        myPalette.TreeView1.Nodes, txtfile, ver, rangoSel)
                                                 SubEnt += 1
                                             End If
 
-                                            verificaRanghiCurva(CInt(seg), SubEnt, AlignmentSpiral.Arc,
+                                            verificaRanghiCurva(CInt(seg), SubEnt, entitaComposta.Arc,
                                                                 myPalette.TreeView1.Nodes, txtfile, ver, rangoSel)
                                             SubEnt += 1
 
@@ -373,7 +373,7 @@ Partial Public Class mirafen
                                                 objEnt.EntityType = AlignmentEntityType.CurveSpiral Then
 
                                                 'verifico la seconda clotoide quindi f
-                                                Dim alignmentSpiralTmp As AlignmentSubEntitySpiral = AlignmentSpiral.SpiralOut
+                                                Dim alignmentSpiralTmp As AlignmentSubEntitySpiral = entitaComposta.SpiralOut
                                                 verificaRanghiClotoide(CInt(seg), SubEnt, "f", alignmentSpiralTmp,
                                                                        myPalette.TreeView1.Nodes, txtfile, ver, rangoSel)
                                             End If
@@ -385,19 +385,19 @@ Partial Public Class mirafen
                                     ' Two spiral-curve-spiral groups in a row, numbered 1 to 6.
                                     ' Spirals 1 and 3 come before an arc and are checked as "i".
                                     ' Spirals 2 and 4 come after an arc and are checked as "f".
-                                    Dim AlignmentSpiral As AlignmentSCSSCS = objEnt
+                                    Dim entitaComposta As AlignmentSCSSCS = objEnt
                                     Dim velInit% = 0, velFin% = 0
                                     ' devo cercare la clotoide all'interno emtro la tratta Arco-Clotoide-Arco
                                     ' ciclo sulle velocità
                                     For id% = 0 To myDesignSpeeds.Count - 2      ' appunto -2
-                                        If AlignmentSpiral.StartStation >= myDesignSpeeds(id).Station And
-                                                        AlignmentSpiral.StartStation <= myDesignSpeeds(id + 1).Station Then
+                                        If entitaComposta.StartStation >= myDesignSpeeds(id).Station And
+                                                        entitaComposta.StartStation <= myDesignSpeeds(id + 1).Station Then
                                             ' Trovata la velocità iniziale del rettifilo
                                             velInit = myDesignSpeeds(id).SpeedNumber
                                         End If
 
-                                        If AlignmentSpiral.EndStation >= myDesignSpeeds(id).Station And
-                                                        AlignmentSpiral.EndStation <= myDesignSpeeds(id + 1).Station Then
+                                        If entitaComposta.EndStation >= myDesignSpeeds(id).Station And
+                                                        entitaComposta.EndStation <= myDesignSpeeds(id + 1).Station Then
                                             ' Trovata la velocità finale del rettifilo
                                             velFin = myDesignSpeeds(id).SpeedNumber
                                             Exit For
@@ -412,27 +412,27 @@ Partial Public Class mirafen
                                             Dim Subent% = 1
                                             Dim ver = ReadObjectXDATA("Tratta" & tr.ToString)
 
-                                            Dim alignmentSpiral1 = AlignmentSpiral.Spiral1
+                                            Dim alignmentSpiral1 = entitaComposta.Spiral1
                                             verificaRanghiClotoide(CInt(seg), Subent, "i", alignmentSpiral1, myPalette.TreeView1.Nodes,
                                                                    txtfile, ver, rangoSel)
                                             Subent += 1
-                                            verificaRanghiCurva(CInt(seg), Subent, AlignmentSpiral.Arc1, myPalette.TreeView1.Nodes,
+                                            verificaRanghiCurva(CInt(seg), Subent, entitaComposta.Arc1, myPalette.TreeView1.Nodes,
                                                                 txtfile, ver, rangoSel)
                                             Subent += 1
 
-                                            Dim alignmentSpiral2 = AlignmentSpiral.Spiral2
+                                            Dim alignmentSpiral2 = entitaComposta.Spiral2
                                             verificaRanghiClotoide(CInt(seg), Subent, "f", alignmentSpiral2, myPalette.TreeView1.Nodes,
                                                                    txtfile, ver, rangoSel)
                                             Subent += 1
-                                            alignmentSpiral1 = AlignmentSpiral.Spiral3
+                                            alignmentSpiral1 = entitaComposta.Spiral3
                                             verificaRanghiClotoide(CInt(seg), Subent, "i", alignmentSpiral1, myPalette.TreeView1.Nodes,
                                                                    txtfile, ver, rangoSel)
                                             Subent += 1
 
-                                            verificaRanghiCurva(CInt(seg), Subent, AlignmentSpiral.Arc2, myPalette.TreeView1.Nodes,
+                                            verificaRanghiCurva(CInt(seg), Subent, entitaComposta.Arc2, myPalette.TreeView1.Nodes,
                                                                 txtfile, ver, rangoSel)
                                             Subent += 1
-                                            alignmentSpiral2 = AlignmentSpiral.Spiral4
+                                            alignmentSpiral2 = entitaComposta.Spiral4
                                             verificaRanghiClotoide(CInt(seg), Subent, "f", alignmentSpiral2, myPalette.TreeView1.Nodes,
                                                                    txtfile, ver, rangoSel)
                                         End If
@@ -443,18 +443,18 @@ Partial Public Class mirafen
                                     ' The middle spiral joins Arc1 and Arc2, so it is not tagged
                                     ' "i" or "f" and goes to its own check. Sub-entities are
                                     ' numbered 1 to 5.
-                                    Dim AlignmentSpiral As AlignmentSCSCS = objEnt
+                                    Dim entitaComposta As AlignmentSCSCS = objEnt
                                     Dim velInit% = 0, velFin% = 0
                                     ' ciclo sulle velocità
                                     For id% = 0 To myDesignSpeeds.Count - 2      ' appunto -2
-                                        If AlignmentSpiral.StartStation >= myDesignSpeeds(id).Station And
-                                        AlignmentSpiral.StartStation <= myDesignSpeeds(id + 1).Station Then
+                                        If entitaComposta.StartStation >= myDesignSpeeds(id).Station And
+                                        entitaComposta.StartStation <= myDesignSpeeds(id + 1).Station Then
                                             ' Trovata la velocità iniziale del rettifilo
                                             velInit = myDesignSpeeds(id).SpeedNumber
                                         End If
 
-                                        If AlignmentSpiral.EndStation >= myDesignSpeeds(id).Station And
-                                        AlignmentSpiral.EndStation <= myDesignSpeeds(id + 1).Station Then
+                                        If entitaComposta.EndStation >= myDesignSpeeds(id).Station And
+                                        entitaComposta.EndStation <= myDesignSpeeds(id + 1).Station Then
                                             ' Trovata la velocità finale del rettifilo
                                             velFin = myDesignSpeeds(id).SpeedNumber
                                             Exit For
@@ -469,25 +469,25 @@ Partial Public Class mirafen
                                             Dim ver = ReadObjectXDATA("Tratta" & tr.ToString)
                                             Dim elemento As AlignmentSubEntitySpiral
                                             Dim elementoM As AlignmentSubEntitySpiral
-                                            elemento = AlignmentSpiral.Spiral1
+                                            elemento = entitaComposta.Spiral1
                                             verificaRanghiClotoide(CInt(seg), SubEnt, "i", elemento, myPalette.TreeView1.Nodes,
                                                                    txtfile, ver, rangoSel)
                                             SubEnt += 1
 
-                                            verificaRanghiCurva(CInt(seg), SubEnt, AlignmentSpiral.Arc1, myPalette.TreeView1.Nodes,
+                                            verificaRanghiCurva(CInt(seg), SubEnt, entitaComposta.Arc1, myPalette.TreeView1.Nodes,
                                                                 txtfile, ver, rangoSel)
                                             SubEnt += 1
 
-                                            elementoM = AlignmentSpiral.Spiral2
+                                            elementoM = entitaComposta.Spiral2
                                             verificaRanghiClotoideM(CInt(seg), SubEnt, elementoM, myPalette.TreeView1.Nodes,
                                                                     txtfile, ver, rangoSel)
                                             SubEnt += 1
 
-                                            verificaRanghiCurva(CInt(seg), SubEnt, AlignmentSpiral.Arc2, myPalette.TreeView1.Nodes,
+                                            verificaRanghiCurva(CInt(seg), SubEnt, entitaComposta.Arc2, myPalette.TreeView1.Nodes,
                                                                 txtfile, ver, rangoSel)
                                             SubEnt += 1
 
-                                            elemento = AlignmentSpiral.Spiral3
+                                            elemento = entitaComposta.Spiral3
                                             verificaRanghiClotoide(CInt(seg), SubEnt, "f", elemento, myPalette.TreeView1.Nodes,
                                                                    txtfile, ver, rangoSel)
                                             SubEnt += 1
@@ -501,19 +501,19 @@ Partial Public Class mirafen
                                     ' The tangent inside the group is checked like a standalone
                                     ' line, with its own sub-entity number. The spirals are
                                     ' numbered around it only when they exist.
-                                    Dim AlignmentSpiral As AlignmentSTS = Nothing
-                                    AlignmentSpiral = objEnt
+                                    Dim entitaComposta As AlignmentSTS = Nothing
+                                    entitaComposta = objEnt
 
                                     Dim velInit% = 0, velFin% = 0
                                     ' ciclo sulle velocità
                                     For id% = 0 To myDesignSpeeds.Count - 2      ' appunto -2
-                                        If AlignmentSpiral.StartStation >= myDesignSpeeds(id).Station And
-                                    AlignmentSpiral.StartStation <= myDesignSpeeds(id + 1).Station Then
+                                        If entitaComposta.StartStation >= myDesignSpeeds(id).Station And
+                                    entitaComposta.StartStation <= myDesignSpeeds(id + 1).Station Then
                                             velInit = myDesignSpeeds(id).SpeedNumber
                                         End If
 
-                                        If AlignmentSpiral.EndStation >= myDesignSpeeds(id).Station And
-                                    AlignmentSpiral.EndStation <= myDesignSpeeds(id + 1).Station Then
+                                        If entitaComposta.EndStation >= myDesignSpeeds(id).Station And
+                                    entitaComposta.EndStation <= myDesignSpeeds(id + 1).Station Then
                                             velFin = myDesignSpeeds(id).SpeedNumber
                                             Exit For
                                         End If
@@ -526,23 +526,23 @@ Partial Public Class mirafen
                                             Dim ver = ReadObjectXDATA("Tratta" & tr.ToString)
                                             Dim elemento As AlignmentSubEntitySpiral
 
-                                            If AlignmentSpiral.EntityType = AlignmentEntityType.SpiralLineSpiral Or
-                                                    AlignmentSpiral.EntityType = AlignmentEntityType.SpiralLine Then
+                                            If entitaComposta.EntityType = AlignmentEntityType.SpiralLineSpiral Or
+                                                    entitaComposta.EntityType = AlignmentEntityType.SpiralLine Then
 
-                                                elemento = AlignmentSpiral.SpiralIn
+                                                elemento = entitaComposta.SpiralIn
                                                 verificaRanghiClotoide(CInt(seg), SubEnt, "i", elemento, myPalette.TreeView1.Nodes,
                                                                        txtfile, ver, rangoSel)
                                                 SubEnt += 1
                                             End If
 
-                                            verificaRanghiRettifilo(CInt(seg), SubEnt, AlignmentSpiral.Tangent,
+                                            verificaRanghiRettifilo(CInt(seg), SubEnt, entitaComposta.Tangent,
                                                                     myPalette.TreeView1.Nodes, txtfile, ver, rangoSel)
                                             SubEnt += 1
 
-                                            If AlignmentSpiral.EntityType = AlignmentEntityType.SpiralLineSpiral Or
-                                                    AlignmentSpiral.EntityType = AlignmentEntityType.LineSpiral Then
+                                            If entitaComposta.EntityType = AlignmentEntityType.SpiralLineSpiral Or
+                                                    entitaComposta.EntityType = AlignmentEntityType.LineSpiral Then
 
-                                                elemento = AlignmentSpiral.SpiralOut
+                                                elemento = entitaComposta.SpiralOut
                                                 verificaRanghiClotoide(CInt(seg), SubEnt, "f", elemento, myPalette.TreeView1.Nodes,
                                                                        txtfile, ver, rangoSel)
                                             End If
