@@ -147,29 +147,29 @@ Partial Public Class mirafen
                 Dim i As Double = Math.Min(k, oC.EndStation)
                 Dim en As AlignmentEntity = m_Alignment.Entities.EntityAtStation(i)
                 'se l'elemento non è circolare
-                If en.EntityType = 258 Or
-                    en.EntityType = 259 Or
-                    en.EntityType = 264 Or
-                    en.EntityType = 260 Or
-                    en.EntityType = 268 Or
-                    en.EntityType = 277 Or
-                    en.EntityType = 269 Or
-                    en.EntityType = 270 Or
-                    en.EntityType = 271 Or
-                    en.EntityType = 266 Or
-                    en.EntityType = 276 Or
-                    en.EntityType = 274 Then
+                If en.EntityType = AlignmentEntityType.Arc Or
+                    en.EntityType = AlignmentEntityType.Spiral Or
+                    en.EntityType = AlignmentEntityType.SpiralCurve Or
+                    en.EntityType = AlignmentEntityType.SpiralCurveSpiral Or
+                    en.EntityType = AlignmentEntityType.SpiralCurveSpiralCurveSpiral Or
+                    en.EntityType = AlignmentEntityType.SpiralCurveSpiralReverseSpiral Or
+                    en.EntityType = AlignmentEntityType.SpiralCurveSpiralSpiralCurveSpiral Or
+                    en.EntityType = AlignmentEntityType.SpiralSpiral Or
+                    en.EntityType = AlignmentEntityType.SpiralSpiralCurve Or
+                    en.EntityType = AlignmentEntityType.SpiralSpiralCurveSpiralSpiral Or
+                    en.EntityType = AlignmentEntityType.ReverseSpiralSpiralCurveSpiral Or
+                    en.EntityType = AlignmentEntityType.CurveReverseCurve Then
                     compatibile = False
                     ' One non-circular plan entity anywhere under the curve is enough to fail the
                     ' check.
                     Exit For
-                ElseIf en.EntityType = 263 Then
-                    ' Inside an entity of type 263, any sub-entity of type 1 or 2 fails the check;
+                ElseIf en.EntityType = AlignmentEntityType.LineSpiral Then
+                    ' Inside a LineSpiral entity, any Arc or Spiral sub-entity fails the check;
                     ' other sub-entity types pass.
                     For j = 0 To en.SubEntityCount - 1
                         Dim sb As AlignmentSubEntity = en(j)
-                        If sb.SubEntityType = 1 Or
-                            sb.SubEntityType = 2 Then
+                        If sb.SubEntityType = AlignmentSubEntityType.Arc Or
+                            sb.SubEntityType = AlignmentSubEntityType.Spiral Then
                             compatibile = False
                             ' This Exit For leaves only the sub-entity loop; the station loop
                             ' keeps sampling, but compatibile never returns to True once set
@@ -300,25 +300,25 @@ Partial Public Class mirafen
                 Dim i As Double = Math.Min(k, oC.EndStation)
                 Dim en As AlignmentEntity = m_Alignment.Entities.EntityAtStation(i)
                 'se l'elemento non è circolare
-                If en.EntityType = 258 Or
-                    en.EntityType = 259 Or
-                    en.EntityType = 264 Or
-                    en.EntityType = 260 Or
-                    en.EntityType = 268 Or
-                    en.EntityType = 277 Or
-                    en.EntityType = 269 Or
-                    en.EntityType = 270 Or
-                    en.EntityType = 271 Or
-                    en.EntityType = 266 Or
-                    en.EntityType = 276 Or
-                    en.EntityType = 274 Then
+                If en.EntityType = AlignmentEntityType.Arc Or
+                    en.EntityType = AlignmentEntityType.Spiral Or
+                    en.EntityType = AlignmentEntityType.SpiralCurve Or
+                    en.EntityType = AlignmentEntityType.SpiralCurveSpiral Or
+                    en.EntityType = AlignmentEntityType.SpiralCurveSpiralCurveSpiral Or
+                    en.EntityType = AlignmentEntityType.SpiralCurveSpiralReverseSpiral Or
+                    en.EntityType = AlignmentEntityType.SpiralCurveSpiralSpiralCurveSpiral Or
+                    en.EntityType = AlignmentEntityType.SpiralSpiral Or
+                    en.EntityType = AlignmentEntityType.SpiralSpiralCurve Or
+                    en.EntityType = AlignmentEntityType.SpiralSpiralCurveSpiralSpiral Or
+                    en.EntityType = AlignmentEntityType.ReverseSpiralSpiralCurveSpiral Or
+                    en.EntityType = AlignmentEntityType.CurveReverseCurve Then
                     compatibile = False
                     Exit For
-                ElseIf en.EntityType = 263 Then
+                ElseIf en.EntityType = AlignmentEntityType.LineSpiral Then
                     For j = 0 To en.SubEntityCount - 1
                         Dim sb As AlignmentSubEntity = en(j)
-                        If sb.SubEntityType = 1 Or
-                            sb.SubEntityType = 2 Then
+                        If sb.SubEntityType = AlignmentSubEntityType.Arc Or
+                            sb.SubEntityType = AlignmentSubEntityType.Spiral Then
                             compatibile = False
                             Exit For
                         End If
