@@ -141,7 +141,7 @@ Public Class ComandiFerroviaTest
         Esegui(Sub()
                    Palette(Of ComboBox)("ComboRanghi").SelectedItem = "P"
                    ' Right click on the line of the spiral-line-spiral (entity 4, part 2).
-                   Dim albero = Palette(Of TreeView)("TreeView1")
+                   Dim albero = Palette(Of TreeView)("TreeViewRisultati")
                    Dim nodo = albero.Nodes.Cast(Of TreeNode).Single(Function(n) CStr(n.Tag) = "4.2")
                    Invoca(albero, "OnNodeMouseClick", New TreeNodeMouseClickEventArgs(nodo, MouseButtons.Right, 1, 0, 0))
                    dettaglio = Palette(Of Label)("lblTipoEnt").Text & ": " & String.Join(" ", Palette(Of DataGridView)("dgProgressive").Rows.Cast(Of DataGridViewRow).

@@ -15,7 +15,7 @@ Public Class PaletteTest
     ''' <summary>The palette's tree, one "text [icon]" per top node, joined by "|".</summary>
     Friend Shared Function Albero() As String
         Dim testo = ""
-        SulThreadUI(Sub() testo = String.Join("|", Controllo(Of TreeView)("TreeView1").Nodes.Cast(Of TreeNode).Select(Function(n) n.Text & " [" & n.ImageKey & "]")))
+        SulThreadUI(Sub() testo = String.Join("|", Controllo(Of TreeView)("TreeViewRisultati").Nodes.Cast(Of TreeNode).Select(Function(n) n.Text & " [" & n.ImageKey & "]")))
         Return testo
     End Function
 
@@ -27,7 +27,7 @@ Public Class PaletteTest
 
     ''' <summary>Clicks (right button) or double-clicks the top node whose text starts with "numero - ".</summary>
     Private Shared Sub Clic(numero As String, Optional doppio As Boolean = False)
-        Dim albero = Controllo(Of TreeView)("TreeView1")
+        Dim albero = Controllo(Of TreeView)("TreeViewRisultati")
         Dim nodo = albero.Nodes.Cast(Of TreeNode).First(Function(n) n.Text.StartsWith(numero & " -"))
         If doppio Then
             Invoca(albero, "OnNodeMouseDoubleClick", New TreeNodeMouseClickEventArgs(nodo, MouseButtons.Left, 2, 0, 0))

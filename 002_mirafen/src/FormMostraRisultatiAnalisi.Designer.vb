@@ -24,63 +24,63 @@ Partial Class FormMostraRisultatiAnalisi
     Private Sub InitializeComponent()
         Dim DataGridViewCellStyle1 As System.Windows.Forms.DataGridViewCellStyle = New System.Windows.Forms.DataGridViewCellStyle()
         Dim DataGridViewCellStyle2 As System.Windows.Forms.DataGridViewCellStyle = New System.Windows.Forms.DataGridViewCellStyle()
-        Me.TreeView1 = New System.Windows.Forms.TreeView()
-        Me.RichTextBox1 = New System.Windows.Forms.RichTextBox()
+        Me.TreeViewRisultati = New System.Windows.Forms.TreeView()
+        Me.RichTextBoxGuida = New System.Windows.Forms.RichTextBox()
         Me.ButtonOpenReport = New System.Windows.Forms.Button()
         Me.TextBoxNomeTracciato = New System.Windows.Forms.TextBox()
-        Me.Label1 = New System.Windows.Forms.Label()
+        Me.lblTracciato = New System.Windows.Forms.Label()
         Me.ButtonRefreshReport = New System.Windows.Forms.Button()
         Me.ComboTratte = New System.Windows.Forms.ComboBox()
         Me.lblTratte = New System.Windows.Forms.Label()
         Me.ButtonInsertTable = New System.Windows.Forms.Button()
         Me.lblTipoEnt = New System.Windows.Forms.Label()
-        Me.GroupBox1 = New System.Windows.Forms.GroupBox()
+        Me.GroupBoxDatiGeometrici = New System.Windows.Forms.GroupBox()
         Me.dgProgressive = New System.Windows.Forms.DataGridView()
         Me.Dato = New System.Windows.Forms.DataGridViewTextBoxColumn()
         Me.Valore = New System.Windows.Forms.DataGridViewTextBoxColumn()
-        Me.GroupBox2 = New System.Windows.Forms.GroupBox()
+        Me.GroupBoxDatiEditabili = New System.Windows.Forms.GroupBox()
         Me.dgEdit = New System.Windows.Forms.DataGridView()
         Me.Dato1 = New System.Windows.Forms.DataGridViewTextBoxColumn()
         Me.Valore1 = New System.Windows.Forms.DataGridViewTextBoxColumn()
         Me.salva = New System.Windows.Forms.DataGridViewButtonColumn()
-        Me.GroupBox3 = New System.Windows.Forms.GroupBox()
+        Me.GroupBoxVerifiche = New System.Windows.Forms.GroupBox()
         Me.dgVerifiche = New System.Windows.Forms.DataGridView()
-        Me.DataGridViewTextBoxColumn1 = New System.Windows.Forms.DataGridViewTextBoxColumn()
-        Me.DataGridViewTextBoxColumn2 = New System.Windows.Forms.DataGridViewTextBoxColumn()
+        Me.Verifica = New System.Windows.Forms.DataGridViewTextBoxColumn()
+        Me.Valore2 = New System.Windows.Forms.DataGridViewTextBoxColumn()
         Me.Min = New System.Windows.Forms.DataGridViewTextBoxColumn()
         Me.Max = New System.Windows.Forms.DataGridViewTextBoxColumn()
         Me.lblRanghi = New System.Windows.Forms.Label()
         Me.ComboRanghi = New System.Windows.Forms.ComboBox()
-        Me.GroupBox1.SuspendLayout()
+        Me.GroupBoxDatiGeometrici.SuspendLayout()
         CType(Me.dgProgressive, System.ComponentModel.ISupportInitialize).BeginInit()
-        Me.GroupBox2.SuspendLayout()
+        Me.GroupBoxDatiEditabili.SuspendLayout()
         CType(Me.dgEdit, System.ComponentModel.ISupportInitialize).BeginInit()
-        Me.GroupBox3.SuspendLayout()
+        Me.GroupBoxVerifiche.SuspendLayout()
         CType(Me.dgVerifiche, System.ComponentModel.ISupportInitialize).BeginInit()
         Me.SuspendLayout()
         '
-        'TreeView1
+        'TreeViewRisultati
         '
-        Me.TreeView1.BorderStyle = System.Windows.Forms.BorderStyle.FixedSingle
-        Me.TreeView1.Location = New System.Drawing.Point(8, 133)
-        Me.TreeView1.Name = "TreeView1"
-        Me.TreeView1.Size = New System.Drawing.Size(355, 689)
-        Me.TreeView1.TabIndex = 1
+        Me.TreeViewRisultati.BorderStyle = System.Windows.Forms.BorderStyle.FixedSingle
+        Me.TreeViewRisultati.Location = New System.Drawing.Point(8, 133)
+        Me.TreeViewRisultati.Name = "TreeViewRisultati"
+        Me.TreeViewRisultati.Size = New System.Drawing.Size(355, 689)
+        Me.TreeViewRisultati.TabIndex = 1
         '
-        'RichTextBox1
+        'RichTextBoxGuida
         '
-        Me.RichTextBox1.Anchor = CType(((System.Windows.Forms.AnchorStyles.Top Or System.Windows.Forms.AnchorStyles.Bottom) _
+        Me.RichTextBoxGuida.Anchor = CType(((System.Windows.Forms.AnchorStyles.Top Or System.Windows.Forms.AnchorStyles.Bottom) _
             Or System.Windows.Forms.AnchorStyles.Left), System.Windows.Forms.AnchorStyles)
-        Me.RichTextBox1.BackColor = System.Drawing.SystemColors.Window
-        Me.RichTextBox1.BorderStyle = System.Windows.Forms.BorderStyle.None
-        Me.RichTextBox1.Location = New System.Drawing.Point(32, 609)
-        Me.RichTextBox1.Margin = New System.Windows.Forms.Padding(1, 2, 1, 2)
-        Me.RichTextBox1.Name = "RichTextBox1"
-        Me.RichTextBox1.ReadOnly = True
-        Me.RichTextBox1.Size = New System.Drawing.Size(309, 86)
-        Me.RichTextBox1.TabIndex = 3
-        Me.RichTextBox1.Text = ""
-        Me.RichTextBox1.Visible = False
+        Me.RichTextBoxGuida.BackColor = System.Drawing.SystemColors.Window
+        Me.RichTextBoxGuida.BorderStyle = System.Windows.Forms.BorderStyle.None
+        Me.RichTextBoxGuida.Location = New System.Drawing.Point(32, 609)
+        Me.RichTextBoxGuida.Margin = New System.Windows.Forms.Padding(1, 2, 1, 2)
+        Me.RichTextBoxGuida.Name = "RichTextBoxGuida"
+        Me.RichTextBoxGuida.ReadOnly = True
+        Me.RichTextBoxGuida.Size = New System.Drawing.Size(309, 86)
+        Me.RichTextBoxGuida.TabIndex = 3
+        Me.RichTextBoxGuida.Text = ""
+        Me.RichTextBoxGuida.Visible = False
         '
         'ButtonOpenReport
         '
@@ -102,14 +102,14 @@ Partial Class FormMostraRisultatiAnalisi
         Me.TextBoxNomeTracciato.Size = New System.Drawing.Size(353, 19)
         Me.TextBoxNomeTracciato.TabIndex = 5
         '
-        'Label1
+        'lblTracciato
         '
-        Me.Label1.AutoSize = True
-        Me.Label1.Location = New System.Drawing.Point(4, 9)
-        Me.Label1.Name = "Label1"
-        Me.Label1.Size = New System.Drawing.Size(69, 20)
-        Me.Label1.TabIndex = 6
-        Me.Label1.Text = "Tracciato"
+        Me.lblTracciato.AutoSize = True
+        Me.lblTracciato.Location = New System.Drawing.Point(4, 9)
+        Me.lblTracciato.Name = "lblTracciato"
+        Me.lblTracciato.Size = New System.Drawing.Size(69, 20)
+        Me.lblTracciato.TabIndex = 6
+        Me.lblTracciato.Text = "Tracciato"
         '
         'ButtonRefreshReport
         '
@@ -161,17 +161,17 @@ Partial Class FormMostraRisultatiAnalisi
         Me.lblTipoEnt.Text = "Tipo entità"
         Me.lblTipoEnt.TextAlign = System.Drawing.ContentAlignment.MiddleRight
         '
-        'GroupBox1
+        'GroupBoxDatiGeometrici
         '
-        Me.GroupBox1.Anchor = CType(((System.Windows.Forms.AnchorStyles.Top Or System.Windows.Forms.AnchorStyles.Left) _
+        Me.GroupBoxDatiGeometrici.Anchor = CType(((System.Windows.Forms.AnchorStyles.Top Or System.Windows.Forms.AnchorStyles.Left) _
             Or System.Windows.Forms.AnchorStyles.Right), System.Windows.Forms.AnchorStyles)
-        Me.GroupBox1.Controls.Add(Me.dgProgressive)
-        Me.GroupBox1.Location = New System.Drawing.Point(389, 72)
-        Me.GroupBox1.Name = "GroupBox1"
-        Me.GroupBox1.Size = New System.Drawing.Size(603, 297)
-        Me.GroupBox1.TabIndex = 12
-        Me.GroupBox1.TabStop = False
-        Me.GroupBox1.Text = "Dati geometrici"
+        Me.GroupBoxDatiGeometrici.Controls.Add(Me.dgProgressive)
+        Me.GroupBoxDatiGeometrici.Location = New System.Drawing.Point(389, 72)
+        Me.GroupBoxDatiGeometrici.Name = "GroupBoxDatiGeometrici"
+        Me.GroupBoxDatiGeometrici.Size = New System.Drawing.Size(603, 297)
+        Me.GroupBoxDatiGeometrici.TabIndex = 12
+        Me.GroupBoxDatiGeometrici.TabStop = False
+        Me.GroupBoxDatiGeometrici.Text = "Dati geometrici"
         '
         'dgProgressive
         '
@@ -214,17 +214,17 @@ Partial Class FormMostraRisultatiAnalisi
         Me.Valore.ReadOnly = True
         Me.Valore.Width = 250
         '
-        'GroupBox2
+        'GroupBoxDatiEditabili
         '
-        Me.GroupBox2.Anchor = CType(((System.Windows.Forms.AnchorStyles.Top Or System.Windows.Forms.AnchorStyles.Left) _
+        Me.GroupBoxDatiEditabili.Anchor = CType(((System.Windows.Forms.AnchorStyles.Top Or System.Windows.Forms.AnchorStyles.Left) _
             Or System.Windows.Forms.AnchorStyles.Right), System.Windows.Forms.AnchorStyles)
-        Me.GroupBox2.Controls.Add(Me.dgEdit)
-        Me.GroupBox2.Location = New System.Drawing.Point(389, 375)
-        Me.GroupBox2.Name = "GroupBox2"
-        Me.GroupBox2.Size = New System.Drawing.Size(603, 95)
-        Me.GroupBox2.TabIndex = 13
-        Me.GroupBox2.TabStop = False
-        Me.GroupBox2.Text = "Dati editabili"
+        Me.GroupBoxDatiEditabili.Controls.Add(Me.dgEdit)
+        Me.GroupBoxDatiEditabili.Location = New System.Drawing.Point(389, 375)
+        Me.GroupBoxDatiEditabili.Name = "GroupBoxDatiEditabili"
+        Me.GroupBoxDatiEditabili.Size = New System.Drawing.Size(603, 95)
+        Me.GroupBoxDatiEditabili.TabIndex = 13
+        Me.GroupBoxDatiEditabili.TabStop = False
+        Me.GroupBoxDatiEditabili.Text = "Dati editabili"
         '
         'dgEdit
         '
@@ -263,17 +263,17 @@ Partial Class FormMostraRisultatiAnalisi
         Me.salva.Name = "salva"
         Me.salva.Width = 125
         '
-        'GroupBox3
+        'GroupBoxVerifiche
         '
-        Me.GroupBox3.Anchor = CType(((System.Windows.Forms.AnchorStyles.Top Or System.Windows.Forms.AnchorStyles.Left) _
+        Me.GroupBoxVerifiche.Anchor = CType(((System.Windows.Forms.AnchorStyles.Top Or System.Windows.Forms.AnchorStyles.Left) _
             Or System.Windows.Forms.AnchorStyles.Right), System.Windows.Forms.AnchorStyles)
-        Me.GroupBox3.Controls.Add(Me.dgVerifiche)
-        Me.GroupBox3.Location = New System.Drawing.Point(389, 476)
-        Me.GroupBox3.Name = "GroupBox3"
-        Me.GroupBox3.Size = New System.Drawing.Size(603, 346)
-        Me.GroupBox3.TabIndex = 14
-        Me.GroupBox3.TabStop = False
-        Me.GroupBox3.Text = "Verifiche"
+        Me.GroupBoxVerifiche.Controls.Add(Me.dgVerifiche)
+        Me.GroupBoxVerifiche.Location = New System.Drawing.Point(389, 476)
+        Me.GroupBoxVerifiche.Name = "GroupBoxVerifiche"
+        Me.GroupBoxVerifiche.Size = New System.Drawing.Size(603, 346)
+        Me.GroupBoxVerifiche.TabIndex = 14
+        Me.GroupBoxVerifiche.TabStop = False
+        Me.GroupBoxVerifiche.Text = "Verifiche"
         '
         'dgVerifiche
         '
@@ -282,7 +282,7 @@ Partial Class FormMostraRisultatiAnalisi
         Me.dgVerifiche.Anchor = CType(((System.Windows.Forms.AnchorStyles.Top Or System.Windows.Forms.AnchorStyles.Left) _
             Or System.Windows.Forms.AnchorStyles.Right), System.Windows.Forms.AnchorStyles)
         Me.dgVerifiche.ColumnHeadersHeightSizeMode = System.Windows.Forms.DataGridViewColumnHeadersHeightSizeMode.AutoSize
-        Me.dgVerifiche.Columns.AddRange(New System.Windows.Forms.DataGridViewColumn() {Me.DataGridViewTextBoxColumn1, Me.DataGridViewTextBoxColumn2, Me.Min, Me.Max})
+        Me.dgVerifiche.Columns.AddRange(New System.Windows.Forms.DataGridViewColumn() {Me.Verifica, Me.Valore2, Me.Min, Me.Max})
         DataGridViewCellStyle2.Alignment = System.Windows.Forms.DataGridViewContentAlignment.MiddleLeft
         DataGridViewCellStyle2.BackColor = System.Drawing.SystemColors.InactiveCaption
         DataGridViewCellStyle2.Font = New System.Drawing.Font("Segoe UI", 9.0!)
@@ -301,21 +301,21 @@ Partial Class FormMostraRisultatiAnalisi
         Me.dgVerifiche.Size = New System.Drawing.Size(591, 314)
         Me.dgVerifiche.TabIndex = 2
         '
-        'DataGridViewTextBoxColumn1
+        'Verifica
         '
-        Me.DataGridViewTextBoxColumn1.HeaderText = "Verifica"
-        Me.DataGridViewTextBoxColumn1.MinimumWidth = 6
-        Me.DataGridViewTextBoxColumn1.Name = "DataGridViewTextBoxColumn1"
-        Me.DataGridViewTextBoxColumn1.ReadOnly = True
-        Me.DataGridViewTextBoxColumn1.Width = 250
+        Me.Verifica.HeaderText = "Verifica"
+        Me.Verifica.MinimumWidth = 6
+        Me.Verifica.Name = "Verifica"
+        Me.Verifica.ReadOnly = True
+        Me.Verifica.Width = 250
         '
-        'DataGridViewTextBoxColumn2
+        'Valore2
         '
-        Me.DataGridViewTextBoxColumn2.HeaderText = "Valore"
-        Me.DataGridViewTextBoxColumn2.MinimumWidth = 6
-        Me.DataGridViewTextBoxColumn2.Name = "DataGridViewTextBoxColumn2"
-        Me.DataGridViewTextBoxColumn2.ReadOnly = True
-        Me.DataGridViewTextBoxColumn2.Width = 125
+        Me.Valore2.HeaderText = "Valore"
+        Me.Valore2.MinimumWidth = 6
+        Me.Valore2.Name = "Valore2"
+        Me.Valore2.ReadOnly = True
+        Me.Valore2.Width = 125
         '
         'Min
         '
@@ -359,52 +359,52 @@ Partial Class FormMostraRisultatiAnalisi
         Me.AutoScaleMode = System.Windows.Forms.AutoScaleMode.Font
         Me.BorderStyle = System.Windows.Forms.BorderStyle.FixedSingle
         Me.Controls.Add(Me.lblRanghi)
-        Me.Controls.Add(Me.GroupBox3)
-        Me.Controls.Add(Me.GroupBox2)
+        Me.Controls.Add(Me.GroupBoxVerifiche)
+        Me.Controls.Add(Me.GroupBoxDatiEditabili)
         Me.Controls.Add(Me.ComboRanghi)
-        Me.Controls.Add(Me.GroupBox1)
+        Me.Controls.Add(Me.GroupBoxDatiGeometrici)
         Me.Controls.Add(Me.lblTipoEnt)
         Me.Controls.Add(Me.ButtonInsertTable)
         Me.Controls.Add(Me.lblTratte)
         Me.Controls.Add(Me.ComboTratte)
         Me.Controls.Add(Me.ButtonRefreshReport)
-        Me.Controls.Add(Me.Label1)
+        Me.Controls.Add(Me.lblTracciato)
         Me.Controls.Add(Me.TextBoxNomeTracciato)
         Me.Controls.Add(Me.ButtonOpenReport)
-        Me.Controls.Add(Me.RichTextBox1)
-        Me.Controls.Add(Me.TreeView1)
+        Me.Controls.Add(Me.RichTextBoxGuida)
+        Me.Controls.Add(Me.TreeViewRisultati)
         Me.Name = "FormMostraRisultatiAnalisi"
         Me.Size = New System.Drawing.Size(1007, 838)
-        Me.GroupBox1.ResumeLayout(False)
+        Me.GroupBoxDatiGeometrici.ResumeLayout(False)
         CType(Me.dgProgressive, System.ComponentModel.ISupportInitialize).EndInit()
-        Me.GroupBox2.ResumeLayout(False)
+        Me.GroupBoxDatiEditabili.ResumeLayout(False)
         CType(Me.dgEdit, System.ComponentModel.ISupportInitialize).EndInit()
-        Me.GroupBox3.ResumeLayout(False)
+        Me.GroupBoxVerifiche.ResumeLayout(False)
         CType(Me.dgVerifiche, System.ComponentModel.ISupportInitialize).EndInit()
         Me.ResumeLayout(False)
         Me.PerformLayout()
 
     End Sub
-    Friend WithEvents TreeView1 As TreeView
-    Friend WithEvents RichTextBox1 As RichTextBox
+    Friend WithEvents TreeViewRisultati As TreeView
+    Friend WithEvents RichTextBoxGuida As RichTextBox
     Friend WithEvents ButtonOpenReport As Button
     Friend WithEvents TextBoxNomeTracciato As TextBox
-    Friend WithEvents Label1 As Label
+    Friend WithEvents lblTracciato As Label
     Friend WithEvents ButtonRefreshReport As Button
     Friend WithEvents ComboTratte As ComboBox
     Friend WithEvents lblTratte As Label
     Friend WithEvents ButtonInsertTable As Button
     Friend WithEvents lblTipoEnt As Label
-    Friend WithEvents GroupBox1 As GroupBox
+    Friend WithEvents GroupBoxDatiGeometrici As GroupBox
     Friend WithEvents dgProgressive As DataGridView
-    Friend WithEvents GroupBox2 As GroupBox
+    Friend WithEvents GroupBoxDatiEditabili As GroupBox
     Friend WithEvents dgEdit As DataGridView
-    Friend WithEvents GroupBox3 As GroupBox
+    Friend WithEvents GroupBoxVerifiche As GroupBox
     Friend WithEvents dgVerifiche As DataGridView
     Friend WithEvents Dato As DataGridViewTextBoxColumn
     Friend WithEvents Valore As DataGridViewTextBoxColumn
-    Friend WithEvents DataGridViewTextBoxColumn1 As DataGridViewTextBoxColumn
-    Friend WithEvents DataGridViewTextBoxColumn2 As DataGridViewTextBoxColumn
+    Friend WithEvents Verifica As DataGridViewTextBoxColumn
+    Friend WithEvents Valore2 As DataGridViewTextBoxColumn
     Friend WithEvents Min As DataGridViewTextBoxColumn
     Friend WithEvents Max As DataGridViewTextBoxColumn
     Friend WithEvents Dato1 As DataGridViewTextBoxColumn

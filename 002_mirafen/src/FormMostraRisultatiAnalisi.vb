@@ -70,11 +70,11 @@ Public Class FormMostraRisultatiAnalisi
             t = t.Parent
         Loop While Not t Is Nothing
         If Not f Is Nothing Then
-            RichTextBox1.LoadFile(f, RichTextBoxStreamType.RichText)
+            RichTextBoxGuida.LoadFile(f, RichTextBoxStreamType.RichText)
             ' Puts the node text and a separator above the loaded help text.
-            RichTextBox1.Text = nodo.Text & vbCrLf & "---" & vbCrLf & vbCrLf & RichTextBox1.Text
+            RichTextBoxGuida.Text = nodo.Text & vbCrLf & "---" & vbCrLf & vbCrLf & RichTextBoxGuida.Text
         Else
-            RichTextBox1.Text = " "
+            RichTextBoxGuida.Text = " "
         End If
     End Sub
 
@@ -93,7 +93,7 @@ Public Class FormMostraRisultatiAnalisi
         End If
     End Sub
 
-    Private Sub TreeView1_NodeMouseClick(sender As Object, e As TreeNodeMouseClickEventArgs) Handles TreeView1.NodeMouseClick
+    Private Sub TreeViewRisultati_NodeMouseClick(sender As Object, e As TreeNodeMouseClickEventArgs) Handles TreeViewRisultati.NodeMouseClick
         If e.Button = Windows.Forms.MouseButtons.Right Then
             ' Only a right click loads the detail grids.
             selPos = e.Node.Tag
@@ -219,14 +219,14 @@ Public Class FormMostraRisultatiAnalisi
         End If
     End Sub
 
-    Private Sub TreeView1_BeforeSelect(sender As Object, e As TreeViewCancelEventArgs) Handles TreeView1.BeforeSelect
-        Dim selected As TreeNode = TreeView1.SelectedNode
+    Private Sub TreeViewRisultati_BeforeSelect(sender As Object, e As TreeViewCancelEventArgs) Handles TreeViewRisultati.BeforeSelect
+        Dim selected As TreeNode = TreeViewRisultati.SelectedNode
     End Sub
 
-    Private Sub TreeView1_AfterSelect(sender As Object, e As TreeViewEventArgs) Handles TreeView1.AfterSelect
+    Private Sub TreeViewRisultati_AfterSelect(sender As Object, e As TreeViewEventArgs) Handles TreeViewRisultati.AfterSelect
     End Sub
 
-    Private Sub TreeView1_NodeMouseDoubleClick(sender As Object, e As TreeNodeMouseClickEventArgs) Handles TreeView1.NodeMouseDoubleClick
+    Private Sub TreeViewRisultati_NodeMouseDoubleClick(sender As Object, e As TreeNodeMouseClickEventArgs) Handles TreeViewRisultati.NodeMouseDoubleClick
         mirafen.ZoomToSegment(e.Node)
     End Sub
 End Class

@@ -302,7 +302,7 @@ Partial Public Class mirafen
                     Dim Imax As Double = ReadObjectXDATA("Imax")
                     Dim Emax As Double = ReadObjectXDATA("Emax")
                     Dim lunghTKTot As Double = m_Alignment.EndingStation - m_Alignment.StartingStation
-                    Dim mynodeTK As Windows.Forms.TreeNode = myPalette.TreeView1.Nodes.Add("Dati Tracciato")
+                    Dim mynodeTK As Windows.Forms.TreeNode = myPalette.TreeViewRisultati.Nodes.Add("Dati Tracciato")
                     Dim d0 As New mirafen.datiEnt
                     d0.progressive = New Dictionary(Of String, String)
                     d0.verifiche = New Dictionary(Of String, List(Of String))
@@ -346,23 +346,23 @@ Partial Public Class mirafen
                         Select Case tipoEntita
                             Case ProfileEntityType.Tangent
                                 Dim t As ProfileTangent = o
-                                verificaAltimetricaRettifilo(J, t, myPalette.TreeView1.Nodes, f, Vmax, Vmin)
+                                verificaAltimetricaRettifilo(J, t, myPalette.TreeViewRisultati.Nodes, f, Vmax, Vmin)
 
                             Case ProfileEntityType.Circular
                                 Dim t As ProfileCircular = o
-                                verificaAltimetricaCurva(J, t, myPalette.TreeView1.Nodes, f, Vmax, Vmin)
+                                verificaAltimetricaCurva(J, t, myPalette.TreeViewRisultati.Nodes, f, Vmax, Vmin)
 
                             Case ProfileEntityType.ParabolaAsymmetric
                                 Dim t As ProfileParabolaAsymmetric = o
-                                verificaAltimetricaParabolaAsimmetrica(J, t, myPalette.TreeView1.Nodes, f, Vmax, Vmin)
+                                verificaAltimetricaParabolaAsimmetrica(J, t, myPalette.TreeViewRisultati.Nodes, f, Vmax, Vmin)
 
                             Case ProfileEntityType.ParabolaSymmetric
                                 Dim t As ProfileParabolaSymmetric = o
-                                verificaAltimetricaParabolaSimmetrica(J, t, myPalette.TreeView1.Nodes, f, Vmax, Vmin)
+                                verificaAltimetricaParabolaSimmetrica(J, t, myPalette.TreeViewRisultati.Nodes, f, Vmax, Vmin)
 
                             Case Else
                                 ' altro elemento
-                                elementoNonSupportatoAltimetrica(J, o, myPalette.TreeView1.Nodes, f, Vmax, Vmin)
+                                elementoNonSupportatoAltimetrica(J, o, myPalette.TreeViewRisultati.Nodes, f, Vmax, Vmin)
 
                         End Select
                         If o.EntityId <> m_Profile.Entities.LastEntity Then

@@ -64,16 +64,16 @@ Partial Public Class mirafen
             myPalette.dgVerifiche.Columns(0).DefaultCellStyle.ForeColor = Color.FromArgb(255, 255, 255)
 
 
-            myPalette.TreeView1.BackColor = Color.FromArgb(59, 68, 83)
-            myPalette.TreeView1.ForeColor = Color.FromArgb(255, 255, 255)
+            myPalette.TreeViewRisultati.BackColor = Color.FromArgb(59, 68, 83)
+            myPalette.TreeViewRisultati.ForeColor = Color.FromArgb(255, 255, 255)
 
-            myPalette.Label1.ForeColor = Color.FromArgb(255, 255, 255)
+            myPalette.lblTracciato.ForeColor = Color.FromArgb(255, 255, 255)
             myPalette.lblTratte.ForeColor = Color.FromArgb(255, 255, 255)
             myPalette.lblRanghi.ForeColor = Color.FromArgb(255, 255, 255)
             myPalette.lblTipoEnt.ForeColor = Color.FromArgb(255, 255, 255)
-            myPalette.GroupBox1.ForeColor = Color.FromArgb(255, 255, 255)
-            myPalette.GroupBox2.ForeColor = Color.FromArgb(255, 255, 255)
-            myPalette.GroupBox3.ForeColor = Color.FromArgb(255, 255, 255)
+            myPalette.GroupBoxDatiGeometrici.ForeColor = Color.FromArgb(255, 255, 255)
+            myPalette.GroupBoxDatiEditabili.ForeColor = Color.FromArgb(255, 255, 255)
+            myPalette.GroupBoxVerifiche.ForeColor = Color.FromArgb(255, 255, 255)
 
             myPalette.TextBoxNomeTracciato.BackColor = Color.FromArgb(59, 68, 83)
             myPalette.TextBoxNomeTracciato.ForeColor = Color.FromArgb(255, 255, 255)
@@ -110,16 +110,16 @@ Partial Public Class mirafen
             myPalette.dgVerifiche.ColumnHeadersDefaultCellStyle.ForeColor = Color.FromArgb(0, 0, 0)
 
 
-            myPalette.TreeView1.BackColor = Color.FromArgb(255, 255, 255)
-            myPalette.TreeView1.ForeColor = Color.FromArgb(0, 0, 0)
+            myPalette.TreeViewRisultati.BackColor = Color.FromArgb(255, 255, 255)
+            myPalette.TreeViewRisultati.ForeColor = Color.FromArgb(0, 0, 0)
 
-            myPalette.Label1.ForeColor = Color.FromArgb(0, 0, 0)
+            myPalette.lblTracciato.ForeColor = Color.FromArgb(0, 0, 0)
             myPalette.lblTratte.ForeColor = Color.FromArgb(0, 0, 0)
             myPalette.lblRanghi.ForeColor = Color.FromArgb(0, 0, 0)
             myPalette.lblTipoEnt.ForeColor = Color.FromArgb(0, 0, 0)
-            myPalette.GroupBox1.ForeColor = Color.FromArgb(0, 0, 0)
-            myPalette.GroupBox2.ForeColor = Color.FromArgb(0, 0, 0)
-            myPalette.GroupBox3.ForeColor = Color.FromArgb(0, 0, 0)
+            myPalette.GroupBoxDatiGeometrici.ForeColor = Color.FromArgb(0, 0, 0)
+            myPalette.GroupBoxDatiEditabili.ForeColor = Color.FromArgb(0, 0, 0)
+            myPalette.GroupBoxVerifiche.ForeColor = Color.FromArgb(0, 0, 0)
 
 
             myPalette.TextBoxNomeTracciato.BackColor = Color.FromArgb(255, 255, 255)

@@ -102,7 +102,7 @@ Partial Public Class mirafen
                     Dim LunghezzaTracciato As Double = m_Alignment.EndingStation - m_Alignment.StartingStation
 
                     'definisco il nodo che conterra i dati del tracciato
-                    Dim nodoTracciato As System.Windows.Forms.TreeNode = myPalette.TreeView1.Nodes.Add("Dati Tracciato")
+                    Dim nodoTracciato As System.Windows.Forms.TreeNode = myPalette.TreeViewRisultati.Nodes.Add("Dati Tracciato")
 
                     'creo l'entità dati
                     Dim dati As New datiEnt
@@ -172,7 +172,7 @@ Partial Public Class mirafen
                                 ' selected the matching class.
                                 Dim rettilineo As AlignmentLine = entita
 
-                                verificaRettifilo(indice, rettilineo, myPalette.TreeView1.Nodes, writer, vmaxTracciato, vminTracciato)
+                                verificaRettifilo(indice, rettilineo, myPalette.TreeViewRisultati.Nodes, writer, vmaxTracciato, vminTracciato)
 
 
                                 'ARCO CIRCOLARE
@@ -180,7 +180,7 @@ Partial Public Class mirafen
 
                                 Dim curva As AlignmentArc = entita
 
-                                verificaCurva(indice, curva, myPalette.TreeView1.Nodes, writer, vmaxTracciato, vminTracciato)
+                                verificaCurva(indice, curva, myPalette.TreeViewRisultati.Nodes, writer, vmaxTracciato, vminTracciato)
 
 
                                 ' CLOTOIDI E SEGMENTI SCS
@@ -209,12 +209,12 @@ Partial Public Class mirafen
                                         ' preceded by an arc is therefore always treated as an
                                         ' exit ("f"), even if an arc also follows it. A spiral
                                         ' with no neighbouring arc gets no check at all.
-                                        verificaClotoide(indice, "f", clotoide, myPalette.TreeView1.Nodes, writer, vmaxTracciato, vminTracciato)
+                                        verificaClotoide(indice, "f", clotoide, myPalette.TreeViewRisultati.Nodes, writer, vmaxTracciato, vminTracciato)
                                         'prova se è clotoide di entrata (seguita da una curva)
                                     ElseIf (indice < conta_entita) AndAlso (m_Alignment.Entities.GetEntityByOrder(indice + 1).EntityType = AlignmentEntityType.Arc) Then
                                         ' The indice + 1 lookup relies on indice < conta_entita,
                                         ' where conta_entita is the last valid index (Count - 1).
-                                        verificaClotoide(indice, "i", clotoide, myPalette.TreeView1.Nodes, writer, vmaxTracciato, vminTracciato)
+                                        verificaClotoide(indice, "i", clotoide, myPalette.TreeViewRisultati.Nodes, writer, vmaxTracciato, vminTracciato)
                                     End If
                                 End If
 
@@ -236,20 +236,20 @@ Partial Public Class mirafen
                                     ' Sub-element numbers start at 1 and grow by one per analysed
                                     ' part. A SpiralCurveSpiral gives spiral 1, arc 2, spiral 3. A
                                     ' CurveSpiral gives arc 1, spiral 2.
-                                    verificaClotoide(indice, indice_sotto_elemento, "i", spiralin, myPalette.TreeView1.Nodes, writer, vmaxTracciato, vminTracciato)
+                                    verificaClotoide(indice, indice_sotto_elemento, "i", spiralin, myPalette.TreeViewRisultati.Nodes, writer, vmaxTracciato, vminTracciato)
                                     indice_sotto_elemento += 1
                                 End If
 
                                 ' The arc is present in all three grouped types, so it is analysed
                                 ' unconditionally.
-                                verificaCurva(indice, indice_sotto_elemento, spiralscs.Arc, myPalette.TreeView1.Nodes, writer, vmaxTracciato, vminTracciato)
+                                verificaCurva(indice, indice_sotto_elemento, spiralscs.Arc, myPalette.TreeViewRisultati.Nodes, writer, vmaxTracciato, vminTracciato)
                                 indice_sotto_elemento += 1
 
                                 'Se la seconda entita è una spirale
                                 If (entita.EntityType = AlignmentEntityType.SpiralCurveSpiral) Or (entita.EntityType = AlignmentEntityType.CurveSpiral) Then
                                     'Analizza la spirale
                                     Dim spiralout As AlignmentSubEntitySpiral = spiralscs.SpiralOut
-                                    verificaClotoide(indice, indice_sotto_elemento, "f", spiralout, myPalette.TreeView1.Nodes, writer, vmaxTracciato, vminTracciato)
+                                    verificaClotoide(indice, indice_sotto_elemento, "f", spiralout, myPalette.TreeViewRisultati.Nodes, writer, vmaxTracciato, vminTracciato)
                                 End If
 
 
@@ -262,26 +262,26 @@ Partial Public Class mirafen
                                 Dim indice_sotto_elemento As Integer = 1
                                 'Analizza la prima spirale
                                 Dim spiralin As AlignmentSubEntitySpiral = spiralscs2.Spiral1
-                                verificaClotoide(indice, indice_sotto_elemento, "i", spiralin, myPalette.TreeView1.Nodes, writer, vmaxTracciato, vminTracciato)
+                                verificaClotoide(indice, indice_sotto_elemento, "i", spiralin, myPalette.TreeViewRisultati.Nodes, writer, vmaxTracciato, vminTracciato)
                                 indice_sotto_elemento += 1
 
                                 'Analizza la curva
-                                verificaCurva(indice, indice_sotto_elemento, spiralscs2.Arc1, myPalette.TreeView1.Nodes, writer, vmaxTracciato, vminTracciato)
+                                verificaCurva(indice, indice_sotto_elemento, spiralscs2.Arc1, myPalette.TreeViewRisultati.Nodes, writer, vmaxTracciato, vminTracciato)
                                 indice_sotto_elemento += 1
                                 'Analizza la seconda spirale
                                 Dim spiralout As AlignmentSubEntitySpiral = spiralscs2.Spiral2
-                                verificaClotoide(indice, indice_sotto_elemento, "f", spiralout, myPalette.TreeView1.Nodes, writer, vmaxTracciato, vminTracciato)
+                                verificaClotoide(indice, indice_sotto_elemento, "f", spiralout, myPalette.TreeViewRisultati.Nodes, writer, vmaxTracciato, vminTracciato)
                                 indice_sotto_elemento += 1
                                 'Analizza la terza spirale
                                 spiralin = spiralscs2.Spiral3
-                                verificaClotoide(indice, indice_sotto_elemento, "i", spiralin, myPalette.TreeView1.Nodes, writer, vmaxTracciato, vminTracciato)
+                                verificaClotoide(indice, indice_sotto_elemento, "i", spiralin, myPalette.TreeViewRisultati.Nodes, writer, vmaxTracciato, vminTracciato)
                                 indice_sotto_elemento += 1
                                 'Analizza la curva
-                                verificaCurva(indice, indice_sotto_elemento, spiralscs2.Arc2, myPalette.TreeView1.Nodes, writer, vmaxTracciato, vminTracciato)
+                                verificaCurva(indice, indice_sotto_elemento, spiralscs2.Arc2, myPalette.TreeViewRisultati.Nodes, writer, vmaxTracciato, vminTracciato)
                                 indice_sotto_elemento += 1
                                 'Analizza la quarta spirale
                                 spiralout = spiralscs2.Spiral4
-                                verificaClotoide(indice, indice_sotto_elemento, "f", spiralout, myPalette.TreeView1.Nodes, writer, vmaxTracciato, vminTracciato)
+                                verificaClotoide(indice, indice_sotto_elemento, "f", spiralout, myPalette.TreeViewRisultati.Nodes, writer, vmaxTracciato, vminTracciato)
 
                             ' The five parts are numbered 1 to 5. The middle spiral sits between
                             ' two arcs and goes to verificaClotoideM instead of verificaClotoide.
@@ -292,21 +292,21 @@ Partial Public Class mirafen
                                 Dim indice_sotto_elemento As Integer = 1
                                 'Analizza la spirale
                                 Dim spiralin As AlignmentSubEntitySpiral = spiralscs2.Spiral1
-                                verificaClotoide(indice, indice_sotto_elemento, "i", spiralin, myPalette.TreeView1.Nodes, writer, vmaxTracciato, vminTracciato)
+                                verificaClotoide(indice, indice_sotto_elemento, "i", spiralin, myPalette.TreeViewRisultati.Nodes, writer, vmaxTracciato, vminTracciato)
                                 indice_sotto_elemento += 1
 
                                 'Analizza la curva
-                                verificaCurva(indice, indice_sotto_elemento, spiralscs2.Arc1, myPalette.TreeView1.Nodes, writer, vmaxTracciato, vminTracciato)
+                                verificaCurva(indice, indice_sotto_elemento, spiralscs2.Arc1, myPalette.TreeViewRisultati.Nodes, writer, vmaxTracciato, vminTracciato)
                                 indice_sotto_elemento += 1
                                 'Analizza la spirale
-                                verificaClotoideM(indice, indice_sotto_elemento, spiralscs2.Spiral2, myPalette.TreeView1.Nodes, writer, vmaxTracciato, vminTracciato)
+                                verificaClotoideM(indice, indice_sotto_elemento, spiralscs2.Spiral2, myPalette.TreeViewRisultati.Nodes, writer, vmaxTracciato, vminTracciato)
                                 indice_sotto_elemento += 1
                                 'Analizza la curva
-                                verificaCurva(indice, indice_sotto_elemento, spiralscs2.Arc2, myPalette.TreeView1.Nodes, writer, vmaxTracciato, vminTracciato)
+                                verificaCurva(indice, indice_sotto_elemento, spiralscs2.Arc2, myPalette.TreeViewRisultati.Nodes, writer, vmaxTracciato, vminTracciato)
                                 indice_sotto_elemento += 1
                                 'Analizza la spirale
                                 spiralin = spiralscs2.Spiral3
-                                verificaClotoide(indice, indice_sotto_elemento, "f", spiralin, myPalette.TreeView1.Nodes, writer, vmaxTracciato, vminTracciato)
+                                verificaClotoide(indice, indice_sotto_elemento, "f", spiralin, myPalette.TreeViewRisultati.Nodes, writer, vmaxTracciato, vminTracciato)
                                 indice_sotto_elemento += 1
 
                                 'CURVA STS
@@ -329,7 +329,7 @@ Partial Public Class mirafen
 
                                     'analisi della clotoide prima del rettilineo
                                     Dim clot_i As AlignmentSubEntitySpiral = alignsts.SpiralIn
-                                    verificaClotoide(indice, indice_sotto_elemento, "i", clot_i, myPalette.TreeView1.Nodes, writer, vmaxTracciato, vminTracciato)
+                                    verificaClotoide(indice, indice_sotto_elemento, "i", clot_i, myPalette.TreeViewRisultati.Nodes, writer, vmaxTracciato, vminTracciato)
                                     indice_sotto_elemento += 1
                                 End If
 
@@ -337,7 +337,7 @@ Partial Public Class mirafen
                                 verificaRettifilo(indice,
                                                   indice_sotto_elemento,
                                                   alignsts.Tangent,
-                                                  myPalette.TreeView1.Nodes,
+                                                  myPalette.TreeViewRisultati.Nodes,
                                                   writer,
                                                   vmaxTracciato,
                                                   vminTracciato)
@@ -353,7 +353,7 @@ Partial Public Class mirafen
                                                       indice_sotto_elemento,
                                                      "f",
                                                      clot_f,
-                                                     myPalette.TreeView1.Nodes,
+                                                     myPalette.TreeViewRisultati.Nodes,
                                                      writer,
                                                      vmaxTracciato,
                                                      vminTracciato)
@@ -364,7 +364,7 @@ Partial Public Class mirafen
 
                                 ' Entity types not listed above are passed on here instead of
                                 ' being skipped silently.
-                                elementoNonSupportato(indice, entita, myPalette.TreeView1.Nodes, writer, vmaxTracciato, vminTracciato)
+                                elementoNonSupportato(indice, entita, myPalette.TreeViewRisultati.Nodes, writer, vmaxTracciato, vminTracciato)
 
                         End Select 'fine Select del tipo di entità corrente
 

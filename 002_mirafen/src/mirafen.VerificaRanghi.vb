@@ -116,7 +116,7 @@ Partial Public Class mirafen
 
 
                                 ' tento di salvare nella lista dei dati nel form RAS
-                                myNode = myPalette.TreeView1.Nodes.Add("Tratta " & mySpeed.SpeedNumber.ToString)
+                                myNode = myPalette.TreeViewRisultati.Nodes.Add("Tratta " & mySpeed.SpeedNumber.ToString)
 
                                 ' creo il record
                                 myDato = New datiEnt With {
@@ -216,7 +216,7 @@ Partial Public Class mirafen
                                         ' così vanno fatte le verifiche su ciascuna tratta
                                         If trattaSel = "Tutte" Or trattaSel = "Tratta " & tr.ToString Then
                                             Dim ver = ReadObjectXDATA("Tratta" & tr.ToString)
-                                            verificaRanghiRettifilo(CInt(seg), AlignmentLine, myPalette.TreeView1.Nodes, txtfile, ver, rangoSel)
+                                            verificaRanghiRettifilo(CInt(seg), AlignmentLine, myPalette.TreeViewRisultati.Nodes, txtfile, ver, rangoSel)
                                         End If
                                     Next
 
@@ -245,7 +245,7 @@ Partial Public Class mirafen
                                     For tr% = velInit To velFin
                                         If trattaSel = "Tutte" Or trattaSel = "Tratta " & tr.ToString Then
                                             Dim ver = ReadObjectXDATA("Tratta" & tr.ToString)
-                                            verificaRanghiCurva(CInt(seg), AlignmentArc, myPalette.TreeView1.Nodes, txtfile, ver, rangoSel)
+                                            verificaRanghiCurva(CInt(seg), AlignmentArc, myPalette.TreeViewRisultati.Nodes, txtfile, ver, rangoSel)
                                         End If
                                     Next
 
@@ -315,10 +315,10 @@ Partial Public Class mirafen
                                                 ' when seg < lastSeg, so the last entity is never
                                                 ' tagged "i".
                                                 If seg > 0 AndAlso (m_Alignment.Entities.GetEntityByOrder(seg - 1).EntityType) = AlignmentEntityType.Arc Then
-                                                    verificaRanghiClotoide(CInt(seg), "f", ClotoideLegacy, myPalette.TreeView1.Nodes,
+                                                    verificaRanghiClotoide(CInt(seg), "f", ClotoideLegacy, myPalette.TreeViewRisultati.Nodes,
                                                                            txtfile, ver, rangoSel)
                                                 ElseIf seg < lastSeg AndAlso (m_Alignment.Entities.GetEntityByOrder(seg + 1).EntityType) = AlignmentEntityType.Arc Then
-                                                    verificaRanghiClotoide(CInt(seg), "i", ClotoideLegacy, myPalette.TreeView1.Nodes,
+                                                    verificaRanghiClotoide(CInt(seg), "i", ClotoideLegacy, myPalette.TreeViewRisultati.Nodes,
                                                                            txtfile, ver, rangoSel)
                                                 End If
                                             End If
@@ -361,12 +361,12 @@ Partial Public Class mirafen
                                                 'verifico la prima clotoide quindi i
                                                 Dim alignmentSpiralTmp As AlignmentSubEntitySpiral = entitaComposta.SpiralIn
                                                 verificaRanghiClotoide(CInt(seg), SubEnt, "i", alignmentSpiralTmp,
-                                                                       myPalette.TreeView1.Nodes, txtfile, ver, rangoSel)
+                                                                       myPalette.TreeViewRisultati.Nodes, txtfile, ver, rangoSel)
                                                 SubEnt += 1
                                             End If
 
                                             verificaRanghiCurva(CInt(seg), SubEnt, entitaComposta.Arc,
-                                                                myPalette.TreeView1.Nodes, txtfile, ver, rangoSel)
+                                                                myPalette.TreeViewRisultati.Nodes, txtfile, ver, rangoSel)
                                             SubEnt += 1
 
                                             If objEnt.EntityType = AlignmentEntityType.SpiralCurveSpiral Or
@@ -375,7 +375,7 @@ Partial Public Class mirafen
                                                 'verifico la seconda clotoide quindi f
                                                 Dim alignmentSpiralTmp As AlignmentSubEntitySpiral = entitaComposta.SpiralOut
                                                 verificaRanghiClotoide(CInt(seg), SubEnt, "f", alignmentSpiralTmp,
-                                                                       myPalette.TreeView1.Nodes, txtfile, ver, rangoSel)
+                                                                       myPalette.TreeViewRisultati.Nodes, txtfile, ver, rangoSel)
                                             End If
                                         End If
                                     Next
@@ -413,27 +413,27 @@ Partial Public Class mirafen
                                             Dim ver = ReadObjectXDATA("Tratta" & tr.ToString)
 
                                             Dim alignmentSpiral1 = entitaComposta.Spiral1
-                                            verificaRanghiClotoide(CInt(seg), Subent, "i", alignmentSpiral1, myPalette.TreeView1.Nodes,
+                                            verificaRanghiClotoide(CInt(seg), Subent, "i", alignmentSpiral1, myPalette.TreeViewRisultati.Nodes,
                                                                    txtfile, ver, rangoSel)
                                             Subent += 1
-                                            verificaRanghiCurva(CInt(seg), Subent, entitaComposta.Arc1, myPalette.TreeView1.Nodes,
+                                            verificaRanghiCurva(CInt(seg), Subent, entitaComposta.Arc1, myPalette.TreeViewRisultati.Nodes,
                                                                 txtfile, ver, rangoSel)
                                             Subent += 1
 
                                             Dim alignmentSpiral2 = entitaComposta.Spiral2
-                                            verificaRanghiClotoide(CInt(seg), Subent, "f", alignmentSpiral2, myPalette.TreeView1.Nodes,
+                                            verificaRanghiClotoide(CInt(seg), Subent, "f", alignmentSpiral2, myPalette.TreeViewRisultati.Nodes,
                                                                    txtfile, ver, rangoSel)
                                             Subent += 1
                                             alignmentSpiral1 = entitaComposta.Spiral3
-                                            verificaRanghiClotoide(CInt(seg), Subent, "i", alignmentSpiral1, myPalette.TreeView1.Nodes,
+                                            verificaRanghiClotoide(CInt(seg), Subent, "i", alignmentSpiral1, myPalette.TreeViewRisultati.Nodes,
                                                                    txtfile, ver, rangoSel)
                                             Subent += 1
 
-                                            verificaRanghiCurva(CInt(seg), Subent, entitaComposta.Arc2, myPalette.TreeView1.Nodes,
+                                            verificaRanghiCurva(CInt(seg), Subent, entitaComposta.Arc2, myPalette.TreeViewRisultati.Nodes,
                                                                 txtfile, ver, rangoSel)
                                             Subent += 1
                                             alignmentSpiral2 = entitaComposta.Spiral4
-                                            verificaRanghiClotoide(CInt(seg), Subent, "f", alignmentSpiral2, myPalette.TreeView1.Nodes,
+                                            verificaRanghiClotoide(CInt(seg), Subent, "f", alignmentSpiral2, myPalette.TreeViewRisultati.Nodes,
                                                                    txtfile, ver, rangoSel)
                                         End If
                                     Next
@@ -470,25 +470,25 @@ Partial Public Class mirafen
                                             Dim elemento As AlignmentSubEntitySpiral
                                             Dim elementoM As AlignmentSubEntitySpiral
                                             elemento = entitaComposta.Spiral1
-                                            verificaRanghiClotoide(CInt(seg), SubEnt, "i", elemento, myPalette.TreeView1.Nodes,
+                                            verificaRanghiClotoide(CInt(seg), SubEnt, "i", elemento, myPalette.TreeViewRisultati.Nodes,
                                                                    txtfile, ver, rangoSel)
                                             SubEnt += 1
 
-                                            verificaRanghiCurva(CInt(seg), SubEnt, entitaComposta.Arc1, myPalette.TreeView1.Nodes,
+                                            verificaRanghiCurva(CInt(seg), SubEnt, entitaComposta.Arc1, myPalette.TreeViewRisultati.Nodes,
                                                                 txtfile, ver, rangoSel)
                                             SubEnt += 1
 
                                             elementoM = entitaComposta.Spiral2
-                                            verificaRanghiClotoideM(CInt(seg), SubEnt, elementoM, myPalette.TreeView1.Nodes,
+                                            verificaRanghiClotoideM(CInt(seg), SubEnt, elementoM, myPalette.TreeViewRisultati.Nodes,
                                                                     txtfile, ver, rangoSel)
                                             SubEnt += 1
 
-                                            verificaRanghiCurva(CInt(seg), SubEnt, entitaComposta.Arc2, myPalette.TreeView1.Nodes,
+                                            verificaRanghiCurva(CInt(seg), SubEnt, entitaComposta.Arc2, myPalette.TreeViewRisultati.Nodes,
                                                                 txtfile, ver, rangoSel)
                                             SubEnt += 1
 
                                             elemento = entitaComposta.Spiral3
-                                            verificaRanghiClotoide(CInt(seg), SubEnt, "f", elemento, myPalette.TreeView1.Nodes,
+                                            verificaRanghiClotoide(CInt(seg), SubEnt, "f", elemento, myPalette.TreeViewRisultati.Nodes,
                                                                    txtfile, ver, rangoSel)
                                             SubEnt += 1
                                         End If
@@ -530,20 +530,20 @@ Partial Public Class mirafen
                                                     entitaComposta.EntityType = AlignmentEntityType.SpiralLine Then
 
                                                 elemento = entitaComposta.SpiralIn
-                                                verificaRanghiClotoide(CInt(seg), SubEnt, "i", elemento, myPalette.TreeView1.Nodes,
+                                                verificaRanghiClotoide(CInt(seg), SubEnt, "i", elemento, myPalette.TreeViewRisultati.Nodes,
                                                                        txtfile, ver, rangoSel)
                                                 SubEnt += 1
                                             End If
 
                                             verificaRanghiRettifilo(CInt(seg), SubEnt, entitaComposta.Tangent,
-                                                                    myPalette.TreeView1.Nodes, txtfile, ver, rangoSel)
+                                                                    myPalette.TreeViewRisultati.Nodes, txtfile, ver, rangoSel)
                                             SubEnt += 1
 
                                             If entitaComposta.EntityType = AlignmentEntityType.SpiralLineSpiral Or
                                                     entitaComposta.EntityType = AlignmentEntityType.LineSpiral Then
 
                                                 elemento = entitaComposta.SpiralOut
-                                                verificaRanghiClotoide(CInt(seg), SubEnt, "f", elemento, myPalette.TreeView1.Nodes,
+                                                verificaRanghiClotoide(CInt(seg), SubEnt, "f", elemento, myPalette.TreeViewRisultati.Nodes,
                                                                        txtfile, ver, rangoSel)
                                             End If
                                         End If
@@ -560,7 +560,7 @@ Partial Public Class mirafen
                                     ' The node key and the report use seg+1, so elements are
                                     ' numbered from 1, while the index shown in the error message
                                     ' is 0-based.
-                                    myNode = myPalette.TreeView1.Nodes.Add(Convert.ToString(seg + 1),
+                                    myNode = myPalette.TreeViewRisultati.Nodes.Add(Convert.ToString(seg + 1),
                                                                                seg + 1 & " -" & str)
 
                                     Dim myItem As AlignmentCurve = objEnt

@@ -475,7 +475,7 @@ Partial Public Class mirafen
             myImages.Images.Add("WARNING", GetIcon("warning.ico"))
             myImages.Images.Add("BLUE_WARNING", GetIcon("blue_warning.ico"))
             myImages.Images.Add("GREEN_WARNING", GetIcon("green_warning.ico"))
-            myPalette.TreeView1.ImageList = myImages
+            myPalette.TreeViewRisultati.ImageList = myImages
 
             m_PaletteSet_ProfileCheck.Icon = GetIcon("italia.ico")
             m_PaletteSet_ProfileCheck.Dock = DockSides.None
@@ -490,7 +490,7 @@ Partial Public Class mirafen
             m_PaletteSet_ProfileCheck.Add("Verifica Normativa", myPalette)
         Else
             ' è previamente aperto
-            myPalette.TreeView1.Nodes.Clear()
+            myPalette.TreeViewRisultati.Nodes.Clear()
         End If
         myPalette.TextBoxNomeTracciato.Text = m_Alignment.Name
 
