@@ -270,12 +270,12 @@ Partial Public Class mirafen
                 ' reopened here by ObjectId before its properties are used.
                 m_Alignment = tr.GetObject(m_Alignment.ObjectId, OpenMode.ForRead)
                 ' Fixed name in the temp folder, so each run overwrites the previous report.
-                fs = Path.GetTempPath & "Verifica_Altimetrica.txt"
+                m_ReportFileName = Path.GetTempPath & "Verifica_Altimetrica.txt"
                 Dim f As StreamWriter
                 Try
-                    f = New StreamWriter(fs)
+                    f = New StreamWriter(m_ReportFileName)
                 Catch ex As System.Exception
-                    MsgBox("ERRORE: non riesco a creare il file di output '" & fs & "'", MsgBoxStyle.Critical, "ERRORE")
+                    MsgBox("ERRORE: non riesco a creare il file di output '" & m_ReportFileName & "'", MsgBoxStyle.Critical, "ERRORE")
                     Exit Sub
                 End Try
 

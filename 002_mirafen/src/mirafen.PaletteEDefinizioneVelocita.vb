@@ -149,17 +149,17 @@ Partial Public Class mirafen
 
     End Sub
     Public Shared Function ReportFileName() As String
-        Return fs
+        Return m_ReportFileName
     End Function
 
     Public Shared Function AssemblyName() As String
         ' The assembly name is cached with a trailing dot, ready to be used as the manifest
         ' resource prefix.
-        If m_AssemblyName Is Nothing Then _
-            m_AssemblyName = Reflection.Assembly.GetExecutingAssembly().GetName().Name & "."
-        Return m_AssemblyName
+        If nomeAssembly Is Nothing Then _
+            nomeAssembly = Reflection.Assembly.GetExecutingAssembly().GetName().Name & "."
+        Return nomeAssembly
     End Function
-    Private Shared m_AssemblyName As String
+    Private Shared nomeAssembly As String
 
     Public Function GetIcon(ByVal IconName As String) As Icon
         Dim assem As System.Reflection.Assembly = Reflection.Assembly.GetExecutingAssembly()

@@ -28,7 +28,7 @@ Partial Public Class mirafen
                 'GESTIONE OUTPUT
 
                 'definizione nome file di output
-                fs = System.IO.Path.GetTempPath() & "Verifica_Ferroviaria.txt"
+                m_ReportFileName = System.IO.Path.GetTempPath() & "Verifica_Ferroviaria.txt"
 
                 'writer sul file
                 Dim writer As StreamWriter
@@ -38,10 +38,10 @@ Partial Public Class mirafen
                     ' The StreamWriter(path) constructor creates the file or overwrites the
                     ' previous report. If it cannot be opened, the run stops here, before the
                     ' panel is touched.
-                    writer = New StreamWriter(fs)
+                    writer = New StreamWriter(m_ReportFileName)
                 Catch ex As Exception
                     'errore apertura file
-                    MsgBox("ERRORE: non riesco a creare il file di output '" & fs & "'", vbCritical, "ERRORE")
+                    MsgBox("ERRORE: non riesco a creare il file di output '" & m_ReportFileName & "'", vbCritical, "ERRORE")
                     ' Leaving here still disposes the transaction, because the exit is inside the
                     ' Using block.
                     Exit Sub

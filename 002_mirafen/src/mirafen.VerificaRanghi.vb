@@ -38,15 +38,15 @@ Partial Public Class mirafen
                 m_Alignment = trans.GetObject(m_Alignment.ObjectId, OpenMode.ForRead)
 
                 ' per prova stampo su file: apertura del file
-                fs = System.IO.Path.GetTempPath & "Verifica_Ranghi.txt"
+                m_ReportFileName = System.IO.Path.GetTempPath & "Verifica_Ranghi.txt"
                 Dim txtfile As StreamWriter
                 Try
                     ' StreamWriter on a path overwrites the file, so each run replaces the
                     ' previous report. If the file cannot be created, the run stops before the
                     ' palette is prepared.
-                    txtfile = New StreamWriter(fs)
+                    txtfile = New StreamWriter(m_ReportFileName)
                 Catch exFile As System.Exception
-                    MsgBox("ERRORE: non riesco a creare il file di output '" & fs & "'", MsgBoxStyle.Critical, "ERRORE")
+                    MsgBox("ERRORE: non riesco a creare il file di output '" & m_ReportFileName & "'", MsgBoxStyle.Critical, "ERRORE")
                     Return
                 End Try
 

@@ -75,7 +75,7 @@ Partial Public Class mirafen
     Private Shared m_PaletteSet_ProfileCheck As PaletteSet = New PaletteSet("LanreNor - Verifica Ferroviaria")
     Private Shared myPalette As FormMostraRisultatiAnalisi = New FormMostraRisultatiAnalisi()
 
-    Private Shared fs As String = Nothing
+    Private Shared m_ReportFileName As String = Nothing
 
     Public Sub Initialize() Implements IExtensionApplication.Initialize
 
