@@ -427,7 +427,6 @@ Partial Public Class mirafen
     End Sub
 
     Public Function ScriviProgressiva(ByVal p As Double) As String
-        Dim prog As String
         'progressiva al metro e non al centimetro
         Dim ProgressivaKm As Double = Math.Round(p, 2) / 1000
         ' The metres past the kilometre, rounded to the centimetre, as five digits. Example: p 2500
@@ -435,11 +434,10 @@ Partial Public Class mirafen
         Dim decimale As String = Math.Abs(Math.Round(p, 2) - Math.Truncate(ProgressivaKm) * 1000).ToString("000.00", Globalization.CultureInfo.InvariantCulture).Replace(".", "")
 
         If p >= 0 Then
-            prog = (Convert.ToString(Math.Abs(Math.Truncate(ProgressivaKm))) & "+" & decimale.Substring(0, 3) + "." + decimale.Substring(3, 2))
+            Return (Convert.ToString(Math.Abs(Math.Truncate(ProgressivaKm))) & "+" & decimale.Substring(0, 3) + "." + decimale.Substring(3, 2))
         Else
-            prog = ("-" & Convert.ToString(Math.Abs(Math.Truncate(ProgressivaKm))) & "+" & decimale.Substring(0, 3) + "." + decimale.Substring(3, 2))
+            Return ("-" & Convert.ToString(Math.Abs(Math.Truncate(ProgressivaKm))) & "+" & decimale.Substring(0, 3) + "." + decimale.Substring(3, 2))
         End If
-        Return prog
     End Function
 
     Public Function FormRisultatiAnalisi_Prepara() As Boolean
