@@ -114,7 +114,7 @@ Partial Public Class mirafen
             Dim sopraelevazione As Double = 0
             ' Cant is read only at the curve start, within 0.1 of its station. With no
             ' critical station there it stays 0, and every cant-based check uses 0 mm.
-            Dim oCriticalStation As CantCriticalStation = m_Alignment.CANTCriticalStaitons.GetCriticalStationAt(oC.StartStation, 0.1)
+            Dim oCriticalStation As CANTCriticalStation = m_Alignment.CANTCriticalStaitons.GetCriticalStationAt(oC.StartStation, 0.1)
             ' Scaled by 1000 to millimetres, the unit of all cant limits below.
             If oCriticalStation IsNot Nothing Then sopraelevazione = oCriticalStation.AppliedCANT * 1000
             Dim inufficienzaSopraelevazione As Double

@@ -28,12 +28,12 @@ Partial Public Class mirafen
 
             ' Only the first cant curve starting within 0.1 of the parabola start is considered.
             ' The loop ends there whether or not a matching critical station exists.
-            For Each cant As CantCurve In m_Alignment.CantCurves
+            For Each cant As CANTCurve In m_Alignment.CANTCurves
                 'cerco se c'è una trasizione che agisce sul cant
                 If Math.Abs(cant.StartStation - oC.StartStation) < 0.1 Then
-                    Dim stations = cant.CantCriticalStations.Where(Function(x) CInt(x.StationType) = 770).FirstOrDefault
-                    If stations Is Nothing Then Exit For
-                    Dim CantSX = stations.AppliedCant
+                    Dim station = cant.CANTCriticalStations.Where(Function(x) CInt(x.StationType) = 770).FirstOrDefault
+                    If station Is Nothing Then Exit For
+                    Dim CantSX = station.AppliedCANT
                     Exit For
                 End If
             Next
