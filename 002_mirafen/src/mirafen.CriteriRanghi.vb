@@ -7,9 +7,6 @@ Imports Autodesk.AutoCAD.DatabaseServices
 Imports Autodesk.AutoCAD.Geometry
 Imports Autodesk.Civil.ApplicationServices
 Imports Autodesk.Civil.DatabaseServices
-Imports Autodesk.Civil.at
-
-Imports AeccDbMgd
 
 Imports acad = Autodesk.AutoCAD.ApplicationServices.Application
 Imports acCore = Autodesk.AutoCAD.Internal.Utils
@@ -21,7 +18,6 @@ Imports OutCmnt = Autodesk.AutoCAD.Internal.OutputHelper
 Imports System.Runtime.InteropServices.Marshal
 Imports Autodesk.Civil
 
-Imports mirafen.funzioniSuPunti
 Imports Microsoft.VisualBasic.ApplicationServices
 Imports Microsoft.VisualBasic.Devices
 Imports System.Windows.Forms
@@ -140,10 +136,10 @@ Partial Public Class mirafen
 											' checked as "f". Otherwise, one before an arc enters
 											' it and is checked as "i". When both hold, the
 											' previous-arc test wins.
-											If i > 0 AndAlso CType(m_Alignment.Entities.GetEntityByOrder(i - 1), AlignmentEntity).EntityType = AlignmentEntityType.Arc Then
+											If i > 0 AndAlso m_Alignment.Entities.GetEntityByOrder(i - 1).EntityType = AlignmentEntityType.Arc Then
 												Dim vmaxClotoide = calcolaVmax(aeSC, Vmaxstrada, coef, DI, "f", tipoTratta)
 												If vmaxClotoide < verificaCriteriRanghi Then verificaCriteriRanghi = vmaxClotoide
-											ElseIf i < lastSegment AndAlso CType(m_Alignment.Entities.GetEntityByOrder(i + 1), AlignmentEntity).EntityType = AlignmentEntityType.Arc Then
+											ElseIf i < lastSegment AndAlso m_Alignment.Entities.GetEntityByOrder(i + 1).EntityType = AlignmentEntityType.Arc Then
 												Dim vmaxClotoide = calcolaVmax(aeSC, Vmaxstrada, coef, DI, "i", tipoTratta)
 												If vmaxClotoide < verificaCriteriRanghi Then verificaCriteriRanghi = vmaxClotoide
 											End If
@@ -339,8 +335,7 @@ Partial Public Class mirafen
 
 					' n is the index of the element being processed. The scan stops there, and the
 					' minimum found so far is returned.
-					Dim msg As String = "Errore di sistema - " & ex.Message
-					MsgBox("Segmento[" & n & "] - " & msg, MsgBoxStyle.Critical + MsgBoxStyle.OkOnly, "Verifica normativa")
+					MsgBox("Segmento[" & n & "] - Errore di sistema - " & ex.Message, MsgBoxStyle.Critical + MsgBoxStyle.OkOnly, "Verifica normativa")
 
 				End Try
 				' Nothing is written to the drawing, so the transaction is aborted rather than
@@ -373,8 +368,8 @@ Partial Public Class mirafen
 				If Math.Abs(cantcurve.StartStation - oC.EndStation) < 0.1 Then
 					Dim SbarUk As Double
 
-					Dim crs1 = cantcurve.CANTCriticalStations.Where(Function(x) x.StationType = 770).FirstOrDefault
-					Dim crs2 = cantcurve.CANTCriticalStations.Where(Function(x) x.StationType = 768).FirstOrDefault
+					Dim crs1 = cantcurve.CANTCriticalStations.Where(Function(x) x.StationType = SuperelevationCriticalStationType.BeginFullCant).FirstOrDefault
+					Dim crs2 = cantcurve.CANTCriticalStations.Where(Function(x) x.StationType = SuperelevationCriticalStationType.EndLevelRail).FirstOrDefault
 
 					If crs1 IsNot Nothing And crs2 IsNot Nothing Then
 						' The cant difference is scaled by 1000, so 0.150 and 0.030 give 120.
@@ -410,8 +405,8 @@ Partial Public Class mirafen
 				If Math.Abs(cantcurve.EndStation - oC.StartStation) < 0.1 Then
 					Dim SbarUk As Double
 
-					Dim crs1 = cantcurve.CANTCriticalStations.Where(Function(x) x.StationType = 771).FirstOrDefault
-					Dim crs2 = cantcurve.CANTCriticalStations.Where(Function(x) x.StationType = 769).FirstOrDefault
+					Dim crs1 = cantcurve.CANTCriticalStations.Where(Function(x) x.StationType = SuperelevationCriticalStationType.EndFullCant).FirstOrDefault
+					Dim crs2 = cantcurve.CANTCriticalStations.Where(Function(x) x.StationType = SuperelevationCriticalStationType.BeginLevelRail).FirstOrDefault
 
 					If crs1 IsNot Nothing And crs2 IsNot Nothing Then
 						Di1 = (crs1.AppliedCANT - crs2.AppliedCANT) * 1000

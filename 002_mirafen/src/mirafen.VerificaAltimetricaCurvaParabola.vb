@@ -38,12 +38,12 @@ Partial Public Class mirafen
             Dim lunghezza As Double = oC.EndStation - oC.StartStation
             Dim raggio As Double = oC.Radius
             ' Settings source passed to every leggeXML lookup below.
-            Dim xdate As String = ReadObjectXDATA("NE")
+            Dim NE As String = ReadObjectXDATA("NE")
 
             'provo a recuperare l'extra superelevazione
             For Each cant As CANTCurve In m_Alignment.CANTCurves
                 If Math.Abs(cant.StartStation - oC.StartStation) < 0.1 Then
-                    Dim crCan As CANTCriticalStation = cant.CANTCriticalStations.Where(Function(x) x.StationType = 770).FirstOrDefault
+                    Dim crCan As CANTCriticalStation = cant.CANTCriticalStations.Where(Function(x) x.StationType = Autodesk.Civil.SuperelevationCriticalStationType.BeginFullCant).FirstOrDefault
                     If crCan IsNot Nothing Then
                         Dim extra As Double = crCan.AppliedCANT
                     End If
@@ -107,14 +107,14 @@ Partial Public Class mirafen
             End If
 
             ' Stored with one decimal, formatted with the current culture's decimal separator.
-            ent.editabili.Add("Raggio", CStr(raggio.ToString("0.0")))
+            ent.editabili.Add("Raggio", raggio.ToString("0.0"))
             'verifico raggio minimo (art.5.2.7 D.M. 05-11-2001 n.6792)
-            Dim RMin As Double = (Vmax ^ 2) * CDbl(leggeXML(xdate, "VERIFICAALTIMETRICAFERR", "Raggio_minimo_curve_altimetriche_fattore", If(oC.CurveType = 770, "dossi", "sacche")))
+            Dim RMin As Double = (Vmax ^ 2) * CDbl(leggeXML(NE, "VERIFICAALTIMETRICAFERR", "Raggio_minimo_curve_altimetriche_fattore", If(oC.CurveType = VerticalCurveType.Crest, "dossi", "sacche")))
             ' RMin is Vmax squared times the configured factor, raised to the configured floor
-            ' when smaller; CurveType = 770 selects the "dossi" section, anything else "sacche".
+            ' when smaller; CurveType = Crest selects the "dossi" section, anything else "sacche".
             ' Example: with factor f and Vmax = 100, RMin = 10000·f unless the floor is larger.
-            If RMin < CDbl(leggeXML(xdate, "VERIFICAALTIMETRICAFERR", "Raggio_minimo_curve_altimetriche", If(oC.CurveType = 770, "dossi", "sacche"))) Then
-                RMin = CDbl(leggeXML(xdate, "VERIFICAALTIMETRICAFERR", "Raggio_minimo_curve_altimetriche", If(oC.CurveType = 770, "dossi", "sacche")))
+            If RMin < CDbl(leggeXML(NE, "VERIFICAALTIMETRICAFERR", "Raggio_minimo_curve_altimetriche", If(oC.CurveType = VerticalCurveType.Crest, "dossi", "sacche"))) Then
+                RMin = CDbl(leggeXML(NE, "VERIFICAALTIMETRICAFERR", "Raggio_minimo_curve_altimetriche", If(oC.CurveType = VerticalCurveType.Crest, "dossi", "sacche")))
             End If
             If raggio >= RMin Then
                 writer.WriteLine("       > Raggio del raccordo altimetrico circolare OK (maggiore di " & Math.Round(RMin, 4) & "m)")
@@ -147,29 +147,29 @@ Partial Public Class mirafen
                 Dim i As Double = Math.Min(k, oC.EndStation)
                 Dim en As AlignmentEntity = m_Alignment.Entities.EntityAtStation(i)
                 'se l'elemento non è circolare
-                If en.EntityType = 258 Or
-                    en.EntityType = 259 Or
-                    en.EntityType = 264 Or
-                    en.EntityType = 260 Or
-                    en.EntityType = 268 Or
-                    en.EntityType = 277 Or
-                    en.EntityType = 269 Or
-                    en.EntityType = 270 Or
-                    en.EntityType = 271 Or
-                    en.EntityType = 266 Or
-                    en.EntityType = 276 Or
-                    en.EntityType = 274 Then
+                If en.EntityType = AlignmentEntityType.Arc Or
+                    en.EntityType = AlignmentEntityType.Spiral Or
+                    en.EntityType = AlignmentEntityType.SpiralCurve Or
+                    en.EntityType = AlignmentEntityType.SpiralCurveSpiral Or
+                    en.EntityType = AlignmentEntityType.SpiralCurveSpiralCurveSpiral Or
+                    en.EntityType = AlignmentEntityType.SpiralCurveSpiralReverseSpiral Or
+                    en.EntityType = AlignmentEntityType.SpiralCurveSpiralSpiralCurveSpiral Or
+                    en.EntityType = AlignmentEntityType.SpiralSpiral Or
+                    en.EntityType = AlignmentEntityType.SpiralSpiralCurve Or
+                    en.EntityType = AlignmentEntityType.SpiralSpiralCurveSpiralSpiral Or
+                    en.EntityType = AlignmentEntityType.ReverseSpiralSpiralCurveSpiral Or
+                    en.EntityType = AlignmentEntityType.CurveReverseCurve Then
                     compatibile = False
                     ' One non-circular plan entity anywhere under the curve is enough to fail the
                     ' check.
                     Exit For
-                ElseIf en.EntityType = 263 Then
-                    ' Inside an entity of type 263, any sub-entity of type 1 or 2 fails the check;
+                ElseIf en.EntityType = AlignmentEntityType.LineSpiral Then
+                    ' Inside a LineSpiral entity, any Arc or Spiral sub-entity fails the check;
                     ' other sub-entity types pass.
                     For j = 0 To en.SubEntityCount - 1
                         Dim sb As AlignmentSubEntity = en(j)
-                        If sb.SubEntityType = 1 Or
-                            sb.SubEntityType = 2 Then
+                        If sb.SubEntityType = AlignmentSubEntityType.Arc Or
+                            sb.SubEntityType = AlignmentSubEntityType.Spiral Then
                             compatibile = False
                             ' This Exit For leaves only the sub-entity loop; the station loop
                             ' keeps sampling, but compatibile never returns to True once set
@@ -202,7 +202,7 @@ Partial Public Class mirafen
     ''' Same checks as verificaAltimetricaCurva for an asymmetric parabola, using the radius derived
     ''' from K.
     ''' </summary>
-    Private Sub verificaAltimetricaParabola(pos As Integer, oC As ProfileParabolaAsymmetric, nodi As TreeNodeCollection, writer As StreamWriter, Vmax As Double, Vmin As Double)
+    Private Sub verificaAltimetricaParabolaAsimmetrica(pos As Integer, oC As ProfileParabolaAsymmetric, nodi As TreeNodeCollection, writer As StreamWriter, Vmax As Double, Vmin As Double)
         Dim node As TreeNode = Nothing
         Try
 
@@ -211,12 +211,12 @@ Partial Public Class mirafen
             ' A parabola's K is length per percent of grade change, so the equivalent radius is K
             ' times 100; K = 50 gives 5000 m.
             Dim raggio As Double = oC.K * 100
-            Dim xdate As String = ReadObjectXDATA("NE")
+            Dim NE As String = ReadObjectXDATA("NE")
 
             'provo a recuperare l'extra superelevazione
             For Each cant As CANTCurve In m_Alignment.CANTCurves
                 If Math.Abs(cant.StartStation - oC.StartStation) < 0.1 Then
-                    Dim crCan As CANTCriticalStation = cant.CANTCriticalStations.Where(Function(x) x.StationType = 770).FirstOrDefault
+                    Dim crCan As CANTCriticalStation = cant.CANTCriticalStations.Where(Function(x) x.StationType = Autodesk.Civil.SuperelevationCriticalStationType.BeginFullCant).FirstOrDefault
                     If crCan IsNot Nothing Then
                         Dim extra As Double = crCan.AppliedCANT
                     End If
@@ -268,11 +268,11 @@ Partial Public Class mirafen
                 IconaNodoErrore(node, "STOP")
             End If
 
-            ent.editabili.Add("Raggio", CStr(raggio.ToString("0.0")))
+            ent.editabili.Add("Raggio", raggio.ToString("0.0"))
             'verifico raggio minimo (art.5.2.7 D.M. 05-11-2001 n.6792)
-            Dim RMin As Double = (Vmax ^ 2) * CDbl(leggeXML(xdate, "VERIFICAALTIMETRICAFERR", "Raggio_minimo_curve_altimetriche_fattore", If(oC.CurveType = 770, "dossi", "sacche")))
-            If RMin < CDbl(leggeXML(xdate, "VERIFICAALTIMETRICAFERR", "Raggio_minimo_curve_altimetriche", If(oC.CurveType = 770, "dossi", "sacche"))) Then
-                RMin = CDbl(leggeXML(xdate, "VERIFICAALTIMETRICAFERR", "Raggio_minimo_curve_altimetriche", If(oC.CurveType = 770, "dossi", "sacche")))
+            Dim RMin As Double = (Vmax ^ 2) * CDbl(leggeXML(NE, "VERIFICAALTIMETRICAFERR", "Raggio_minimo_curve_altimetriche_fattore", If(oC.CurveType = VerticalCurveType.Crest, "dossi", "sacche")))
+            If RMin < CDbl(leggeXML(NE, "VERIFICAALTIMETRICAFERR", "Raggio_minimo_curve_altimetriche", If(oC.CurveType = VerticalCurveType.Crest, "dossi", "sacche"))) Then
+                RMin = CDbl(leggeXML(NE, "VERIFICAALTIMETRICAFERR", "Raggio_minimo_curve_altimetriche", If(oC.CurveType = VerticalCurveType.Crest, "dossi", "sacche")))
             End If
             If raggio >= RMin Then
                 writer.WriteLine("       > Raggio del raccordo altimetrico parabolico OK (maggiore di " & Math.Round(RMin, 4) & "m)")
@@ -300,25 +300,25 @@ Partial Public Class mirafen
                 Dim i As Double = Math.Min(k, oC.EndStation)
                 Dim en As AlignmentEntity = m_Alignment.Entities.EntityAtStation(i)
                 'se l'elemento non è circolare
-                If en.EntityType = 258 Or
-                    en.EntityType = 259 Or
-                    en.EntityType = 264 Or
-                    en.EntityType = 260 Or
-                    en.EntityType = 268 Or
-                    en.EntityType = 277 Or
-                    en.EntityType = 269 Or
-                    en.EntityType = 270 Or
-                    en.EntityType = 271 Or
-                    en.EntityType = 266 Or
-                    en.EntityType = 276 Or
-                    en.EntityType = 274 Then
+                If en.EntityType = AlignmentEntityType.Arc Or
+                    en.EntityType = AlignmentEntityType.Spiral Or
+                    en.EntityType = AlignmentEntityType.SpiralCurve Or
+                    en.EntityType = AlignmentEntityType.SpiralCurveSpiral Or
+                    en.EntityType = AlignmentEntityType.SpiralCurveSpiralCurveSpiral Or
+                    en.EntityType = AlignmentEntityType.SpiralCurveSpiralReverseSpiral Or
+                    en.EntityType = AlignmentEntityType.SpiralCurveSpiralSpiralCurveSpiral Or
+                    en.EntityType = AlignmentEntityType.SpiralSpiral Or
+                    en.EntityType = AlignmentEntityType.SpiralSpiralCurve Or
+                    en.EntityType = AlignmentEntityType.SpiralSpiralCurveSpiralSpiral Or
+                    en.EntityType = AlignmentEntityType.ReverseSpiralSpiralCurveSpiral Or
+                    en.EntityType = AlignmentEntityType.CurveReverseCurve Then
                     compatibile = False
                     Exit For
-                ElseIf en.EntityType = 263 Then
+                ElseIf en.EntityType = AlignmentEntityType.LineSpiral Then
                     For j = 0 To en.SubEntityCount - 1
                         Dim sb As AlignmentSubEntity = en(j)
-                        If sb.SubEntityType = 1 Or
-                            sb.SubEntityType = 2 Then
+                        If sb.SubEntityType = AlignmentSubEntityType.Arc Or
+                            sb.SubEntityType = AlignmentSubEntityType.Spiral Then
                             compatibile = False
                             Exit For
                         End If

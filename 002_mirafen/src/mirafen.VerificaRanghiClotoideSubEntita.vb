@@ -36,47 +36,47 @@ Partial Public Class mirafen
             Dim rC2 As Double = oC.RadiusOut
             ' Empty fields are kept, so positions stay aligned with nomiRanghi. The header lines
             ' need at least four fields; fewer ends the method before any rank is checked.
-            Dim c() As String = datiT.Split({","c}, StringSplitOptions.None)
-            Dim targa As String = ReadObjectXDATA("NE")
+            Dim vel() As String = datiT.Split({","c}, StringSplitOptions.None)
+            Dim NE As String = ReadObjectXDATA("NE")
 
             Dim varSopra As Double = 0
             Dim varInsSopra As Double = 0
-            Dim oldRaggio As Double = 0
+            Dim raggio As Double = 0
 
             ' Critical stations are matched to the spiral's start and end stations within a
             ' tolerance of 0.1. The radius and cant change of the header are taken from them here;
             ' the rank's check below computes the same values again.
             Dim sezioneIniz As CANTCriticalStation = m_Alignment.CANTCriticalStaitons.GetCriticalStationAt(oC.StartStation, 0.1)
             Dim sezioneFin As CANTCriticalStation = m_Alignment.CANTCriticalStaitons.GetCriticalStationAt(oC.EndStation, 0.1)
-            If Not sezioneIniz Is Nothing And Not sezioneFin Is Nothing Then varSopra = Math.Abs((sezioneIniz.AppliedCANT - sezioneFin.AppliedCANT)) * 1000 : oldRaggio = If(posIF = "i", oC.RadiusOut, oC.RadiusIn)
+            If Not sezioneIniz Is Nothing And Not sezioneFin Is Nothing Then varSopra = Math.Abs((sezioneIniz.AppliedCANT - sezioneFin.AppliedCANT)) * 1000 : raggio = If(posIF = "i", oC.RadiusOut, oC.RadiusIn)
 
             writer.WriteLine()
 
-            Dim valD As String
-            Dim valD2 As String
+            Dim stPt As String
+            Dim endPt As String
 
-            writer.WriteLine("ID=" + (pos + 1).ToString + "." + subentity.ToString + " Curva a raggio variabile, da progressiva " + ScriviProgressiva(oC.StartStation) + " a " + ScriviProgressiva(oC.EndStation) + " [Lunghezza=" + Math.Round(lunghezza, 4).ToString + "m, " + "Raggio=" + Math.Round(oldRaggio, 4).ToString + "m, " + "Variazione sopraelevazione=" + Math.Round(varSopra).ToString + "mm]")
-            writer.WriteLine("       > A = " + Math.Round(CDbl(c(0)), 2).ToString + "Km/h")
-            writer.WriteLine("       > B = " + Math.Round(CDbl(c(1)), 2).ToString + "Km/h")
-            writer.WriteLine("       > C = " + Math.Round(CDbl(c(2)), 2).ToString + "Km/h")
-            writer.WriteLine("       > P = " + Math.Round(CDbl(c(3)), 2).ToString + "Km/h")
+            writer.WriteLine("ID=" + (pos + 1).ToString + "." + subentity.ToString + " Curva a raggio variabile, da progressiva " + ScriviProgressiva(oC.StartStation) + " a " + ScriviProgressiva(oC.EndStation) + " [Lunghezza=" + Math.Round(lunghezza, 4).ToString + "m, " + "Raggio=" + Math.Round(raggio, 4).ToString + "m, " + "Variazione sopraelevazione=" + Math.Round(varSopra).ToString + "mm]")
+            writer.WriteLine("       > A = " + Math.Round(CDbl(vel(0)), 2).ToString + "Km/h")
+            writer.WriteLine("       > B = " + Math.Round(CDbl(vel(1)), 2).ToString + "Km/h")
+            writer.WriteLine("       > C = " + Math.Round(CDbl(vel(2)), 2).ToString + "Km/h")
+            writer.WriteLine("       > P = " + Math.Round(CDbl(vel(3)), 2).ToString + "Km/h")
             newNode1 = nodi.Add(Convert.ToString(pos + 1) + "." + subentity.ToString, Convert.ToString(pos + 1) + "." + subentity.ToString + " - " + "Curva a raggio variabile")
             newNode1.Tag = (pos + 1).ToString + "." + subentity.ToString
             ' Starts as OK; any failed check below calls IconaNodoErrore on this node.
             IconaNodo(newNode1, "OK")
 
-            valD = "Punto Iniziale = ("
-            valD = valD + Math.Round(oC.StartPoint.X, 3).ToString + "," + Math.Round(oC.StartPoint.Y, 3).ToString
-            valD = valD + ")"
-            valD2 = "Punto Finale = ("
-            valD2 = valD2 + Math.Round(oC.EndPoint.X, 3).ToString + "," + Math.Round(oC.EndPoint.Y, 3).ToString
-            valD2 = valD2 + ")"
-            writer.WriteLine("       > " & valD & ", " & valD2)
+            stPt = "Punto Iniziale = ("
+            stPt = stPt + Math.Round(oC.StartPoint.X, 3).ToString + "," + Math.Round(oC.StartPoint.Y, 3).ToString
+            stPt = stPt + ")"
+            endPt = "Punto Finale = ("
+            endPt = endPt + Math.Round(oC.EndPoint.X, 3).ToString + "," + Math.Round(oC.EndPoint.Y, 3).ToString
+            endPt = endPt + ")"
+            writer.WriteLine("       > " & stPt & ", " & endPt)
 
             Dim index As Integer = 0
 
             ' Only the rank equal to rangoSel is checked, but index advances on every name. So the
-            ' speed read from c(index) is the field at the rank's position in nomiRanghi, and the
+            ' speed read from vel(index) is the field at the rank's position in nomiRanghi, and the
             ' two lists must keep the same order.
             For Each sel As String In nomiRanghi
                 If sel = rangoSel Then
@@ -90,15 +90,15 @@ Partial Public Class mirafen
                     datoEnt.progressive.Add("Finale", ScriviProgressiva(oC.EndStation))
                     ' Keyed by the rank name, so a rank named like another key here (for example
                     ' "Lunghezza") makes Add throw, and the catch drops the rank.
-                    datoEnt.progressive.Add(sel, Math.Round(CDbl(c(index)), 2).ToString + "Km/h")
+                    datoEnt.progressive.Add(sel, Math.Round(CDbl(vel(index)), 2).ToString + "Km/h")
                     datoEnt.progressive.Add("Lunghezza", Math.Round(lunghezza, 4).ToString + "m")
-                    datoEnt.progressive.Add("Raggio", Math.Round(oldRaggio, 4).ToString + "m")
+                    datoEnt.progressive.Add("Raggio", Math.Round(raggio, 4).ToString + "m")
 
                     datoEnt.progressive.Add("Punto Iniziale", Math.Round(oC.StartPoint.X, 3).ToString + "," + Math.Round(oC.StartPoint.Y, 3).ToString)
                     datoEnt.progressive.Add("Punto Finale", Math.Round(oC.EndPoint.X, 3).ToString + "," + Math.Round(oC.EndPoint.Y, 3).ToString)
 
                     writer.WriteLine("Rango " + sel)
-                    Dim velModello As Double = CDbl(c(index))
+                    Dim velModello As Double = CDbl(vel(index))
 
                     Dim somInsSopra As Double
                     Dim insufSopra As Double
@@ -113,7 +113,7 @@ Partial Public Class mirafen
                             varSopra = Math.Abs((sezioneIniz.AppliedCANT - sezioneFin.AppliedCANT)) * 1000
                             ' The two branches differ only here: with posIF "i" the reported
                             ' radius is the outgoing one, otherwise the incoming one.
-                            oldRaggio = oC.RadiusOut
+                            raggio = oC.RadiusOut
                             Dim sopra As Double = sezioneIniz.AppliedCANT
                             Dim r As Double = oC.RadiusIn
 
@@ -143,7 +143,7 @@ Partial Public Class mirafen
                             varSopra = Math.Abs((sezioneIniz.AppliedCANT - sezioneFin.AppliedCANT)) * 1000
 
 
-                            oldRaggio = oC.RadiusIn
+                            raggio = oC.RadiusIn
                             Dim sopra As Double = sezioneIniz.AppliedCANT
                             Dim r As Double = oC.RadiusIn
                             Dim is1 As Double = 0
@@ -169,16 +169,16 @@ Partial Public Class mirafen
                     datoEnt.progressive.Add("Variazione dell'insufficienza di sopraelevazione ΔI", Math.Round(varInsSopra, 0).ToString + "mm")
                     writer.WriteLine("       > Variazione dell'insufficienza di sopraelevazione ΔI = " + Math.Round(varInsSopra, 0).ToString + "mm")
                     ' With ΔI = 136 mm, V = 100 km/h and L = 100 m: 136/153 · 100/360 ≈ 0.247.
-                    Dim contraccolpo As Double = (varInsSopra / 153) * CDbl(c(index)) / (3.6 * lunghezza)
+                    Dim contraccolpo As Double = (varInsSopra / 153) * CDbl(vel(index)) / (3.6 * lunghezza)
                     datoEnt.progressive.Add("Contraccolpo Ψ", Math.Round(contraccolpo, 4).ToString + "m/s2")
                     writer.WriteLine("       > Contraccolpo Ψ = " + Math.Round(contraccolpo, 4).ToString + "m/s2")
 
                     ' With ΔD = 100 mm, V = 100 km/h and L = 100 m: 100·100/540000 ≈ 0.0185 rad/s.
-                    Dim rollio As Double = (varSopra * CDbl(c(index))) / (5400 * lunghezza)
+                    Dim rollio As Double = (varSopra * CDbl(vel(index))) / (5400 * lunghezza)
                     datoEnt.progressive.Add("Rollio ω", Math.Round(rollio, 4).ToString + "rad/s")
                     writer.WriteLine("       > Rollio ω = " + Math.Round(rollio, 4).ToString + "rad/s")
 
-                    Dim velocitaSollev As Double = (varSopra * CDbl(c(index))) / (3.6 * lunghezza)
+                    Dim velocitaSollev As Double = (varSopra * CDbl(vel(index))) / (3.6 * lunghezza)
                     datoEnt.progressive.Add("Velocità sollevamento", Math.Round(velocitaSollev, 0).ToString + "mm/s")
                     writer.WriteLine("       > Velocità sollevamento = " + Math.Round(velocitaSollev, 0).ToString + "mm/s")
 
@@ -191,11 +191,11 @@ Partial Public Class mirafen
 
                     ' With the same inputs, 100·100/360 ≈ 27.8 mm/s; the rank's dD/dt limit bounds
                     ' this rate through the minimum length check.
-                    Dim ratioSopra As Double = (varSopra * CDbl(c(index))) / (3.6 * lunghezza)
+                    Dim ratioSopra As Double = (varSopra * CDbl(vel(index))) / (3.6 * lunghezza)
                     datoEnt.progressive.Add("Rapporto di variazione di sopraelevazione dD/dt", Math.Round(ratioSopra, 0).ToString + "mm/s")
                     writer.WriteLine("       > Rapporto di variazione di sopraelevazione dD/dt = " + Math.Round(ratioSopra, 0).ToString + "mm/s")
 
-                    Dim ratioInsufSopra As Double = (varInsSopra * CDbl(c(index))) / (3.6 * lunghezza)
+                    Dim ratioInsufSopra As Double = (varInsSopra * CDbl(vel(index))) / (3.6 * lunghezza)
                     datoEnt.progressive.Add("Rapporto di variazione dell'insufficienza di sopraelevazione dI/dt", Math.Round(ratioInsufSopra, 0).ToString + "mm/s")
                     writer.WriteLine("       > Rapporto di variazione dell'insufficienza di sopraelevazione dI/dt = " + Math.Round(ratioInsufSopra, 0).ToString + "mm/s")
 
@@ -203,22 +203,22 @@ Partial Public Class mirafen
 
                     ' Rank limits are looked up by rank name; the absolute ramp-slope limit on the
                     ' next line has no rank key and applies to every rank.
-                    Dim pendRaccSopr_cambRampLong As Double = CDbl(leggeXML(targa, "VERIFICARANGHI", "Rapporto_variazione_sopraelevazione_ranghi", sel))
-                    Dim pendRaccSopr_Limite As Double = CDbl(leggeXML(targa, "VERIFICAFERROVIARIA", "Pendenza_max_raccordo_sopraelevazione", ""))
+                    Dim pendRaccSopr_cambRampLong As Double = CDbl(leggeXML(NE, "VERIFICARANGHI", "Rapporto_variazione_sopraelevazione_ranghi", sel))
+                    Dim pendRaccSopr_Limite As Double = CDbl(leggeXML(NE, "VERIFICAFERROVIARIA", "Pendenza_max_raccordo_sopraelevazione", ""))
                     Dim pendRaccSopr_Raccom As Double = 0
 
                     ' Speed bands for the recommended slope: up to 75 km/h reads v75, up to 100
                     ' reads v100, anything faster reads v500. So 80 km/h uses v100.
                     Select Case velModello
                         Case Is <= 75
-                            pendRaccSopr_Raccom = CDbl(leggeXML(targa, "VERIFICAFERROVIARIA", "Pendenza_max_raccordo_sopraelevazione2", "v75"))
+                            pendRaccSopr_Raccom = CDbl(leggeXML(NE, "VERIFICAFERROVIARIA", "Pendenza_max_raccordo_sopraelevazione2", "v75"))
                         Case Is <= 100
-                            pendRaccSopr_Raccom = CDbl(leggeXML(targa, "VERIFICAFERROVIARIA", "Pendenza_max_raccordo_sopraelevazione2", "v100"))
+                            pendRaccSopr_Raccom = CDbl(leggeXML(NE, "VERIFICAFERROVIARIA", "Pendenza_max_raccordo_sopraelevazione2", "v100"))
                         Case Else
-                            pendRaccSopr_Raccom = CDbl(leggeXML(targa, "VERIFICAFERROVIARIA", "Pendenza_max_raccordo_sopraelevazione2", "v500"))
+                            pendRaccSopr_Raccom = CDbl(leggeXML(NE, "VERIFICAFERROVIARIA", "Pendenza_max_raccordo_sopraelevazione2", "v500"))
                     End Select
 
-                    Dim pendRaccIn_cambRampLong As Double = CDbl(leggeXML(targa, "VERIFICARANGHI", "Rapporto_variazione_insufficienza_sopraelevazione_ranghi", sel))
+                    Dim pendRaccIn_cambRampLong As Double = CDbl(leggeXML(NE, "VERIFICARANGHI", "Rapporto_variazione_insufficienza_sopraelevazione_ranghi", sel))
 
                     datoEnt.editabili.Add("Lunghezza", lunghezza.ToString("0.0"))
 
@@ -272,7 +272,7 @@ Partial Public Class mirafen
                         IconaNodoErrore(newNode1, "STOP")
                     End If
 
-                    Dim rollRoad As Double = CDbl(leggeXML(targa, "VERIFICARANGHI", "Rollio_ranghi", sel))
+                    Dim rollRoad As Double = CDbl(leggeXML(NE, "VERIFICARANGHI", "Rollio_ranghi", sel))
                     If rollio <= rollRoad Then
                         writer.WriteLine("       > Rollio OK (minore di " + Math.Round(rollRoad, 4).ToString + "rad/s)")
                         ' Limit checks store status, value, an empty slot and the limit, which
@@ -304,11 +304,11 @@ Partial Public Class mirafen
 
                     Select Case velModello
                         Case Is <= 75
-                            valoreRacc = CDbl(leggeXML(targa, "VERIFICAFERROVIARIA", "Pendenza_max_raccordo_sopraelevazione2", "v75"))
+                            valoreRacc = CDbl(leggeXML(NE, "VERIFICAFERROVIARIA", "Pendenza_max_raccordo_sopraelevazione2", "v75"))
                         Case Is <= 100
-                            valoreRacc = CDbl(leggeXML(targa, "VERIFICAFERROVIARIA", "Pendenza_max_raccordo_sopraelevazione2", "v100"))
+                            valoreRacc = CDbl(leggeXML(NE, "VERIFICAFERROVIARIA", "Pendenza_max_raccordo_sopraelevazione2", "v100"))
                         Case Else
-                            valoreRacc = CDbl(leggeXML(targa, "VERIFICAFERROVIARIA", "Pendenza_max_raccordo_sopraelevazione2", "v500"))
+                            valoreRacc = CDbl(leggeXML(NE, "VERIFICAFERROVIARIA", "Pendenza_max_raccordo_sopraelevazione2", "v500"))
                     End Select
 
 
@@ -322,7 +322,7 @@ Partial Public Class mirafen
                         IconaNodoErrore(newNode1, "STOP")
                     End If
 
-                    Dim contraccoloImpostato As Double = CDbl(leggeXML(targa, "VERIFICARANGHI", "Contraccolpo_ranghi", sel))
+                    Dim contraccoloImpostato As Double = CDbl(leggeXML(NE, "VERIFICARANGHI", "Contraccolpo_ranghi", sel))
                     If contraccolpo <= contraccoloImpostato Then
                         writer.WriteLine("       > Contraccolpo Ψ OK (minore di " + Math.Round(contraccoloImpostato, 4).ToString + "m/s2)")
                         datoEnt.verifiche.Add("Contraccolpo", New List(Of String)({"OK", Math.Round(contraccolpo, 4).ToString + "m/s2", "", Math.Round(contraccoloImpostato, 4).ToString + "m/s2"}))

@@ -6,7 +6,6 @@ Imports Autodesk.AutoCAD.Runtime
 Imports Autodesk.AutoCAD.Geometry
 Imports Autodesk.AutoCAD.Windows
 Imports Autodesk.Gis
-Imports mirafen.DBDataManager
 Imports Autodesk.Aec.Geometry
 
 Imports System
@@ -14,7 +13,6 @@ Imports System.Collections.Generic
 Imports System.Linq
 Imports System.Resources
 Imports System.Runtime.InteropServices
-Imports VB = mirafen.VB
 
 Imports System.Windows
 Imports System.Windows.Forms
@@ -56,10 +54,10 @@ Partial Public Class mirafen
             ' datiT must hold at least four comma-separated numbers. With fewer, or with
             ' non-numeric text, the exception ends the method in the Catch, which writes it to the
             ' report.
-            Dim NomiParametri() As String = datiT.Split({","c}, StringSplitOptions.None)
+            Dim vel() As String = datiT.Split({","c}, StringSplitOptions.None)
 
-            ' Selects the project whose settings leggeXML reads below.
-            Dim ProgettoSel As String = ReadObjectXDATA("NE")
+            ' Selects the section (nuovi or esistenti) whose limits leggeXML reads below.
+            Dim NE As String = ReadObjectXDATA("NE")
 
             Dim DeltaD As Double = 0
             Dim Deltai As Double = 0
@@ -76,23 +74,23 @@ Partial Public Class mirafen
                              " Curva a raggio variabile, da progressiva " & ScriviProgressiva(oC.StartStation) & " a " & ScriviProgressiva(oC.EndStation) &
                              " [Lunghezza=" & Math.Round(lP, 4).ToString & "m, Raggio=" & Math.Round(Rad, 4).ToString &
                              "m, Variazione sopraelevazione=" & Math.Round(DeltaD, 0).ToString & "mm]")
-            writer.WriteLine("       > A = " & Math.Round(CDbl(NomiParametri(0)), 2).ToString & "Km/h")
-            writer.WriteLine("       > B = " & Math.Round(CDbl(NomiParametri(1)), 2).ToString & "Km/h")
-            writer.WriteLine("       > C = " & Math.Round(CDbl(NomiParametri(2)), 2).ToString & "Km/h")
-            writer.WriteLine("       > P = " & Math.Round(CDbl(NomiParametri(3)), 2).ToString & "Km/h")
+            writer.WriteLine("       > A = " & Math.Round(CDbl(vel(0)), 2).ToString & "Km/h")
+            writer.WriteLine("       > B = " & Math.Round(CDbl(vel(1)), 2).ToString & "Km/h")
+            writer.WriteLine("       > C = " & Math.Round(CDbl(vel(2)), 2).ToString & "Km/h")
+            writer.WriteLine("       > P = " & Math.Round(CDbl(vel(3)), 2).ToString & "Km/h")
 
             nodo1 = nodi.Add((pos + 1).ToString, (pos + 1).ToString & " - Curva a raggio variabile")
             nodo1.Tag = (pos + 1).ToString
             IconaNodo(nodo1, "OK")
 
-            Dim Sp1, Sp2 As String
-            Sp1 = "Punto Iniziale = (" & Math.Round(oC.StartPoint.X, 3).ToString & "," & Math.Round(oC.StartPoint.Y, 3).ToString & ")"
-            Sp2 = "Punto Finale = (" & Math.Round(oC.EndPoint.X, 3).ToString & "," & Math.Round(oC.EndPoint.Y, 3).ToString & ")"
-            writer.WriteLine("       > " & Sp1 & ", " & Sp2)
+            Dim stPt, endPt As String
+            stPt = "Punto Iniziale = (" & Math.Round(oC.StartPoint.X, 3).ToString & "," & Math.Round(oC.StartPoint.Y, 3).ToString & ")"
+            endPt = "Punto Finale = (" & Math.Round(oC.EndPoint.X, 3).ToString & "," & Math.Round(oC.EndPoint.Y, 3).ToString & ")"
+            writer.WriteLine("       > " & stPt & ", " & endPt)
 
 
             Dim indice As Integer = 0
-            ' indice counts every rank, not only the matching one, so NomiParametri(indice) is the
+            ' indice counts every rank, not only the matching one, so vel(indice) is the
             ' speed at the same position as the rank in nomiRanghi. The order of datiT must match
             ' the order of nomiRanghi.
             For Each nomerango In nomiRanghi
@@ -111,7 +109,7 @@ Partial Public Class mirafen
 
                     SingoloEL.progressive.Add("Iniziale", ScriviProgressiva(oC.StartStation))
                     SingoloEL.progressive.Add("Finale", ScriviProgressiva(oC.EndStation))
-                    SingoloEL.progressive.Add(nomerango, Math.Round(CDbl(NomiParametri(indice)), 2).ToString & "Km/h")
+                    SingoloEL.progressive.Add(nomerango, Math.Round(CDbl(vel(indice)), 2).ToString & "Km/h")
                     SingoloEL.progressive.Add("Lunghezza", Math.Round(lP, 4).ToString & "m")
                     SingoloEL.progressive.Add("Raggio", Math.Round(Rad, 4).ToString & "m")
                     SingoloEL.progressive.Add("Punto Iniziale", Math.Round(oC.StartPoint.X, 3).ToString & "," & Math.Round(oC.StartPoint.Y, 3).ToString)
@@ -119,7 +117,7 @@ Partial Public Class mirafen
 
                     writer.WriteLine("Rango " & nomerango)
                     'PARAMETRI CINEMATICI
-                    Dim V As Double = CDbl(NomiParametri(indice))
+                    Dim V As Double = CDbl(vel(indice))
                     ' If either end has no cant critical station within 0.1, DeltaD and Deltai
                     ' stay 0, every required length below is 0 and the length checks pass.
                     ' Both branches compute Deltai the same way, with RadiusIn at the start and
@@ -218,19 +216,19 @@ Partial Public Class mirafen
 
                     ' CDbl throws on an empty or non-numeric setting. The record is then not
                     ' stored, but the tree node and the report lines already written remain.
-                    Dim rapVarLunDD As Double = CDbl(leggeXML(ProgettoSel, "VERIFICARANGHI", "Rapporto_variazione_sopraelevazione_ranghi", nomerango))
-                    Dim pendenzaMaxSoprRacc As Double = CDbl(leggeXML(ProgettoSel, "VERIFICAFERROVIARIA", "Pendenza_max_raccordo_sopraelevazione", ""))
+                    Dim rapVarLunDD As Double = CDbl(leggeXML(NE, "VERIFICARANGHI", "Rapporto_variazione_sopraelevazione_ranghi", nomerango))
+                    Dim pendenzaMaxSoprRacc As Double = CDbl(leggeXML(NE, "VERIFICAFERROVIARIA", "Pendenza_max_raccordo_sopraelevazione", ""))
                     Dim pendenzaMaxSoprRacc2 As Double = 0
                     ' Speeds up to 75 use v75, up to 100 use v100, and anything higher uses v500.
                     ' The same choice is repeated below for pendRaccVerif2, so both give the same
                     ' value.
                     Select Case V
-                        Case <= 75 : pendenzaMaxSoprRacc2 = CDbl(leggeXML(ProgettoSel, "VERIFICAFERROVIARIA", "Pendenza_max_raccordo_sopraelevazione2", "v75"))
-                        Case <= 100 : pendenzaMaxSoprRacc2 = CDbl(leggeXML(ProgettoSel, "VERIFICAFERROVIARIA", "Pendenza_max_raccordo_sopraelevazione2", "v100"))
-                        Case Else : pendenzaMaxSoprRacc2 = CDbl(leggeXML(ProgettoSel, "VERIFICAFERROVIARIA", "Pendenza_max_raccordo_sopraelevazione2", "v500"))
+                        Case <= 75 : pendenzaMaxSoprRacc2 = CDbl(leggeXML(NE, "VERIFICAFERROVIARIA", "Pendenza_max_raccordo_sopraelevazione2", "v75"))
+                        Case <= 100 : pendenzaMaxSoprRacc2 = CDbl(leggeXML(NE, "VERIFICAFERROVIARIA", "Pendenza_max_raccordo_sopraelevazione2", "v100"))
+                        Case Else : pendenzaMaxSoprRacc2 = CDbl(leggeXML(NE, "VERIFICAFERROVIARIA", "Pendenza_max_raccordo_sopraelevazione2", "v500"))
                     End Select
 
-                    Dim RapVarInsufSop As Double = CDbl(leggeXML(ProgettoSel, "VERIFICARANGHI", "Rapporto_variazione_insufficienza_sopraelevazione_ranghi", nomerango))
+                    Dim RapVarInsufSop As Double = CDbl(leggeXML(NE, "VERIFICARANGHI", "Rapporto_variazione_insufficienza_sopraelevazione_ranghi", nomerango))
                     SingoloEL.editabili.Add("Lunghezza", lP.ToString("0.0"))
 
                     ' By operator precedence this is V * DeltaD / (3.6 * limit). Example: V = 90,
@@ -281,7 +279,7 @@ Partial Public Class mirafen
                         IconaNodoErrore(nodo1, "STOP")
                     End If
 
-                    Dim rollVerif As Double = CDbl(leggeXML(ProgettoSel, "VERIFICARANGHI", "Rollio_ranghi", nomerango))
+                    Dim rollVerif As Double = CDbl(leggeXML(NE, "VERIFICARANGHI", "Rollio_ranghi", nomerango))
                     If Rollio <= rollVerif Then
                         writer.WriteLine("       > Rollio OK (minore di " & Math.Round(rollVerif, 4).ToString & "rad/s)")
                         SingoloEL.verifiche.Add("Rollio", New List(Of String) From {"OK", Math.Round(Rollio, 4).ToString & "rad/s", "", Math.Round(rollVerif, 4).ToString & "rad/s"})
@@ -305,9 +303,9 @@ Partial Public Class mirafen
 
                     Dim pendRaccVerif2 As Double = 0
                     Select Case V
-                        Case <= 75 : pendRaccVerif2 = CDbl(leggeXML(ProgettoSel, "VERIFICAFERROVIARIA", "Pendenza_max_raccordo_sopraelevazione2", "v75"))
-                        Case <= 100 : pendRaccVerif2 = CDbl(leggeXML(ProgettoSel, "VERIFICAFERROVIARIA", "Pendenza_max_raccordo_sopraelevazione2", "v100"))
-                        Case Else : pendRaccVerif2 = CDbl(leggeXML(ProgettoSel, "VERIFICAFERROVIARIA", "Pendenza_max_raccordo_sopraelevazione2", "v500"))
+                        Case <= 75 : pendRaccVerif2 = CDbl(leggeXML(NE, "VERIFICAFERROVIARIA", "Pendenza_max_raccordo_sopraelevazione2", "v75"))
+                        Case <= 100 : pendRaccVerif2 = CDbl(leggeXML(NE, "VERIFICAFERROVIARIA", "Pendenza_max_raccordo_sopraelevazione2", "v100"))
+                        Case Else : pendRaccVerif2 = CDbl(leggeXML(NE, "VERIFICAFERROVIARIA", "Pendenza_max_raccordo_sopraelevazione2", "v500"))
                     End Select
 
                     If Pendenza <= pendRaccVerif2 Then
@@ -319,7 +317,7 @@ Partial Public Class mirafen
                         IconaNodoErrore(nodo1, "STOP")
                     End If
 
-                    Dim contVerif As Double = CDbl(leggeXML(ProgettoSel, "VERIFICARANGHI", "Contraccolpo_ranghi", nomerango))
+                    Dim contVerif As Double = CDbl(leggeXML(NE, "VERIFICARANGHI", "Contraccolpo_ranghi", nomerango))
                     If contraccolpo <= contVerif Then
                         writer.WriteLine("       > Contraccolpo Ψ OK (minore di " & Math.Round(contVerif, 4).ToString & "m/s2)")
                         SingoloEL.verifiche.Add("Contraccolpo", New List(Of String) From {"OK", Math.Round(contraccolpo, 4).ToString & "m/s2", "", Math.Round(contVerif, 4).ToString & "m/s2"})

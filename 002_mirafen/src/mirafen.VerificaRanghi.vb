@@ -38,15 +38,15 @@ Partial Public Class mirafen
                 m_Alignment = trans.GetObject(m_Alignment.ObjectId, OpenMode.ForRead)
 
                 ' per prova stampo su file: apertura del file
-                fs = System.IO.Path.GetTempPath & "Verifica_Ranghi.txt"
+                m_ReportFileName = System.IO.Path.GetTempPath & "Verifica_Ranghi.txt"
                 Dim txtfile As StreamWriter
                 Try
                     ' StreamWriter on a path overwrites the file, so each run replaces the
                     ' previous report. If the file cannot be created, the run stops before the
                     ' palette is prepared.
-                    txtfile = New StreamWriter(fs)
+                    txtfile = New StreamWriter(m_ReportFileName)
                 Catch exFile As System.Exception
-                    MsgBox("ERRORE: non riesco a creare il file di output '" & fs & "'", MsgBoxStyle.Critical, "ERRORE")
+                    MsgBox("ERRORE: non riesco a creare il file di output '" & m_ReportFileName & "'", MsgBoxStyle.Critical, "ERRORE")
                     Return
                 End Try
 
@@ -116,7 +116,7 @@ Partial Public Class mirafen
 
 
                                 ' tento di salvare nella lista dei dati nel form RAS
-                                myNode = myPalette.TreeView1.Nodes.Add("Tratta " & mySpeed.SpeedNumber.ToString)
+                                myNode = myPalette.TreeViewRisultati.Nodes.Add("Tratta " & mySpeed.SpeedNumber.ToString)
 
                                 ' creo il record
                                 myDato = New datiEnt With {
@@ -216,7 +216,7 @@ Partial Public Class mirafen
                                         ' così vanno fatte le verifiche su ciascuna tratta
                                         If trattaSel = "Tutte" Or trattaSel = "Tratta " & tr.ToString Then
                                             Dim ver = ReadObjectXDATA("Tratta" & tr.ToString)
-                                            verificaRanghiRettifilo(CInt(seg), AlignmentLine, myPalette.TreeView1.Nodes, txtfile, ver, rangoSel)
+                                            verificaRanghiRettifilo(CInt(seg), AlignmentLine, myPalette.TreeViewRisultati.Nodes, txtfile, ver, rangoSel)
                                         End If
                                     Next
 
@@ -245,7 +245,7 @@ Partial Public Class mirafen
                                     For tr% = velInit To velFin
                                         If trattaSel = "Tutte" Or trattaSel = "Tratta " & tr.ToString Then
                                             Dim ver = ReadObjectXDATA("Tratta" & tr.ToString)
-                                            verificaRanghiCurva(CInt(seg), AlignmentArc, myPalette.TreeView1.Nodes, txtfile, ver, rangoSel)
+                                            verificaRanghiCurva(CInt(seg), AlignmentArc, myPalette.TreeViewRisultati.Nodes, txtfile, ver, rangoSel)
                                         End If
                                     Next
 
@@ -305,8 +305,8 @@ Partial Public Class mirafen
                                             ' here. A spiral that is not next to any arc is not
                                             ' checked either.
                                             If Not (seg > 0 AndAlso seg < lastSeg AndAlso
-                                              CType(m_Alignment.Entities.GetEntityByOrder(seg - 1), AlignmentEntity).EntityType = AlignmentEntityType.Arc AndAlso
-                                              CType(m_Alignment.Entities.GetEntityByOrder(seg + 1), AlignmentEntity).EntityType = AlignmentEntityType.Arc) Then
+                                              m_Alignment.Entities.GetEntityByOrder(seg - 1).EntityType = AlignmentEntityType.Arc AndAlso
+                                              m_Alignment.Entities.GetEntityByOrder(seg + 1).EntityType = AlignmentEntityType.Arc) Then
 
                                                 ' If the previous entity is an arc, the spiral is
                                                 ' checked as "f", meaning it comes after the curve.
@@ -314,11 +314,11 @@ Partial Public Class mirafen
                                                 ' checked as "i". The next entity is only looked at
                                                 ' when seg < lastSeg, so the last entity is never
                                                 ' tagged "i".
-                                                If seg > 0 AndAlso (CType(m_Alignment.Entities.GetEntityByOrder(seg - 1), AlignmentEntity).EntityType) = AlignmentEntityType.Arc Then
-                                                    verificaRanghiClotoide(CInt(seg), "f", ClotoideLegacy, myPalette.TreeView1.Nodes,
+                                                If seg > 0 AndAlso (m_Alignment.Entities.GetEntityByOrder(seg - 1).EntityType) = AlignmentEntityType.Arc Then
+                                                    verificaRanghiClotoide(CInt(seg), "f", ClotoideLegacy, myPalette.TreeViewRisultati.Nodes,
                                                                            txtfile, ver, rangoSel)
-                                                ElseIf seg < lastSeg AndAlso (CType(m_Alignment.Entities.GetEntityByOrder(seg + 1), AlignmentEntity).EntityType) = AlignmentEntityType.Arc Then
-                                                    verificaRanghiClotoide(CInt(seg), "i", ClotoideLegacy, myPalette.TreeView1.Nodes,
+                                                ElseIf seg < lastSeg AndAlso (m_Alignment.Entities.GetEntityByOrder(seg + 1).EntityType) = AlignmentEntityType.Arc Then
+                                                    verificaRanghiClotoide(CInt(seg), "i", ClotoideLegacy, myPalette.TreeViewRisultati.Nodes,
                                                                            txtfile, ver, rangoSel)
                                                 End If
                                             End If
@@ -327,18 +327,18 @@ Partial Public Class mirafen
 
                                 ' caso TRANSIZIONI ORIZZONTALI'
                                 Case AlignmentEntityType.SpiralCurveSpiral, AlignmentEntityType.SpiralCurve, AlignmentEntityType.CurveSpiral
-                                    Dim AlignmentSpiral As AlignmentSCS = objEnt
+                                    Dim entitaComposta As AlignmentSCS = objEnt
                                     Dim velInit% = 0, velFin% = 0
                                     ' ciclo sulle velocità
                                     For id% = 0 To myDesignSpeeds.Count - 2      ' appunto -2
-                                        If AlignmentSpiral.StartStation >= myDesignSpeeds(id).Station And
-                                    AlignmentSpiral.StartStation <= myDesignSpeeds(id + 1).Station Then
+                                        If entitaComposta.StartStation >= myDesignSpeeds(id).Station And
+                                    entitaComposta.StartStation <= myDesignSpeeds(id + 1).Station Then
                                             ' Trovata la velocità iniziale del rettifilo
                                             velInit = myDesignSpeeds(id).SpeedNumber
                                         End If
 
-                                        If AlignmentSpiral.EndStation >= myDesignSpeeds(id).Station And
-                                    AlignmentSpiral.EndStation <= myDesignSpeeds(id + 1).Station Then
+                                        If entitaComposta.EndStation >= myDesignSpeeds(id).Station And
+                                    entitaComposta.EndStation <= myDesignSpeeds(id + 1).Station Then
                                             ' Trovata la velocità finale del rettifilo
                                             velFin = myDesignSpeeds(id).SpeedNumber
                                             Exit For
@@ -359,23 +359,23 @@ Partial Public Class mirafen
                                                 objEnt.EntityType = AlignmentEntityType.SpiralCurve Then
 
                                                 'verifico la prima clotoide quindi i
-                                                Dim alignmentSpiralTmp As AlignmentSubEntitySpiral = AlignmentSpiral.SpiralIn
+                                                Dim alignmentSpiralTmp As AlignmentSubEntitySpiral = entitaComposta.SpiralIn
                                                 verificaRanghiClotoide(CInt(seg), SubEnt, "i", alignmentSpiralTmp,
-                                                                       myPalette.TreeView1.Nodes, txtfile, ver, rangoSel)
+                                                                       myPalette.TreeViewRisultati.Nodes, txtfile, ver, rangoSel)
                                                 SubEnt += 1
                                             End If
 
-                                            verificaRanghiCurva(CInt(seg), SubEnt, AlignmentSpiral.Arc,
-                                                                myPalette.TreeView1.Nodes, txtfile, ver, rangoSel)
+                                            verificaRanghiCurva(CInt(seg), SubEnt, entitaComposta.Arc,
+                                                                myPalette.TreeViewRisultati.Nodes, txtfile, ver, rangoSel)
                                             SubEnt += 1
 
                                             If objEnt.EntityType = AlignmentEntityType.SpiralCurveSpiral Or
                                                 objEnt.EntityType = AlignmentEntityType.CurveSpiral Then
 
                                                 'verifico la seconda clotoide quindi f
-                                                Dim alignmentSpiralTmp As AlignmentSubEntitySpiral = AlignmentSpiral.SpiralOut
+                                                Dim alignmentSpiralTmp As AlignmentSubEntitySpiral = entitaComposta.SpiralOut
                                                 verificaRanghiClotoide(CInt(seg), SubEnt, "f", alignmentSpiralTmp,
-                                                                       myPalette.TreeView1.Nodes, txtfile, ver, rangoSel)
+                                                                       myPalette.TreeViewRisultati.Nodes, txtfile, ver, rangoSel)
                                             End If
                                         End If
                                     Next
@@ -385,19 +385,19 @@ Partial Public Class mirafen
                                     ' Two spiral-curve-spiral groups in a row, numbered 1 to 6.
                                     ' Spirals 1 and 3 come before an arc and are checked as "i".
                                     ' Spirals 2 and 4 come after an arc and are checked as "f".
-                                    Dim AlignmentSpiral As AlignmentSCSSCS = objEnt
+                                    Dim entitaComposta As AlignmentSCSSCS = objEnt
                                     Dim velInit% = 0, velFin% = 0
                                     ' devo cercare la clotoide all'interno emtro la tratta Arco-Clotoide-Arco
                                     ' ciclo sulle velocità
                                     For id% = 0 To myDesignSpeeds.Count - 2      ' appunto -2
-                                        If AlignmentSpiral.StartStation >= myDesignSpeeds(id).Station And
-                                                        AlignmentSpiral.StartStation <= myDesignSpeeds(id + 1).Station Then
+                                        If entitaComposta.StartStation >= myDesignSpeeds(id).Station And
+                                                        entitaComposta.StartStation <= myDesignSpeeds(id + 1).Station Then
                                             ' Trovata la velocità iniziale del rettifilo
                                             velInit = myDesignSpeeds(id).SpeedNumber
                                         End If
 
-                                        If AlignmentSpiral.EndStation >= myDesignSpeeds(id).Station And
-                                                        AlignmentSpiral.EndStation <= myDesignSpeeds(id + 1).Station Then
+                                        If entitaComposta.EndStation >= myDesignSpeeds(id).Station And
+                                                        entitaComposta.EndStation <= myDesignSpeeds(id + 1).Station Then
                                             ' Trovata la velocità finale del rettifilo
                                             velFin = myDesignSpeeds(id).SpeedNumber
                                             Exit For
@@ -412,28 +412,28 @@ Partial Public Class mirafen
                                             Dim Subent% = 1
                                             Dim ver = ReadObjectXDATA("Tratta" & tr.ToString)
 
-                                            Dim alignmentSpiral1 = AlignmentSpiral.Spiral1
-                                            verificaRanghiClotoide(CInt(seg), Subent, "i", alignmentSpiral1, myPalette.TreeView1.Nodes,
+                                            Dim alignmentSpiral1 = entitaComposta.Spiral1
+                                            verificaRanghiClotoide(CInt(seg), Subent, "i", alignmentSpiral1, myPalette.TreeViewRisultati.Nodes,
                                                                    txtfile, ver, rangoSel)
                                             Subent += 1
-                                            verificaRanghiCurva(CInt(seg), Subent, AlignmentSpiral.Arc1, myPalette.TreeView1.Nodes,
+                                            verificaRanghiCurva(CInt(seg), Subent, entitaComposta.Arc1, myPalette.TreeViewRisultati.Nodes,
                                                                 txtfile, ver, rangoSel)
                                             Subent += 1
 
-                                            Dim alignmentSpiral2 = AlignmentSpiral.Spiral2
-                                            verificaRanghiClotoide(CInt(seg), Subent, "f", alignmentSpiral2, myPalette.TreeView1.Nodes,
+                                            Dim alignmentSpiral2 = entitaComposta.Spiral2
+                                            verificaRanghiClotoide(CInt(seg), Subent, "f", alignmentSpiral2, myPalette.TreeViewRisultati.Nodes,
                                                                    txtfile, ver, rangoSel)
                                             Subent += 1
-                                            alignmentSpiral1 = AlignmentSpiral.Spiral3
-                                            verificaRanghiClotoide(CInt(seg), Subent, "i", alignmentSpiral1, myPalette.TreeView1.Nodes,
+                                            alignmentSpiral1 = entitaComposta.Spiral3
+                                            verificaRanghiClotoide(CInt(seg), Subent, "i", alignmentSpiral1, myPalette.TreeViewRisultati.Nodes,
                                                                    txtfile, ver, rangoSel)
                                             Subent += 1
 
-                                            verificaRanghiCurva(CInt(seg), Subent, AlignmentSpiral.Arc2, myPalette.TreeView1.Nodes,
+                                            verificaRanghiCurva(CInt(seg), Subent, entitaComposta.Arc2, myPalette.TreeViewRisultati.Nodes,
                                                                 txtfile, ver, rangoSel)
                                             Subent += 1
-                                            alignmentSpiral2 = AlignmentSpiral.Spiral4
-                                            verificaRanghiClotoide(CInt(seg), Subent, "f", alignmentSpiral2, myPalette.TreeView1.Nodes,
+                                            alignmentSpiral2 = entitaComposta.Spiral4
+                                            verificaRanghiClotoide(CInt(seg), Subent, "f", alignmentSpiral2, myPalette.TreeViewRisultati.Nodes,
                                                                    txtfile, ver, rangoSel)
                                         End If
                                     Next
@@ -443,18 +443,18 @@ Partial Public Class mirafen
                                     ' The middle spiral joins Arc1 and Arc2, so it is not tagged
                                     ' "i" or "f" and goes to its own check. Sub-entities are
                                     ' numbered 1 to 5.
-                                    Dim AlignmentSpiral As AlignmentSCSCS = objEnt
+                                    Dim entitaComposta As AlignmentSCSCS = objEnt
                                     Dim velInit% = 0, velFin% = 0
                                     ' ciclo sulle velocità
                                     For id% = 0 To myDesignSpeeds.Count - 2      ' appunto -2
-                                        If AlignmentSpiral.StartStation >= myDesignSpeeds(id).Station And
-                                        AlignmentSpiral.StartStation <= myDesignSpeeds(id + 1).Station Then
+                                        If entitaComposta.StartStation >= myDesignSpeeds(id).Station And
+                                        entitaComposta.StartStation <= myDesignSpeeds(id + 1).Station Then
                                             ' Trovata la velocità iniziale del rettifilo
                                             velInit = myDesignSpeeds(id).SpeedNumber
                                         End If
 
-                                        If AlignmentSpiral.EndStation >= myDesignSpeeds(id).Station And
-                                        AlignmentSpiral.EndStation <= myDesignSpeeds(id + 1).Station Then
+                                        If entitaComposta.EndStation >= myDesignSpeeds(id).Station And
+                                        entitaComposta.EndStation <= myDesignSpeeds(id + 1).Station Then
                                             ' Trovata la velocità finale del rettifilo
                                             velFin = myDesignSpeeds(id).SpeedNumber
                                             Exit For
@@ -469,26 +469,26 @@ Partial Public Class mirafen
                                             Dim ver = ReadObjectXDATA("Tratta" & tr.ToString)
                                             Dim elemento As AlignmentSubEntitySpiral
                                             Dim elementoM As AlignmentSubEntitySpiral
-                                            elemento = AlignmentSpiral.Spiral1
-                                            verificaRanghiClotoide(CInt(seg), SubEnt, "i", elemento, myPalette.TreeView1.Nodes,
+                                            elemento = entitaComposta.Spiral1
+                                            verificaRanghiClotoide(CInt(seg), SubEnt, "i", elemento, myPalette.TreeViewRisultati.Nodes,
                                                                    txtfile, ver, rangoSel)
                                             SubEnt += 1
 
-                                            verificaRanghiCurva(CInt(seg), SubEnt, AlignmentSpiral.Arc1, myPalette.TreeView1.Nodes,
+                                            verificaRanghiCurva(CInt(seg), SubEnt, entitaComposta.Arc1, myPalette.TreeViewRisultati.Nodes,
                                                                 txtfile, ver, rangoSel)
                                             SubEnt += 1
 
-                                            elementoM = AlignmentSpiral.Spiral2
-                                            verificaRanghiClotoideM(CInt(seg), SubEnt, elementoM, myPalette.TreeView1.Nodes,
+                                            elementoM = entitaComposta.Spiral2
+                                            verificaRanghiClotoideM(CInt(seg), SubEnt, elementoM, myPalette.TreeViewRisultati.Nodes,
                                                                     txtfile, ver, rangoSel)
                                             SubEnt += 1
 
-                                            verificaRanghiCurva(CInt(seg), SubEnt, AlignmentSpiral.Arc2, myPalette.TreeView1.Nodes,
+                                            verificaRanghiCurva(CInt(seg), SubEnt, entitaComposta.Arc2, myPalette.TreeViewRisultati.Nodes,
                                                                 txtfile, ver, rangoSel)
                                             SubEnt += 1
 
-                                            elemento = AlignmentSpiral.Spiral3
-                                            verificaRanghiClotoide(CInt(seg), SubEnt, "f", elemento, myPalette.TreeView1.Nodes,
+                                            elemento = entitaComposta.Spiral3
+                                            verificaRanghiClotoide(CInt(seg), SubEnt, "f", elemento, myPalette.TreeViewRisultati.Nodes,
                                                                    txtfile, ver, rangoSel)
                                             SubEnt += 1
                                         End If
@@ -501,19 +501,19 @@ Partial Public Class mirafen
                                     ' The tangent inside the group is checked like a standalone
                                     ' line, with its own sub-entity number. The spirals are
                                     ' numbered around it only when they exist.
-                                    Dim AlignmentSpiral As AlignmentSTS = Nothing
-                                    AlignmentSpiral = objEnt
+                                    Dim entitaComposta As AlignmentSTS = Nothing
+                                    entitaComposta = objEnt
 
                                     Dim velInit% = 0, velFin% = 0
                                     ' ciclo sulle velocità
                                     For id% = 0 To myDesignSpeeds.Count - 2      ' appunto -2
-                                        If AlignmentSpiral.StartStation >= myDesignSpeeds(id).Station And
-                                    AlignmentSpiral.StartStation <= myDesignSpeeds(id + 1).Station Then
+                                        If entitaComposta.StartStation >= myDesignSpeeds(id).Station And
+                                    entitaComposta.StartStation <= myDesignSpeeds(id + 1).Station Then
                                             velInit = myDesignSpeeds(id).SpeedNumber
                                         End If
 
-                                        If AlignmentSpiral.EndStation >= myDesignSpeeds(id).Station And
-                                    AlignmentSpiral.EndStation <= myDesignSpeeds(id + 1).Station Then
+                                        If entitaComposta.EndStation >= myDesignSpeeds(id).Station And
+                                    entitaComposta.EndStation <= myDesignSpeeds(id + 1).Station Then
                                             velFin = myDesignSpeeds(id).SpeedNumber
                                             Exit For
                                         End If
@@ -526,24 +526,24 @@ Partial Public Class mirafen
                                             Dim ver = ReadObjectXDATA("Tratta" & tr.ToString)
                                             Dim elemento As AlignmentSubEntitySpiral
 
-                                            If AlignmentSpiral.EntityType = AlignmentEntityType.SpiralLineSpiral Or
-                                                    AlignmentSpiral.EntityType = AlignmentEntityType.SpiralLine Then
+                                            If entitaComposta.EntityType = AlignmentEntityType.SpiralLineSpiral Or
+                                                    entitaComposta.EntityType = AlignmentEntityType.SpiralLine Then
 
-                                                elemento = AlignmentSpiral.SpiralIn
-                                                verificaRanghiClotoide(CInt(seg), SubEnt, "i", elemento, myPalette.TreeView1.Nodes,
+                                                elemento = entitaComposta.SpiralIn
+                                                verificaRanghiClotoide(CInt(seg), SubEnt, "i", elemento, myPalette.TreeViewRisultati.Nodes,
                                                                        txtfile, ver, rangoSel)
                                                 SubEnt += 1
                                             End If
 
-                                            verificaRanghiRettifilo(CInt(seg), SubEnt, AlignmentSpiral.Tangent,
-                                                                    myPalette.TreeView1.Nodes, txtfile, ver, rangoSel)
+                                            verificaRanghiRettifilo(CInt(seg), SubEnt, entitaComposta.Tangent,
+                                                                    myPalette.TreeViewRisultati.Nodes, txtfile, ver, rangoSel)
                                             SubEnt += 1
 
-                                            If AlignmentSpiral.EntityType = AlignmentEntityType.SpiralLineSpiral Or
-                                                    AlignmentSpiral.EntityType = AlignmentEntityType.LineSpiral Then
+                                            If entitaComposta.EntityType = AlignmentEntityType.SpiralLineSpiral Or
+                                                    entitaComposta.EntityType = AlignmentEntityType.LineSpiral Then
 
-                                                elemento = AlignmentSpiral.SpiralOut
-                                                verificaRanghiClotoide(CInt(seg), SubEnt, "f", elemento, myPalette.TreeView1.Nodes,
+                                                elemento = entitaComposta.SpiralOut
+                                                verificaRanghiClotoide(CInt(seg), SubEnt, "f", elemento, myPalette.TreeViewRisultati.Nodes,
                                                                        txtfile, ver, rangoSel)
                                             End If
                                         End If
@@ -560,7 +560,7 @@ Partial Public Class mirafen
                                     ' The node key and the report use seg+1, so elements are
                                     ' numbered from 1, while the index shown in the error message
                                     ' is 0-based.
-                                    myNode = myPalette.TreeView1.Nodes.Add(Convert.ToString(seg + 1),
+                                    myNode = myPalette.TreeViewRisultati.Nodes.Add(Convert.ToString(seg + 1),
                                                                                seg + 1 & " -" & str)
 
                                     Dim myItem As AlignmentCurve = objEnt
@@ -599,8 +599,7 @@ Partial Public Class mirafen
                     ' apre la finestra se è la prima volta o la seleziona se già attiva
                     FormRisultatiAnalisi_Mostra()
                 Catch ex As System.Exception
-                    Dim msg As String = "Errore di sistema - " & ex.Message
-                    MsgBox("Segmento[" & i & "] - " & msg, MsgBoxStyle.Critical, "Verifica normativa")
+                    MsgBox("Segmento[" & i & "] - Errore di sistema - " & ex.Message, MsgBoxStyle.Critical, "Verifica normativa")
                     txtfile.Close()
                     Return
                 End Try

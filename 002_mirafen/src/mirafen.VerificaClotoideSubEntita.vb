@@ -39,7 +39,7 @@ Partial Public Class mirafen
             Dim lunghSpirale As Double = oC.EndStation - oC.StartStation
             Dim Raggioiniziale As Double = oC.RadiusIn
             Dim Raggiofinale As Double = oC.RadiusOut
-            Dim strXmlFile As String = ReadObjectXDATA("NE")
+            Dim NE As String = ReadObjectXDATA("NE")
             Dim oDati As New datiEnt()
             ' Each dictionary key is added once with a fixed string. A repeated Add would throw,
             ' and the catch would report the error.
@@ -164,41 +164,41 @@ Partial Public Class mirafen
 
             writer.WriteLine("       > Pendenza del raccordo dD/dL = " & CStr(Math.Round(dPendenzaRaccordo, 0)) & "mm/m")
             ' Example: ΔD=100 mm, V=100, L=80 gives 10000/288 ≈ 34.7 mm/s.
-            Dim dvaraZ As Double = dVarSopraelevazione * Vmax / (3.6 * lunghSpirale)
-            oDati.progressive.Add("Rapporto di variazione di sopraelevazione dD/dt", CStr(Math.Round(dvaraZ, 0)) & "mm/s")
-            writer.WriteLine("       > Rapporto di variazione di sopraelevazione dD/dt = " & CStr(Math.Round(dvaraZ, 0)) & "mm/s")
+            Dim dRapVarSopraelevazione As Double = dVarSopraelevazione * Vmax / (3.6 * lunghSpirale)
+            oDati.progressive.Add("Rapporto di variazione di sopraelevazione dD/dt", CStr(Math.Round(dRapVarSopraelevazione, 0)) & "mm/s")
+            writer.WriteLine("       > Rapporto di variazione di sopraelevazione dD/dt = " & CStr(Math.Round(dRapVarSopraelevazione, 0)) & "mm/s")
 
-            Dim dvariaAlpha As Double = dVarInsufficienzaSopraelevazione * Vmax / (3.6 * lunghSpirale)
-            oDati.progressive.Add("Rapporto di variazione dell'insufficienza di sopraelevazione dI/dt", CStr(Math.Round(dvariaAlpha, 0)) & "mm/s")
-            writer.WriteLine("       > Rapporto di variazione dell'insufficienza di sopraelevazione dI/dt = " & CStr(Math.Round(dvariaAlpha, 0)) & "mm/s")
+            Dim dRapVarInsufficienza As Double = dVarInsufficienzaSopraelevazione * Vmax / (3.6 * lunghSpirale)
+            oDati.progressive.Add("Rapporto di variazione dell'insufficienza di sopraelevazione dI/dt", CStr(Math.Round(dRapVarInsufficienza, 0)) & "mm/s")
+            writer.WriteLine("       > Rapporto di variazione dell'insufficienza di sopraelevazione dI/dt = " & CStr(Math.Round(dRapVarInsufficienza, 0)) & "mm/s")
             writer.WriteLine("Verifica Normativa")
 
             Dim MaxRapVarSopraElevazione As Double = 0
             ' Exactly 200 km/h still uses the v200 limit. Every later ≤200/else choice follows the
             ' same split.
             If Vmax <= 200 Then
-                MaxRapVarSopraElevazione = leggeXML(strXmlFile, "VERIFICAFERROVIARIA", "Rapporto_variazione_sopraelevazione", "v200")
+                MaxRapVarSopraElevazione = leggeXML(NE, "VERIFICAFERROVIARIA", "Rapporto_variazione_sopraelevazione", "v200")
             Else
-                MaxRapVarSopraElevazione = leggeXML(strXmlFile, "VERIFICAFERROVIARIA", "Rapporto_variazione_sopraelevazione", "v500")
+                MaxRapVarSopraElevazione = leggeXML(NE, "VERIFICAFERROVIARIA", "Rapporto_variazione_sopraelevazione", "v500")
             End If
-            Dim MaxRampenadelRard As Double = leggeXML(strXmlFile, "VERIFICAFERROVIARIA", "Pendenza_max_raccordo_sopraelevazione", "")
+            Dim MaxPendenzaRaccordoLimite As Double = leggeXML(NE, "VERIFICAFERROVIARIA", "Pendenza_max_raccordo_sopraelevazione", "")
             Dim Pendenzadelraccordomax As Double = 0
 
             ' First match wins, so the bands are V≤75, 75<V≤100 and V>100. Reordering the cases
             ' would change which limit applies.
             Select Case Vmax
                 Case Is <= 75
-                    Pendenzadelraccordomax = leggeXML(strXmlFile, "VERIFICAFERROVIARIA", "Pendenza_max_raccordo_sopraelevazione2", "v75")
+                    Pendenzadelraccordomax = leggeXML(NE, "VERIFICAFERROVIARIA", "Pendenza_max_raccordo_sopraelevazione2", "v75")
                 Case Is <= 100
-                    Pendenzadelraccordomax = leggeXML(strXmlFile, "VERIFICAFERROVIARIA", "Pendenza_max_raccordo_sopraelevazione2", "v100")
+                    Pendenzadelraccordomax = leggeXML(NE, "VERIFICAFERROVIARIA", "Pendenza_max_raccordo_sopraelevazione2", "v100")
                 Case Else
-                    Pendenzadelraccordomax = leggeXML(strXmlFile, "VERIFICAFERROVIARIA", "Pendenza_max_raccordo_sopraelevazione2", "v500")
+                    Pendenzadelraccordomax = leggeXML(NE, "VERIFICAFERROVIARIA", "Pendenza_max_raccordo_sopraelevazione2", "v500")
             End Select
             Dim RapVarInsSopraElevazione As Double = 0
             If Vmax <= 200 Then
-                RapVarInsSopraElevazione = leggeXML(strXmlFile, "VERIFICAFERROVIARIA", "Rapporto_variazione_insufficienza_sopraelevazione", "v200")
+                RapVarInsSopraElevazione = leggeXML(NE, "VERIFICAFERROVIARIA", "Rapporto_variazione_insufficienza_sopraelevazione", "v200")
             Else
-                RapVarInsSopraElevazione = leggeXML(strXmlFile, "VERIFICAFERROVIARIA", "Rapporto_variazione_insufficienza_sopraelevazione", "v500")
+                RapVarInsSopraElevazione = leggeXML(NE, "VERIFICAFERROVIARIA", "Rapporto_variazione_insufficienza_sopraelevazione", "v500")
             End If
 
             ' The "0.0" format follows the current culture's decimal separator.
@@ -221,7 +221,7 @@ Partial Public Class mirafen
             End If
 
             ' Example: ΔD=100 mm with a limit of 2 mm/m needs at least 50 m.
-            Dim lennorma2 = dVarSopraelevazione * MaxRampenadelRard ^ -1
+            Dim lennorma2 = dVarSopraelevazione * MaxPendenzaRaccordoLimite ^ -1
             If lunghSpirale >= lennorma2 Then
                 writer.WriteLine("       > Lunghezza in funzione della pendenza del raccordo (valore limite) OK (lunghezza maggiore di " & CStr(Math.Round(lennorma2, 4)) & "m)")
                 oDati.verifiche.Add("Lunghezza in funzione della pendenza del raccordo (valore limite)", New List(Of String) From {"OK", CStr(Math.Round(lunghSpirale, 4)) + "m", CStr(Math.Round(lennorma2, 4)) + "m"})
@@ -256,9 +256,9 @@ Partial Public Class mirafen
 
             Dim MaxRollio As Double = 0
             If Vmax <= 200 Then
-                MaxRollio = leggeXML(strXmlFile, "VERIFICAFERROVIARIA", "Rollio", "v200")
+                MaxRollio = leggeXML(NE, "VERIFICAFERROVIARIA", "Rollio", "v200")
             Else
-                MaxRollio = leggeXML(strXmlFile, "VERIFICAFERROVIARIA", "Rollio", "v500")
+                MaxRollio = leggeXML(NE, "VERIFICAFERROVIARIA", "Rollio", "v500")
             End If
             If dRollio <= MaxRollio Then
                 writer.WriteLine("       > Rollio OK (minore di " & CStr(Math.Round(MaxRollio, 4)) & "rad/s)")
@@ -273,7 +273,7 @@ Partial Public Class mirafen
 
             ' The configured limit of the length check above. Math.Round(2.25, 0) prints 2, while
             ' the comparison still uses 2.25.
-            Dim MaxPendenzadelraccordo As Double = MaxRampenadelRard
+            Dim MaxPendenzadelraccordo As Double = MaxPendenzaRaccordoLimite
             If dPendenzaRaccordo <= MaxPendenzadelraccordo Then
                 writer.WriteLine("       > Pendenza del raccordo di sopraelevazione - valore limite OK (minore di " & CStr(Math.Round(MaxPendenzadelraccordo, 0)) & "mm/m)")
                 oDati.verifiche.Add("Pendenza del raccordo di sopraelevazione - valore limite", New List(Of String) From {"OK", CStr(Math.Round(dPendenzaRaccordo, 0)) + "mm/m", "", CStr(Math.Round(MaxPendenzadelraccordo, 0)) + "mm/m"})
@@ -288,11 +288,11 @@ Partial Public Class mirafen
 
             Select Case Vmax
                 Case Is <= 75
-                    Pendenzadelraccordomax2 = leggeXML(strXmlFile, "VERIFICAFERROVIARIA", "Pendenza_max_raccordo_sopraelevazione2", "v75")
+                    Pendenzadelraccordomax2 = leggeXML(NE, "VERIFICAFERROVIARIA", "Pendenza_max_raccordo_sopraelevazione2", "v75")
                 Case Is <= 100
-                    Pendenzadelraccordomax2 = leggeXML(strXmlFile, "VERIFICAFERROVIARIA", "Pendenza_max_raccordo_sopraelevazione2", "v100")
+                    Pendenzadelraccordomax2 = leggeXML(NE, "VERIFICAFERROVIARIA", "Pendenza_max_raccordo_sopraelevazione2", "v100")
                 Case Else
-                    Pendenzadelraccordomax2 = leggeXML(strXmlFile, "VERIFICAFERROVIARIA", "Pendenza_max_raccordo_sopraelevazione2", "v500")
+                    Pendenzadelraccordomax2 = leggeXML(NE, "VERIFICAFERROVIARIA", "Pendenza_max_raccordo_sopraelevazione2", "v500")
             End Select
             If dPendenzaRaccordo <= Pendenzadelraccordomax2 Then
                 writer.WriteLine("       > Pendenza del raccordo di sopraelevazione - valore raccomandato OK (minore di " & CStr(Math.Round(Pendenzadelraccordomax2, 0)) & "mm/m)")
@@ -305,9 +305,9 @@ Partial Public Class mirafen
 
             Dim MaxContraccolpo As Double = 0
             If Vmax <= 200 Then
-                MaxContraccolpo = leggeXML(strXmlFile, "VERIFICAFERROVIARIA", "Contraccolpo", "v200")
+                MaxContraccolpo = leggeXML(NE, "VERIFICAFERROVIARIA", "Contraccolpo", "v200")
             Else
-                MaxContraccolpo = leggeXML(strXmlFile, "VERIFICAFERROVIARIA", "Contraccolpo", "v500")
+                MaxContraccolpo = leggeXML(NE, "VERIFICAFERROVIARIA", "Contraccolpo", "v500")
             End If
             If dContraccolpo <= MaxContraccolpo Then
                 writer.WriteLine("       > Contraccolpo Ψ OK (minore di " & CStr(Math.Round(MaxContraccolpo, 4)) & "m/s2)")

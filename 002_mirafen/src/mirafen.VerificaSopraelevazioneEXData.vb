@@ -48,7 +48,7 @@ Partial Public Class mirafen
                 Dim elencoTracciati As ObjectIdCollection = m_doc.GetAlignmentIds
                 ' Exit Sub inside Using still disposes the transaction.
                 If elencoTracciati.Count = 0 Then
-                    MsgBox("Non è presente nessun tracciato da analizzare!", 48, "SELEZIONE TRACCIATO")
+                    MsgBox("Non è presente nessun tracciato da analizzare!", MsgBoxStyle.Exclamation, "SELEZIONE TRACCIATO")
                     Exit Sub
                 End If
 
@@ -69,12 +69,12 @@ Partial Public Class mirafen
                         Autodesk.AutoCAD.ApplicationServices.Application.ShowModalDialog(form)
 
                         If form.DialogResult <> DialogResult.OK Then
-                            MsgBox("Selezione del tracciato annullata", 48, "SELEZIONE TRACCIATO")
+                            MsgBox("Selezione del tracciato annullata", MsgBoxStyle.Exclamation, "SELEZIONE TRACCIATO")
                             Exit Sub
                         End If
 
                     Catch ex As System.Exception
-                        MsgBox("Selezione tracciato - " & ex.Message, 16, "ERRORE")
+                        MsgBox("Selezione tracciato - " & ex.Message, MsgBoxStyle.Critical, "ERRORE")
                         Exit Sub
                     End Try
 
@@ -427,19 +427,17 @@ Partial Public Class mirafen
     End Sub
 
     Public Function ScriviProgressiva(ByVal p As Double) As String
-        Dim prog As String
         'progressiva al metro e non al centimetro
-        Dim ProgressivaMetri As Double = Math.Round(p, 2) / 1000
+        Dim ProgressivaKm As Double = Math.Round(p, 2) / 1000
         ' The metres past the kilometre, rounded to the centimetre, as five digits. Example: p 2500
         ' gives "50000", then "2+500.00". p 3000 gives "3+000.00", p -50 gives "-0+050.00".
-        Dim decimale As String = Math.Abs(Math.Round(p, 2) - Math.Truncate(ProgressivaMetri) * 1000).ToString("000.00", Globalization.CultureInfo.InvariantCulture).Replace(".", "")
+        Dim decimale As String = Math.Abs(Math.Round(p, 2) - Math.Truncate(ProgressivaKm) * 1000).ToString("000.00", Globalization.CultureInfo.InvariantCulture).Replace(".", "")
 
         If p >= 0 Then
-            prog = (Convert.ToString(Math.Abs(Math.Truncate(ProgressivaMetri))) & "+" & decimale.Substring(0, 3) + "." + decimale.Substring(3, 2))
+            Return (Convert.ToString(Math.Abs(Math.Truncate(ProgressivaKm))) & "+" & decimale.Substring(0, 3) + "." + decimale.Substring(3, 2))
         Else
-            prog = ("-" & Convert.ToString(Math.Abs(Math.Truncate(ProgressivaMetri))) & "+" & decimale.Substring(0, 3) + "." + decimale.Substring(3, 2))
+            Return ("-" & Convert.ToString(Math.Abs(Math.Truncate(ProgressivaKm))) & "+" & decimale.Substring(0, 3) + "." + decimale.Substring(3, 2))
         End If
-        Return prog
     End Function
 
     Public Function FormRisultatiAnalisi_Prepara() As Boolean
@@ -475,7 +473,7 @@ Partial Public Class mirafen
             myImages.Images.Add("WARNING", GetIcon("warning.ico"))
             myImages.Images.Add("BLUE_WARNING", GetIcon("blue_warning.ico"))
             myImages.Images.Add("GREEN_WARNING", GetIcon("green_warning.ico"))
-            myPalette.TreeView1.ImageList = myImages
+            myPalette.TreeViewRisultati.ImageList = myImages
 
             m_PaletteSet_ProfileCheck.Icon = GetIcon("italia.ico")
             m_PaletteSet_ProfileCheck.Dock = DockSides.None
@@ -490,7 +488,7 @@ Partial Public Class mirafen
             m_PaletteSet_ProfileCheck.Add("Verifica Normativa", myPalette)
         Else
             ' è previamente aperto
-            myPalette.TreeView1.Nodes.Clear()
+            myPalette.TreeViewRisultati.Nodes.Clear()
         End If
         myPalette.TextBoxNomeTracciato.Text = m_Alignment.Name
 

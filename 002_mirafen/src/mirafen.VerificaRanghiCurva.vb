@@ -33,14 +33,14 @@ Partial Public Class mirafen
         Dim nodoalignment As TreeNode = Nothing
         Try
             Dim Arc_Lunghezza, Arc_Raggio, A, B, C, P, sopraelevazione As Double
-            Dim chiaveArchivio As String
+            Dim NE As String
 
             ' The length is taken as the station difference along the alignment.
             Arc_Lunghezza = oC.EndStation - oC.StartStation
             Arc_Raggio = oC.Radius
-            Dim values As String() = datiT.Split(",")
+            Dim vel As String() = datiT.Split(",")
 
-            chiaveArchivio = ReadObjectXDATA("NE")
+            NE = ReadObjectXDATA("NE")
 
             Dim Emax, Dmax, Vmin, Vmax As Double
 
@@ -62,10 +62,10 @@ Partial Public Class mirafen
 
             'Scrive i dati nella relazione
             writer.WriteLine("ID=" & pos + 1 & " Curva circolare, da progressiva " & ScriviProgressiva(oC.StartStation) & " a " & ScriviProgressiva(oC.EndStation) & " [Lunghezza=" & Math.Round(Arc_Lunghezza, 4) & "m, Raggio=" & Math.Round(oC.Radius, 4) & "m, Sopraelevazione=" & Math.Round(sopraelevazione, 0) & "mm]")
-            writer.WriteLine("       > A = " & Math.Round(CDbl(values(0)), 2) & "Km/h")
-            writer.WriteLine("       > B = " & Math.Round(CDbl(values(1)), 2) & "Km/h")
-            writer.WriteLine("       > C = " & Math.Round(CDbl(values(2)), 2) & "Km/h")
-            writer.WriteLine("       > P = " & Math.Round(CDbl(values(3)), 2) & "Km/h")
+            writer.WriteLine("       > A = " & Math.Round(CDbl(vel(0)), 2) & "Km/h")
+            writer.WriteLine("       > B = " & Math.Round(CDbl(vel(1)), 2) & "Km/h")
+            writer.WriteLine("       > C = " & Math.Round(CDbl(vel(2)), 2) & "Km/h")
+            writer.WriteLine("       > P = " & Math.Round(CDbl(vel(3)), 2) & "Km/h")
 
             nodoalignment = nodi.Add(Convert.ToString(pos + 1), Convert.ToString(pos + 1) & " - Curva circolare")
             ' The tag holds the 1-based position as text, the same value used as the node key.
@@ -95,7 +95,7 @@ Partial Public Class mirafen
 
                     ' The speed is stored under the rank name itself. Dictionary.Add throws if
                     ' that name equals one of the other keys added here.
-                    oTemp.progressive.Add(rango, Math.Round(CDbl(values(cont)), 2) & "Km/h")
+                    oTemp.progressive.Add(rango, Math.Round(CDbl(vel(cont)), 2) & "Km/h")
                     oTemp.progressive.Add("Lunghezza", Math.Round(Arc_Lunghezza, 4) & "m")
                     oTemp.progressive.Add("Raggio", Math.Round(oC.Radius, 4) & "m")
                     oTemp.progressive.Add("Punto Iniziale", Math.Round(oC.StartPoint.X, 3) & "," & Math.Round(oC.StartPoint.Y, 3))
@@ -107,13 +107,13 @@ Partial Public Class mirafen
                     'Velocità imposta
                     Dim vi, vf, Vd As Double
 
-                    vi = CDbl(values(cont))
+                    vi = CDbl(vel(cont))
                     ' The cant excess is that of the slowest trains, at the minimum speed.
                     vf = Vmin
                     Vd = vi
                     'Legge i dati di verifica
                     Dim Gamma_max As Double 'Insufficienza di sopraelevazione massima
-                    Gamma_max = CDbl(leggeXML(chiaveArchivio, "VERIFICARANGHI", "Insufficienza_sopraelevazione_ranghi", rango))
+                    Gamma_max = CDbl(leggeXML(NE, "VERIFICARANGHI", "Insufficienza_sopraelevazione_ranghi", rango))
                     writer.WriteLine("Parametri Cinematici")
                     oTemp.progressive.Add("Sopraelevazione", Math.Round(sopraelevazione, 0) & "mm")
                     writer.WriteLine("       > Sopraelevazione = " & Math.Round(sopraelevazione, 0) & "mm")
@@ -184,14 +184,14 @@ Partial Public Class mirafen
                     ' Speed bands: 70 km/h falls in the first band and 200 km/h in the second.
                     ' Only the first band has a 20 m floor.
                     If vi <= 70 Then
-                        Lunghezza_min = vi / CDbl(leggeXML(chiaveArchivio, "VERIFICAFERROVIARIA", "Lunghezza_minima_curve", ("v70")))
+                        Lunghezza_min = vi / CDbl(leggeXML(NE, "VERIFICAFERROVIARIA", "Lunghezza_minima_curve", ("v70")))
                         ' For example, vi=60 with a divisor of 4 gives 15 m, which is raised to 20
                         ' m.
                         If Lunghezza_min < 20 Then Lunghezza_min = 20
                     ElseIf vi > 70 And vi <= 200 Then
-                        Lunghezza_min = vi / CDbl(leggeXML(chiaveArchivio, "VERIFICAFERROVIARIA", "Lunghezza_minima_curve", ("v200")))
+                        Lunghezza_min = vi / CDbl(leggeXML(NE, "VERIFICAFERROVIARIA", "Lunghezza_minima_curve", ("v200")))
                     ElseIf vi > 200 Then
-                        Lunghezza_min = vi / CDbl(leggeXML(chiaveArchivio, "VERIFICAFERROVIARIA", "Lunghezza_minima_curve", ("v500")))
+                        Lunghezza_min = vi / CDbl(leggeXML(NE, "VERIFICAFERROVIARIA", "Lunghezza_minima_curve", ("v500")))
                     End If
 
                     If Arc_Lunghezza >= Lunghezza_min Then
@@ -228,7 +228,7 @@ Partial Public Class mirafen
 
                     'Accelerazione massima non compensata
                     Dim Accelerazione_max As Double
-                    Accelerazione_max = CDbl(leggeXML(chiaveArchivio, "VERIFICARANGHI", "Accelerazione_non_compensata_ranghi", rango))
+                    Accelerazione_max = CDbl(leggeXML(NE, "VERIFICARANGHI", "Accelerazione_non_compensata_ranghi", rango))
                     If Accelerazione_non_compesata <= Accelerazione_max Then
                         writer.WriteLine("       > Accelerazione massima non compensata OK (minore di " & Accelerazione_max & "m/s2)")
                         oTemp.verifiche.Add("Accelerazione massima non compensata", New List(Of String) From {"OK", Accelerazione_non_compesata & "m/s2", "", Accelerazione_max & "m/s2"})
@@ -270,7 +270,7 @@ Partial Public Class mirafen
                     ' partial entry in the list.
                     Me.m_listaDati.Add(oTemp)
                 End If
-                ' The index advances for every rank, not just the selected one, so values(cont) is
+                ' The index advances for every rank, not just the selected one, so vel(cont) is
                 ' the speed at that rank's position in nomiRanghi. The order of datiT must
                 ' therefore match nomiRanghi.
                 cont += 1

@@ -13,9 +13,9 @@ Partial Public Class mirafen
     Implements IExtensionApplication
 
     Function calcolaVmax(ByVal oC As DS.AlignmentSubEntitySpiral, ByVal speedFiancata As Double, ByVal coef As Double, ByVal DI As String, ByVal posIF As String, ByVal dati As String) As Double
-        Dim lengthVC As Double = oC.Length
-        Dim SpiralIn As Double = 0.0
-        Dim SpiralOut As Double = 0.0
+        Dim lC As Double = oC.Length
+        Dim Di1 As Double = 0.0
+        Dim Delta_i As Double = 0.0
         Dim p() As String
         ' dati needs at least four comma-separated fields or the indexing throws. Each field is
         ' converted to Double with the current culture, so a decimal comma would split a value.
@@ -28,62 +28,62 @@ Partial Public Class mirafen
             If posIF = "i" Then
                 ' Entry spiral: the CANT curve must start within 0.1 of the spiral's end. The loop
                 ' stops at the first match even if its critical stations are missing, leaving
-                ' SpiralIn and SpiralOut at 0.
+                ' Di1 and Delta_i at 0.
                 If Math.Abs(oc1.StartStation - oC.EndStation) < 0.1 Then
-                    Dim CSI As CANTCriticalStation = (From x As CANTCriticalStation In oc1.CANTCriticalStations Where x.StationType = StationType.NCStart).FirstOrDefault()
-                    Dim CSF As CANTCriticalStation = (From x As CANTCriticalStation In oc1.CANTCriticalStations Where x.StationType = StationType.BCEnd).FirstOrDefault()
+                    Dim CSI As CANTCriticalStation = (From x As CANTCriticalStation In oc1.CANTCriticalStations Where x.StationType = SuperelevationCriticalStationType.BeginFullCant).FirstOrDefault()
+                    Dim CSF As CANTCriticalStation = (From x As CANTCriticalStation In oc1.CANTCriticalStations Where x.StationType = SuperelevationCriticalStationType.EndLevelRail).FirstOrDefault()
                     If CSI IsNot Nothing And CSF IsNot Nothing Then
                         ' Scaled by 1000 like s below, so coefCant has to be in the same scaled
                         ' units.
-                        SpiralIn = (CSI.AppliedCANT - CSF.AppliedCANT) * 1000
+                        Di1 = (CSI.AppliedCANT - CSF.AppliedCANT) * 1000
                         ' One speed for both ends: the highest that keeps the cant deficiency
                         ' within coefCant on each finite radius (CSF lies at the spiral's start,
                         ' CSI at its end); e.g. s=100, coefCant=92, R=1000 gives ≈127.56.
                         Dim Vk As Double = Math.Min(Math.Sqrt((CSF.AppliedCANT * 1000 + coefCant) * (oC.RadiusIn / 11.8)), Math.Sqrt((CSI.AppliedCANT * 1000 + coefCant) * (oC.RadiusOut / 11.8)))
                         Dim R1 As Double = oC.RadiusIn
-                        Dim V1 As Double = 0.0
+                        Dim sfI As Double = 0.0
                         If Not Double.IsInfinity(R1) Then
                             Dim s As Double = CSF.AppliedCANT * 1000
-                            ' The cant deficiency at that speed. An infinite radius leaves V1 at 0.
-                            V1 = (11.8 * (Math.Pow(Vk, 2) / R1)) - s
+                            ' The cant deficiency at that speed. An infinite radius leaves sfI at 0.
+                            sfI = (11.8 * (Math.Pow(Vk, 2) / R1)) - s
                         End If
                         Dim R2 As Double = oC.RadiusOut
-                        Dim V2 As Double = 0.0
+                        Dim sfF As Double = 0.0
                         If Not Double.IsInfinity(R2) Then
                             Dim s As Double = CSI.AppliedCANT * 1000
-                            V2 = (11.8 * (Math.Pow(Vk, 2) / R2)) - s
+                            sfF = (11.8 * (Math.Pow(Vk, 2) / R2)) - s
                         End If
 
-                        ' SpiralOut is coefCant when one radius is infinite, and the change of
+                        ' Delta_i is coefCant when one radius is infinite, and the change of
                         ' deficiency between the two arcs when both are finite.
-                        SpiralOut = Math.Abs(V1 - V2)
+                        Delta_i = Math.Abs(sfI - sfF)
 
                     End If
                     Exit For
                 End If
             Else
                 ' Exit spiral: the CANT curve must end within 0.1 of the spiral's start, and its
-                ' ECEnd and ECStart stations are read.
+                ' EndFullCant and BeginLevelRail stations are read.
                 If Math.Abs(oc1.EndStation - oC.StartStation) < 0.1 Then
-                    Dim CSI As CANTCriticalStation = (From x As CANTCriticalStation In oc1.CANTCriticalStations Where x.StationType = StationType.ECEnd).FirstOrDefault()
-                    Dim CSF As CANTCriticalStation = (From x As CANTCriticalStation In oc1.CANTCriticalStations Where x.StationType = StationType.ECStart).FirstOrDefault()
+                    Dim CSI As CANTCriticalStation = (From x As CANTCriticalStation In oc1.CANTCriticalStations Where x.StationType = SuperelevationCriticalStationType.EndFullCant).FirstOrDefault()
+                    Dim CSF As CANTCriticalStation = (From x As CANTCriticalStation In oc1.CANTCriticalStations Where x.StationType = SuperelevationCriticalStationType.BeginLevelRail).FirstOrDefault()
                     If CSI IsNot Nothing And CSF IsNot Nothing Then
-                        SpiralIn = (CSI.AppliedCANT - CSF.AppliedCANT) * 1000
+                        Di1 = (CSI.AppliedCANT - CSF.AppliedCANT) * 1000
                         Dim Vk As Double = Math.Min(Math.Sqrt((CSI.AppliedCANT * 1000 + coefCant) * (oC.RadiusIn / 11.8)), Math.Sqrt((CSF.AppliedCANT * 1000 + coefCant) * (oC.RadiusOut / 11.8)))
                         Dim R1 As Double = oC.RadiusIn
-                        Dim V1 As Double = 0.0
+                        Dim sfI As Double = 0.0
                         If Not Double.IsInfinity(R1) Then
                             Dim s As Double = CSI.AppliedCANT * 1000
-                            V1 = (11.8 * (Math.Pow(Vk, 2) / R1)) - s
+                            sfI = (11.8 * (Math.Pow(Vk, 2) / R1)) - s
                         End If
                         Dim R2 As Double = oC.RadiusOut
-                        Dim V2 As Double = 0.0
+                        Dim sfF As Double = 0.0
                         If Not Double.IsInfinity(R2) Then
                             Dim s As Double = CSF.AppliedCANT * 1000
-                            V2 = (11.8 * (Math.Pow(Vk, 2) / R2)) - s
+                            sfF = (11.8 * (Math.Pow(Vk, 2) / R2)) - s
                         End If
 
-                        SpiralOut = Math.Abs(V1 - V2)
+                        Delta_i = Math.Abs(sfI - sfF)
 
                     End If
                     Exit For
@@ -91,26 +91,26 @@ Partial Public Class mirafen
             End If
         Next
 
-        Dim vSpiralOut As Double = 0
+        Dim Vx As Double = 0
         If DI = "I" Then
-            ' 3.6 turns m/s into km/h; e.g. coef=55, length 100, SpiralOut 92 gives
-            ' 55*3.6*100/92≈215.2. A SpiralOut of 0 gives infinity rather than an exception, since
+            ' 3.6 turns m/s into km/h; e.g. coef=55, length 100, Delta_i 92 gives
+            ' 55*3.6*100/92≈215.2. A Delta_i of 0 gives infinity rather than an exception, since
             ' these are Doubles.
-            vSpiralOut = coef * 3.6 * lengthVC * (1 / SpiralOut)
+            Vx = coef * 3.6 * lC * (1 / Delta_i)
         Else
-            ' Same as coef*length/SpiralIn; e.g. coef=200, length 120, SpiralIn 80 gives 300. A
-            ' negative SpiralIn gives a negative speed.
-            vSpiralOut = coef / (SpiralIn / lengthVC)
+            ' Same as coef*length/Di1; e.g. coef=200, length 120, Di1 80 gives 300. A
+            ' negative Di1 gives a negative speed.
+            Vx = coef / (Di1 / lC)
         End If
-        Return vSpiralOut
+        Return Vx
 
     End Function
 
     Function calcolaVmaxM(ByVal oC As DS.AlignmentSubEntitySpiral, ByVal speedFiancata As Double, ByVal coef As Double, ByVal DI As String, ByVal dati As String) As Double
 
-        Dim lengthVC As Double = oC.Length
-        Dim SpiralIn As Double = 0.0
-        Dim SpiralOut As Double = 0.0
+        Dim lC As Double = oC.Length
+        Dim Di1 As Double = 0.0
+        Dim Delta_i As Double = 0.0
         Dim p() As String
         p = dati.Split(",")
         Dim Ve As Double = p(0)
@@ -126,44 +126,44 @@ Partial Public Class mirafen
         ' curve listed after that one is never read and CSI stays Nothing.
         For Each oc1 As DS.CANTCurve In m_Alignment.CANTCurves
             If Math.Abs(oc1.StartStation - oC.EndStation) < 0.1 Then
-                CSF = (From x As CANTCriticalStation In oc1.CANTCriticalStations Where x.StationType = StationType.NCStart).FirstOrDefault()
+                CSF = (From x As CANTCriticalStation In oc1.CANTCriticalStations Where x.StationType = SuperelevationCriticalStationType.BeginFullCant).FirstOrDefault()
                 Exit For
             ElseIf Math.Abs(oc1.EndStation - oC.StartStation) < 0.1 Then
-                CSI = (From x As CANTCriticalStation In oc1.CANTCriticalStations Where x.StationType = StationType.ECEnd).FirstOrDefault()
+                CSI = (From x As CANTCriticalStation In oc1.CANTCriticalStations Where x.StationType = SuperelevationCriticalStationType.EndFullCant).FirstOrDefault()
             End If
         Next
 
-        ' Both stations are needed; otherwise SpiralIn and SpiralOut stay 0 and the divisions
+        ' Both stations are needed; otherwise Di1 and Delta_i stay 0 and the divisions
         ' below get a zero divisor.
         If CSI IsNot Nothing And CSF IsNot Nothing Then
-            SpiralIn = (CSI.AppliedCANT - CSF.AppliedCANT) * 1000
+            Di1 = (CSI.AppliedCANT - CSF.AppliedCANT) * 1000
             ' One speed for both arcs, the lower of their two maximum speeds.
             Dim Vk As Double = Math.Min(Math.Sqrt((CSI.AppliedCANT * 1000 + coefCant) * (oC.RadiusIn / 11.8)), Math.Sqrt((CSF.AppliedCANT * 1000 + coefCant) * (oC.RadiusOut / 11.8)))
             Dim R1 As Double = oC.RadiusIn
-            Dim V1 As Double = 0.0
+            Dim sfI As Double = 0.0
             If Not Double.IsInfinity(R1) Then
                 Dim s As Double = CSI.AppliedCANT * 1000
-                V1 = (11.8 * (Math.Pow(Vk, 2) / R1)) - s
+                sfI = (11.8 * (Math.Pow(Vk, 2) / R1)) - s
             End If
 
             Dim R2 As Double = oC.RadiusOut
-            Dim V2 As Double = 0.0
+            Dim sfF As Double = 0.0
             If Not Double.IsInfinity(R2) Then
                 Dim s As Double = CSF.AppliedCANT * 1000
-                V2 = (11.8 * (Math.Pow(Vk, 2) / R2)) - s
+                sfF = (11.8 * (Math.Pow(Vk, 2) / R2)) - s
             End If
 
-            SpiralOut = Math.Abs(V1 - V2)
+            Delta_i = Math.Abs(sfI - sfF)
         End If
 
 
-        Dim vSpiralOut As Double = 0
+        Dim Vx As Double = 0
         If DI = "I" Then
-            vSpiralOut = coef * 3.6 * lengthVC * (1 / SpiralOut)
+            Vx = coef * 3.6 * lC * (1 / Delta_i)
         Else
-            vSpiralOut = coef / (SpiralIn / lengthVC)
+            Vx = coef / (Di1 / lC)
         End If
-        Return vSpiralOut
+        Return Vx
     End Function
 
     <CommandMethod("VerificaAltimetricaFerr")>
@@ -194,7 +194,7 @@ Partial Public Class mirafen
                             Exit Sub
                         End If
                     Catch ex As System.Exception
-                        MsgBox("Selezione tracciato - " & ex.Message, 16, "ERRORE")
+                        MsgBox("Selezione tracciato - " & ex.Message, MsgBoxStyle.Critical, "ERRORE")
                         Exit Sub
                     End Try
                     ' If no name matches the combo text, m_Alignment is left on the last alignment
@@ -214,17 +214,17 @@ Partial Public Class mirafen
             End Using
 
             If m_Alignment <> Nothing Then
-                Dim tipog As String = ReadObjectXDATA("T")
+                Dim tipologia As String = ReadObjectXDATA("T")
                 Dim tipoNE As String = ReadObjectXDATA("NE")
                 Dim frmT As New FormAltimetria
                 ' Without the "T" XDATA on the alignment the check does not run.
-                If tipog <> "" Then
+                If tipologia <> "" Then
                     frmT.tema = m_tema
                     Dim Traffico As String = ReadObjectXDATA("Traffico")
                     If Traffico <> "" Then
                         frmT.cmbTraffico.SelectedItem = Traffico
                     End If
-                    frmT.txtTipo.Text = tipog
+                    frmT.txtTipo.Text = tipologia
                     If tipoNE <> "" Then
                         frmT.cmbNE.SelectedItem = tipoNE
                     End If
@@ -236,15 +236,14 @@ Partial Public Class mirafen
                         frmT.txtPrgStart.Text = Math.Round(m_Alignment.StartingStation, 2).ToString
                         frmT.txtPrgEnd.Text = Math.Round(m_Alignment.EndingStation, 2).ToString
                     End Using
-                    ' 1 is DialogResult.OK.
-                    If frmT.ShowDialog = 1 Then
+                    If frmT.ShowDialog = DialogResult.OK Then
                         ' NE is stored, and the check run, only when storing Traffico succeeded.
                         If WriteObjectXDATA("Traffico", frmT.cmbTraffico.SelectedItem) Then
                             WriteObjectXDATA("NE", frmT.cmbNE.SelectedItem)
                             ' Report type "A" hides the section and rank selectors. myPalette has
                             ' to be assigned already, as nothing here creates it.
                             myPalette.tipoReport = "A"
-                            myPalette.Label2.Visible = False
+                            myPalette.lblTratte.Visible = False
                             myPalette.ComboTratte.Visible = False
                             myPalette.lblRanghi.Visible = False
                             myPalette.ComboRanghi.Visible = False
@@ -252,12 +251,12 @@ Partial Public Class mirafen
                         End If
                     End If
                 Else
-                    MsgBox("ERRORE: tipologia tracciato e\o tratte non configurate", 16, "Verifica Altimetrica")
+                    MsgBox("ERRORE: tipologia tracciato e\o tratte non configurate", MsgBoxStyle.Critical, "Verifica Altimetrica")
                 End If
             End If
 
         Catch ex As System.Exception
-            MsgBox("ERRORE nella procedura di verifica - " & ex.Message, 16, "Verifica Altimetrica")
+            MsgBox("ERRORE nella procedura di verifica - " & ex.Message, MsgBoxStyle.Critical, "Verifica Altimetrica")
         End Try
     End Sub
 
@@ -271,12 +270,12 @@ Partial Public Class mirafen
                 ' reopened here by ObjectId before its properties are used.
                 m_Alignment = tr.GetObject(m_Alignment.ObjectId, OpenMode.ForRead)
                 ' Fixed name in the temp folder, so each run overwrites the previous report.
-                fs = Path.GetTempPath & "Verifica_Altimetrica.txt"
+                m_ReportFileName = Path.GetTempPath & "Verifica_Altimetrica.txt"
                 Dim f As StreamWriter
                 Try
-                    f = New StreamWriter(fs)
+                    f = New StreamWriter(m_ReportFileName)
                 Catch ex As System.Exception
-                    MsgBox("ERRORE: non riesco a creare il file di output '" & fs & "'", 16, "ERRORE")
+                    MsgBox("ERRORE: non riesco a creare il file di output '" & m_ReportFileName & "'", MsgBoxStyle.Critical, "ERRORE")
                     Exit Sub
                 End Try
 
@@ -291,7 +290,7 @@ Partial Public Class mirafen
                     f.WriteLine("Nome del tracciato: " & m_Alignment.Name)
                     f.WriteLine("=============================================")
                     Dim nTratte = m_Profile.Entities.Count - 1
-                    Dim Design As AlignmentDesignSpeedCollection = m_Alignment.DesignSpeeds
+                    Dim Design As DesignSpeedCollection = m_Alignment.DesignSpeeds
 
                     m_listaDati = New List(Of datiEnt)
                     Dim Tipo As String = ReadObjectXDATA("T")
@@ -303,7 +302,7 @@ Partial Public Class mirafen
                     Dim Imax As Double = ReadObjectXDATA("Imax")
                     Dim Emax As Double = ReadObjectXDATA("Emax")
                     Dim lunghTKTot As Double = m_Alignment.EndingStation - m_Alignment.StartingStation
-                    Dim mynodeTK As Windows.Forms.TreeNode = myPalette.TreeView1.Nodes.Add("Dati Tracciato")
+                    Dim mynodeTK As Windows.Forms.TreeNode = myPalette.TreeViewRisultati.Nodes.Add("Dati Tracciato")
                     Dim d0 As New mirafen.datiEnt
                     d0.progressive = New Dictionary(Of String, String)
                     d0.verifiche = New Dictionary(Of String, List(Of String))
@@ -335,7 +334,7 @@ Partial Public Class mirafen
 
 
                     Dim id As Integer = m_Profile.Entities.FirstEntity
-                    Dim apicalType As ProfileEntityType
+                    Dim tipoEntita As ProfileEntityType
                     Dim J As Integer = 0
                     ' Ids are followed through EntityAfter, with 0 as the stop marker set after
                     ' LastEntity. J is the zero-based position passed to each check.
@@ -343,27 +342,27 @@ Partial Public Class mirafen
                         ' Kept so the error message can name the entity that failed.
                         NSegment = J
                         Dim o As ProfileEntity = m_Profile.Entities.EntityAtId(id)
-                        apicalType = o.EntityType
-                        Select Case apicalType
+                        tipoEntita = o.EntityType
+                        Select Case tipoEntita
                             Case ProfileEntityType.Tangent
                                 Dim t As ProfileTangent = o
-                                verificaAltimetricaRettifilo(J, t, myPalette.TreeView1.Nodes, f, Vmax, Vmin)
+                                verificaAltimetricaRettifilo(J, t, myPalette.TreeViewRisultati.Nodes, f, Vmax, Vmin)
 
                             Case ProfileEntityType.Circular
                                 Dim t As ProfileCircular = o
-                                verificaAltimetricaCurva(J, t, myPalette.TreeView1.Nodes, f, Vmax, Vmin)
+                                verificaAltimetricaCurva(J, t, myPalette.TreeViewRisultati.Nodes, f, Vmax, Vmin)
 
                             Case ProfileEntityType.ParabolaAsymmetric
                                 Dim t As ProfileParabolaAsymmetric = o
-                                verificaAltimetricaParabola(J, t, myPalette.TreeView1.Nodes, f, Vmax, Vmin)
+                                verificaAltimetricaParabolaAsimmetrica(J, t, myPalette.TreeViewRisultati.Nodes, f, Vmax, Vmin)
 
                             Case ProfileEntityType.ParabolaSymmetric
                                 Dim t As ProfileParabolaSymmetric = o
-                                verificaAltimetricaParabola2(J, t, myPalette.TreeView1.Nodes, f, Vmax, Vmin)
+                                verificaAltimetricaParabolaSimmetrica(J, t, myPalette.TreeViewRisultati.Nodes, f, Vmax, Vmin)
 
                             Case Else
                                 ' altro elemento
-                                elementoNonSupportatoAltimetrica(J, o, myPalette.TreeView1.Nodes, f, Vmax, Vmin)
+                                elementoNonSupportatoAltimetrica(J, o, myPalette.TreeViewRisultati.Nodes, f, Vmax, Vmin)
 
                         End Select
                         If o.EntityId <> m_Profile.Entities.LastEntity Then
@@ -388,15 +387,14 @@ Partial Public Class mirafen
                     FormRisultatiAnalisi_Mostra()
 
                 Catch ex As System.Exception
-                    Dim frase As String = "Errore di sistema - " & ex.Message
-                    MsgBox("Segmento[" & NSegment & "] - " & frase, 16, "Verifica altimetrica")
+                    MsgBox("Segmento[" & NSegment & "] - Errore di sistema - " & ex.Message, MsgBoxStyle.Critical, "Verifica altimetrica")
                     f.Close()
                     Exit Sub
                 End Try
                 tr.Abort()
             End Using
         Else
-            MsgBox("Nessun Tracciato Selezionato", 16, "Verifica altimetrica")
+            MsgBox("Nessun Tracciato Selezionato", MsgBoxStyle.Critical, "Verifica altimetrica")
         End If
     End Sub
 
