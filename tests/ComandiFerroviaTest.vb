@@ -10,7 +10,7 @@ Public Class ComandiFerroviaTest
     Private ReadOnly fileSopraelevazione As Dictionary(Of String, String)
 
     Public Sub New()
-        Dim config = XDocument.Load(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "..", "..", "..", "..", "002_mirafen", "src", "bin", "Debug", "net48", "mirafen.dll.config"))
+        Dim config = XDocument.Load(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "..", "..", "..", "..", "mirafen", "src", "bin", "Debug", "net48", "mirafen.dll.config"))
         fileSopraelevazione = config.Descendants("add").Where(Function(a) a.@key.StartsWith("cantStdFile")).ToDictionary(Function(a) a.@value, Function(a) File.ReadAllText(a.@value))
     End Sub
 

@@ -25,15 +25,15 @@ Public Module Utente
         Directory.CreateDirectory(Path.GetDirectoryName(copia))
         File.Copy(sorgente, copia, True)
         ' Relative paths in the drawing (criteria files) are resolved from the drawing's folder.
-        For Each criteri In Directory.GetFiles(Path.Combine(radice, "001_VerificaNormativa", "data"), "*.xml")
-            Dim dest = Path.Combine(Path.GetTempPath(), "001_VerificaNormativa", "data")
+        For Each criteri In Directory.GetFiles(Path.Combine(radice, "VerificaNormativa", "data"), "*.xml")
+            Dim dest = Path.Combine(Path.GetTempPath(), "VerificaNormativa", "data")
             Directory.CreateDirectory(dest)
             File.Copy(criteri, Path.Combine(dest, Path.GetFileName(criteri)), True)
         Next
         SulThreadUI(Sub()
                         Civil3D.Host.Open(copia)
-                        Civil3D.Host.Load(Path.Combine(radice, "002_mirafen", "src", "bin", "Debug", "net48", "mirafen.dll"))
-                        Civil3D.Host.Load(Path.Combine(radice, "001_VerificaNormativa", "src", "bin", "Debug", "net48", "VerificaNormativa.dll"))
+                        Civil3D.Host.Load(Path.Combine(radice, "mirafen", "src", "bin", "Debug", "net48", "mirafen.dll"))
+                        Civil3D.Host.Load(Path.Combine(radice, "VerificaNormativa", "src", "bin", "Debug", "net48", "VerificaNormativa.dll"))
                     End Sub)
         Return copia
     End Function
