@@ -175,13 +175,13 @@ Partial Public Class mirafen
         m_Alignment = Nothing
         Try
             Using tr As Transaction = m_Database.TransactionManager.StartTransaction
-                Dim TkOidCol As ObjectIdCollection = m_doc.GetAlignmentIds
-                If TkOidCol.Count = 0 Then
+                Dim elencoTracciati As ObjectIdCollection = m_doc.GetAlignmentIds
+                If elencoTracciati.Count = 0 Then
                     MsgBox("Non è presente nessun tracciato da analizzare!", MsgBoxStyle.Exclamation, "SELEZIONE TRACCIATO")
                     Exit Sub
-                ElseIf TkOidCol.Count > 1 Then
+                ElseIf elencoTracciati.Count > 1 Then
                     Dim frm As New FormSelezioneTracciato
-                    For Each oid As Object In TkOidCol
+                    For Each oid As Object In elencoTracciati
                         m_Alignment = tr.GetObject(oid, OpenMode.ForRead)
                         frm.FormPopulateCombo(m_Alignment)
                     Next
@@ -199,14 +199,14 @@ Partial Public Class mirafen
                     End Try
                     ' If no name matches the combo text, m_Alignment is left on the last alignment
                     ' iterated.
-                    For Each oid As Object In TkOidCol
+                    For Each oid As Object In elencoTracciati
                         m_Alignment = tr.GetObject(oid, OpenMode.ForRead)
                         If m_Alignment.Name = frm.ComboTracciato.Text Then
                             Exit For
                         End If
                     Next
                 Else
-                    m_Alignment = tr.GetObject(TkOidCol(0), OpenMode.ForRead)
+                    m_Alignment = tr.GetObject(elencoTracciati(0), OpenMode.ForRead)
                 End If
                 ' Only reads were made, so the transaction is aborted. The Exit Sub paths above
                 ' still dispose it through the Using.

@@ -57,13 +57,12 @@ Partial Public Class mirafen
 
 				Try
 					Dim lastSegment = m_Alignment.Entities.Count - 1
-					Dim FlgttssMax = 1
 					Dim ds As DesignSpeedCollection = m_Alignment.DesignSpeeds
 					Dim tipologiaStrada As String = ReadObjectXDATA("T")
 					Dim tipoTratta As String = ReadObjectXDATA("Tratta" & numTratta)
 
 					' Both XDATA values must be non-empty, or no element is examined.
-					If FlgttssMax And tipologiaStrada <> "" And tipoTratta <> "" Then
+					If tipologiaStrada <> "" And tipoTratta <> "" Then
 						For i = 0 To lastSegment Step 1
 							n = i
 							'Proprietà comuni a tutti gli elementi di tracciato...
@@ -366,7 +365,7 @@ Partial Public Class mirafen
 				' Pairs the entering spiral with the cant curve that starts within 0.1 of the
 				' spiral's end station. Only the first match counts.
 				If Math.Abs(cantcurve.StartStation - oC.EndStation) < 0.1 Then
-					Dim SbarUk As Double
+					Dim sF As Double
 
 					Dim crs1 = cantcurve.CANTCriticalStations.Where(Function(x) x.StationType = SuperelevationCriticalStationType.BeginFullCant).FirstOrDefault
 					Dim crs2 = cantcurve.CANTCriticalStations.Where(Function(x) x.StationType = SuperelevationCriticalStationType.EndLevelRail).FirstOrDefault
@@ -381,16 +380,16 @@ Partial Public Class mirafen
 						Dim dfI = oC.RadiusIn
 						Dim sfI As Double = 0
 						If Not Double.IsInfinity(dfI) Then
-							Dim SbarK As Double = crs2.AppliedCANT * 1000
+							Dim sI As Double = crs2.AppliedCANT * 1000
 							' The cant deficiency at Vk; it stays 0 on a straight (infinite
 							' radius) end.
-							sfI = 11.8 * (Vk ^ 2 / dfI) - SbarK
+							sfI = 11.8 * (Vk ^ 2 / dfI) - sI
 						End If
 						Dim dfF = oC.RadiusOut
 						Dim sfF As Double = 0
 						If Not Double.IsInfinity(dfF) Then
-							SbarUk = crs1.AppliedCANT * 1000
-							sfF = 11.8 * (Vk ^ 2 / dfF) - SbarUk
+							sF = crs1.AppliedCANT * 1000
+							sfF = 11.8 * (Vk ^ 2 / dfF) - sF
 						End If
 						' So Delta_i is dh_max when exactly one end of the spiral is straight, the
 						' change of deficiency between the arcs when both radii are finite, and 0
@@ -403,7 +402,7 @@ Partial Public Class mirafen
 				' For an exiting spiral, the cant curve must end within 0.1 of the spiral's start
 				' station.
 				If Math.Abs(cantcurve.EndStation - oC.StartStation) < 0.1 Then
-					Dim SbarUk As Double
+					Dim sF As Double
 
 					Dim crs1 = cantcurve.CANTCriticalStations.Where(Function(x) x.StationType = SuperelevationCriticalStationType.EndFullCant).FirstOrDefault
 					Dim crs2 = cantcurve.CANTCriticalStations.Where(Function(x) x.StationType = SuperelevationCriticalStationType.BeginLevelRail).FirstOrDefault
@@ -414,14 +413,14 @@ Partial Public Class mirafen
 						Dim dfI = oC.RadiusIn
 						Dim sfI As Double = 0
 						If Not Double.IsInfinity(dfI) Then
-							Dim SbarK As Double = crs1.AppliedCANT * 1000
-							sfI = 11.8 * (Vk ^ 2 / dfI) - SbarK
+							Dim sI As Double = crs1.AppliedCANT * 1000
+							sfI = 11.8 * (Vk ^ 2 / dfI) - sI
 						End If
 						Dim dfF = oC.RadiusOut
 						Dim sfF As Double = 0
 						If Not Double.IsInfinity(dfF) Then
-							SbarUk = crs2.AppliedCANT * 1000
-							sfF = 11.8 * (Vk ^ 2 / dfF) - SbarUk
+							sF = crs2.AppliedCANT * 1000
+							sfF = 11.8 * (Vk ^ 2 / dfF) - sF
 						End If
 						Delta_i = Math.Abs(sfI - sfF)
 					End If

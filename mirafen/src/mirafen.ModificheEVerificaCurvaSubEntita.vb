@@ -217,24 +217,24 @@ Partial Public Class mirafen
             '------------------------------------
             ' VERIFICA LUNGHEZZA MINIMA CURVA
             '------------------------------------
-            Dim LmDD As Double = 0
+            Dim lunghezzaMinCurva As Double = 0
             ' The divisors come from the StandardVerifiche section chosen by NE. A zero divisor gives
             ' an infinite minimum length that always fails.
             If Vmax <= 70 Then
-                LmDD = Vmax / CDbl(leggeXML(NE, "VERIFICAFERROVIARIA", "Lunghezza_minima_curve", "v70"))
+                lunghezzaMinCurva = Vmax / CDbl(leggeXML(NE, "VERIFICAFERROVIARIA", "Lunghezza_minima_curve", "v70"))
                 ' Up to 70 km/h the minimum length never drops under 20 m.
-                If LmDD < 20 Then LmDD = 20
+                If lunghezzaMinCurva < 20 Then lunghezzaMinCurva = 20
             ElseIf Vmax > 70 And Vmax <= 200 Then
-                LmDD = Vmax / CDbl(leggeXML(NE, "VERIFICAFERROVIARIA", "Lunghezza_minima_curve", "v200"))
+                lunghezzaMinCurva = Vmax / CDbl(leggeXML(NE, "VERIFICAFERROVIARIA", "Lunghezza_minima_curve", "v200"))
             ElseIf Vmax > 200 Then
-                LmDD = Vmax / CDbl(leggeXML(NE, "VERIFICAFERROVIARIA", "Lunghezza_minima_curve", "v500"))
+                lunghezzaMinCurva = Vmax / CDbl(leggeXML(NE, "VERIFICAFERROVIARIA", "Lunghezza_minima_curve", "v500"))
             End If
-            If lunghezza >= LmDD Then
-                writer.WriteLine("       > Lunghezza MIN della curva OK (maggiore di " & LmDD & "m a " & Vmax & "Km/h)")
-                dato.verifiche.Add("Lunghezza minima della curva", New List(Of String) From {"OK", Math.Round(lunghezza, 4) & "m", Math.Round(LmDD, 4) & "m"})
+            If lunghezza >= lunghezzaMinCurva Then
+                writer.WriteLine("       > Lunghezza MIN della curva OK (maggiore di " & lunghezzaMinCurva & "m a " & Vmax & "Km/h)")
+                dato.verifiche.Add("Lunghezza minima della curva", New List(Of String) From {"OK", Math.Round(lunghezza, 4) & "m", Math.Round(lunghezzaMinCurva, 4) & "m"})
             Else
-                writer.WriteLine("       > Lunghezza MIN della curva NON verificata (minore di " & LmDD & "m a " & Vmax & "Km/h)")
-                dato.verifiche.Add("Lunghezza minima della curva", New List(Of String) From {"KO", Math.Round(lunghezza, 4) & "m", Math.Round(LmDD, 4) & "m"})
+                writer.WriteLine("       > Lunghezza MIN della curva NON verificata (minore di " & lunghezzaMinCurva & "m a " & Vmax & "Km/h)")
+                dato.verifiche.Add("Lunghezza minima della curva", New List(Of String) From {"KO", Math.Round(lunghezza, 4) & "m", Math.Round(lunghezzaMinCurva, 4) & "m"})
                 IconaNodoErrore(node, "STOP")
             End If
             '------------------------------------

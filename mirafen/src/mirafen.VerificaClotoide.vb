@@ -141,12 +141,12 @@ Partial Public Class mirafen
             writer.WriteLine("       > Pendenza del raccordo dD/dL = " & Math.Round(P, 0) & "mm/m")
             ' This is the cant change divided by the travel time Lunghezza / (Vmax / 3.6). Worked
             ' example: 80 * 100 / 360 ≈ 22 mm/s.
-            Dim TASSAV As Double = (ΔD * Vmax / (3.6 * Lunghezza))
-            datiIn.progressive.Add("Rapporto di variazione di sopraelevazione dD/dt", Math.Round(TASSAV, 0) & "mm/s")
-            writer.WriteLine("       > Rapporto di variazione di sopraelevazione dD/dt = " & Math.Round(TASSAV, 0) & "mm/s")
-            Dim TASSAI As Double = (ΔI * Vmax / (3.6 * Lunghezza))
-            datiIn.progressive.Add("Rapporto di variazione dell'insufficienza di sopraelevazione dI/dt", Math.Round(TASSAI, 0) & "mm/s")
-            writer.WriteLine("       > Rapporto di variazione dell'insufficienza di sopraelevazione dI/dt = " & Math.Round(TASSAI, 0) & "mm/s")
+            Dim dD_dt As Double = (ΔD * Vmax / (3.6 * Lunghezza))
+            datiIn.progressive.Add("Rapporto di variazione di sopraelevazione dD/dt", Math.Round(dD_dt, 0) & "mm/s")
+            writer.WriteLine("       > Rapporto di variazione di sopraelevazione dD/dt = " & Math.Round(dD_dt, 0) & "mm/s")
+            Dim dI_dt As Double = (ΔI * Vmax / (3.6 * Lunghezza))
+            datiIn.progressive.Add("Rapporto di variazione dell'insufficienza di sopraelevazione dI/dt", Math.Round(dI_dt, 0) & "mm/s")
+            writer.WriteLine("       > Rapporto di variazione dell'insufficienza di sopraelevazione dI/dt = " & Math.Round(dI_dt, 0) & "mm/s")
 
             writer.WriteLine("Verifica Normativa")
 

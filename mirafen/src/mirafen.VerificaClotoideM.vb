@@ -212,25 +212,25 @@ Partial Public Class mirafen
 
             ' The configured limit, 2.25 mm/m in the standard file. For example, ΔD=120 needs
             ' L ≥ 53.33 m.
-            Dim Ldtval As Double = (DeltaD * (pendVal) ^ -1)
-            If (lunghezza >= Ldtval) Then
-                writer.WriteLine("       > Lunghezza in funzione della pendenza del raccordo (valore limite) OK (lunghezza maggiore di " & Math.Round(Ldtval, 4) & "m)")
-                oDati.verifiche.Add("Lunghezza in funzione della pendenza del raccordo (valore limite)", New List(Of String)({"OK", Math.Round(lunghezza, 4) & "m", Math.Round(Ldtval, 4) & "m"}))
+            Dim L_min_pendenza_raccordo_limite As Double = (DeltaD * (pendVal) ^ -1)
+            If (lunghezza >= L_min_pendenza_raccordo_limite) Then
+                writer.WriteLine("       > Lunghezza in funzione della pendenza del raccordo (valore limite) OK (lunghezza maggiore di " & Math.Round(L_min_pendenza_raccordo_limite, 4) & "m)")
+                oDati.verifiche.Add("Lunghezza in funzione della pendenza del raccordo (valore limite)", New List(Of String)({"OK", Math.Round(lunghezza, 4) & "m", Math.Round(L_min_pendenza_raccordo_limite, 4) & "m"}))
             Else
-                writer.WriteLine("       > Lunghezza in funzione della pendenza del raccordo (valore limite) NON verificato (lunghezza minore di " & Math.Round(Ldtval, 4) & "m)")
-                oDati.verifiche.Add("Lunghezza in funzione della pendenza del raccordo (valore limite)", New List(Of String)({"KO", Math.Round(lunghezza, 4) & "m", Math.Round(Ldtval, 4) & "m"}))
+                writer.WriteLine("       > Lunghezza in funzione della pendenza del raccordo (valore limite) NON verificato (lunghezza minore di " & Math.Round(L_min_pendenza_raccordo_limite, 4) & "m)")
+                oDati.verifiche.Add("Lunghezza in funzione della pendenza del raccordo (valore limite)", New List(Of String)({"KO", Math.Round(lunghezza, 4) & "m", Math.Round(L_min_pendenza_raccordo_limite, 4) & "m"}))
                 IconaNodoErrore(aNodo, "STOP")
             End If
 
             ' pend2 comes from the same keys as pend3 below, so this check and the
             ' recommended-gradient check always agree.
-            Dim Ldtval2 As Double = (DeltaD * (pend2) ^ -1)
-            If (lunghezza >= Ldtval2) Then
-                writer.WriteLine("       > Lunghezza in funzione della pendenza del raccordo (valore raccomandato) OK (lunghezza maggiore di " & Math.Round(Ldtval2, 4) & "m)")
-                oDati.verifiche.Add("Lunghezza in funzione della pendenza del raccordo (valore raccomandato)", New List(Of String)({"OK", Math.Round(lunghezza, 4) & "m", Math.Round(Ldtval2, 4) & "m"}))
+            Dim L_min_pendenza_raccordo_raccomandata As Double = (DeltaD * (pend2) ^ -1)
+            If (lunghezza >= L_min_pendenza_raccordo_raccomandata) Then
+                writer.WriteLine("       > Lunghezza in funzione della pendenza del raccordo (valore raccomandato) OK (lunghezza maggiore di " & Math.Round(L_min_pendenza_raccordo_raccomandata, 4) & "m)")
+                oDati.verifiche.Add("Lunghezza in funzione della pendenza del raccordo (valore raccomandato)", New List(Of String)({"OK", Math.Round(lunghezza, 4) & "m", Math.Round(L_min_pendenza_raccordo_raccomandata, 4) & "m"}))
             Else
-                writer.WriteLine("       > Lunghezza in funzione della pendenza del raccordo (valore raccomandato) NON verificato (lunghezza minore di " & Math.Round(Ldtval2, 4) & "m)")
-                oDati.verifiche.Add("Lunghezza in funzione della pendenza del raccordo (valore raccomandato)", New List(Of String)({"KO", Math.Round(lunghezza, 4) & "m", Math.Round(Ldtval2, 4) & "m"}))
+                writer.WriteLine("       > Lunghezza in funzione della pendenza del raccordo (valore raccomandato) NON verificato (lunghezza minore di " & Math.Round(L_min_pendenza_raccordo_raccomandata, 4) & "m)")
+                oDati.verifiche.Add("Lunghezza in funzione della pendenza del raccordo (valore raccomandato)", New List(Of String)({"KO", Math.Round(lunghezza, 4) & "m", Math.Round(L_min_pendenza_raccordo_raccomandata, 4) & "m"}))
                 IconaNodoErrore(aNodo, "STOP")
             End If
 

@@ -252,24 +252,24 @@ Partial Public Class mirafen
                                 ' caso CLOTOIDE'
                                 Case AlignmentEntityType.Spiral
                                     Dim ClotoideSCS As AlignmentSCS = Nothing
-                                    Dim ClotoideLegacy As AlignmentSpiral = Nothing
+                                    Dim spirale As AlignmentSpiral = Nothing
                                     Dim velInit% = 0, velFin% = 0
                                     ' devo cercare la clotoide all'interno emtro la tratta Arco-Clotoide-Arco
                                     Try ' di solito la clotoide è separata dalla curva e quindi è una entità gestita con la versione 13 da AlignmentSpiral (no SCS)
                                         ' The assignment fails when the entity is not an
                                         ' AlignmentSpiral. Control then goes to the Catch, which
                                         ' reads the stations from the AlignmentSCS type instead.
-                                        ClotoideLegacy = objEnt
+                                        spirale = objEnt
                                         ' ciclo sulle velocità
                                         For id% = 0 To myDesignSpeeds.Count - 2      ' appunto -2
-                                            If ClotoideLegacy.StartStation >= myDesignSpeeds(id).Station And
-                                        ClotoideLegacy.StartStation <= myDesignSpeeds(id + 1).Station Then
+                                            If spirale.StartStation >= myDesignSpeeds(id).Station And
+                                        spirale.StartStation <= myDesignSpeeds(id + 1).Station Then
                                                 ' Trovata la velocità iniziale del rettifilo
                                                 velInit = myDesignSpeeds(id).SpeedNumber
                                             End If
 
-                                            If ClotoideLegacy.EndStation >= myDesignSpeeds(id).Station And
-                                        ClotoideLegacy.EndStation <= myDesignSpeeds(id + 1).Station Then
+                                            If spirale.EndStation >= myDesignSpeeds(id).Station And
+                                        spirale.EndStation <= myDesignSpeeds(id + 1).Station Then
                                                 ' Trovata la velocità finale del rettifilo
                                                 velFin = myDesignSpeeds(id).SpeedNumber
                                                 Exit For
@@ -315,10 +315,10 @@ Partial Public Class mirafen
                                                 ' when seg < lastSeg, so the last entity is never
                                                 ' tagged "i".
                                                 If seg > 0 AndAlso (m_Alignment.Entities.GetEntityByOrder(seg - 1).EntityType) = AlignmentEntityType.Arc Then
-                                                    verificaRanghiClotoide(CInt(seg), "f", ClotoideLegacy, myPalette.TreeViewRisultati.Nodes,
+                                                    verificaRanghiClotoide(CInt(seg), "f", spirale, myPalette.TreeViewRisultati.Nodes,
                                                                            txtfile, ver, rangoSel)
                                                 ElseIf seg < lastSeg AndAlso (m_Alignment.Entities.GetEntityByOrder(seg + 1).EntityType) = AlignmentEntityType.Arc Then
-                                                    verificaRanghiClotoide(CInt(seg), "i", ClotoideLegacy, myPalette.TreeViewRisultati.Nodes,
+                                                    verificaRanghiClotoide(CInt(seg), "i", spirale, myPalette.TreeViewRisultati.Nodes,
                                                                            txtfile, ver, rangoSel)
                                                 End If
                                             End If

@@ -358,12 +358,12 @@ Partial Public Class mirafen
             SecondTag = SecondTag.Replace("A", "").Replace("B", "").Replace("C", "").Replace("P", "")
 
             ' GetEntityByOrder is zero-based, while tags are one-based.
-            Dim EngEnt As Autodesk.Civil.DatabaseServices.AlignmentEntity = m_Alignment.Entities.GetEntityByOrder(CInt(FirstTag) - 1)
-            Dim EngSubEntA As AlignmentSubEntityArc = Nothing
-            Dim EngEntA As AlignmentArc = Nothing
+            Dim entita As Autodesk.Civil.DatabaseServices.AlignmentEntity = m_Alignment.Entities.GetEntityByOrder(CInt(FirstTag) - 1)
+            Dim subArco As AlignmentSubEntityArc = Nothing
+            Dim arco As AlignmentArc = Nothing
             ' If the entity is not an arc, the assignment throws and the user sees the exclamation
             ' message.
-            If SecondTag <> "" Then EngSubEntA = EngEnt.Item(CInt(SecondTag) - 1) Else EngEntA = EngEnt
+            If SecondTag <> "" Then subArco = entita.Item(CInt(SecondTag) - 1) Else arco = entita
 
 
             ' An empty or non-positive radius changes nothing and shows no message. Non-numeric
@@ -373,7 +373,7 @@ Partial Public Class mirafen
                 ' If setting the radius throws, the transaction is disposed without Commit, so
                 ' nothing is changed.
                 Using oT = Autodesk.AutoCAD.ApplicationServices.Core.Application.DocumentManager.MdiActiveDocument.Database.TransactionManager.StartTransaction
-                    If SecondTag <> "" Then EngSubEntA.Radius = CDbl(nRaggio) Else EngEntA.Radius = CDbl(nRaggio)
+                    If SecondTag <> "" Then subArco.Radius = CDbl(nRaggio) Else arco.Radius = CDbl(nRaggio)
                     oT.Commit()
                 End Using
             End If
@@ -390,7 +390,7 @@ Partial Public Class mirafen
     Public Sub modificaRaggioAltimetria(eTag As UInt32, nRaggio As String)
 
         Try
-            Dim EngEnt As Autodesk.Civil.DatabaseServices.ProfileEntity = m_Profile.Entities.EntityAtId(eTag)
+            Dim entita As Autodesk.Civil.DatabaseServices.ProfileEntity = m_Profile.Entities.EntityAtId(eTag)
 
             If nRaggio <> "" AndAlso CDbl(nRaggio) > 0 Then
                 Dim docEd = Autodesk.AutoCAD.ApplicationServices.Core.Application.DocumentManager.MdiActiveDocument.Editor
@@ -398,13 +398,13 @@ Partial Public Class mirafen
 
                     ' Entity types other than these three are left unchanged, though the
                     ' transaction still commits.
-                    If EngEnt.EntityType = ProfileEntityType.Circular Then
-                        CType(EngEnt, ProfileCircular).Radius = CDbl(nRaggio)
-                    ElseIf EngEnt.EntityType = ProfileEntityType.ParabolaAsymmetric Then
+                    If entita.EntityType = ProfileEntityType.Circular Then
+                        CType(entita, ProfileCircular).Radius = CDbl(nRaggio)
+                    ElseIf entita.EntityType = ProfileEntityType.ParabolaAsymmetric Then
                         ' K is set to the radius divided by 100. Example: 5000 gives K = 50.
-                        CType(EngEnt, ProfileParabolaAsymmetric).K = CDbl(nRaggio) / 100
-                    ElseIf EngEnt.EntityType = ProfileEntityType.ParabolaSymmetric Then
-                        CType(EngEnt, ProfileParabolaSymmetric).Radius = CDbl(nRaggio)
+                        CType(entita, ProfileParabolaAsymmetric).K = CDbl(nRaggio) / 100
+                    ElseIf entita.EntityType = ProfileEntityType.ParabolaSymmetric Then
+                        CType(entita, ProfileParabolaSymmetric).Radius = CDbl(nRaggio)
                     End If
                     oT.Commit()
                 End Using

@@ -109,8 +109,7 @@ Partial Public Class mirafen
 
                     ' The speed for this rank, in km/h, drives every kinematic value and the slope
                     ' band.
-                    Dim Cs_start As Double = CDbl(vel(index))
-                    Dim Cs_ As Double = Cs_start
+                    Dim V As Double = CDbl(vel(index))
 
                     ' A cant critical station is looked up within 0.1 of each end station. If
                     ' either lookup returns Nothing, ΔD and ΔI keep their initial 0. Every minimum
@@ -133,13 +132,13 @@ Partial Public Class mirafen
                         ' 11.8·100²/1000 − 100 = 18 mm.
                         If Not Double.IsInfinity(R_start) Then
                             Dim AppliedCANT_start As Double = CriticalStation1.AppliedCANT * 1000
-                            I_start = 11.8 * (Pow(Cs_start, 2) / R_start) - AppliedCANT_start
+                            I_start = 11.8 * (Pow(V, 2) / R_start) - AppliedCANT_start
                         End If
 
                         Dim R_ As Double = R2
                         If Not Double.IsInfinity(R_) Then
                             Dim AppliedCANT As Double = CriticalStation2.AppliedCANT * 1000
-                            I = 11.8 * (Pow(Cs_, 2) / R_) - AppliedCANT
+                            I = 11.8 * (Pow(V, 2) / R_) - AppliedCANT
                         End If
 
                         ' Both ends use the same rank speed, so ΔI reflects only the change of
@@ -156,17 +155,17 @@ Partial Public Class mirafen
                     writer.WriteLine("       > Variazione dell'insufficienza di sopraelevazione ΔI = " & Math.Round(delta_I, 0) & "mm")
 
                     '=====CONTRACCOLPO
-                    Dim contraccolpo As Double = delta_I / 153 * Cs_start / (3.6 * lungh)
+                    Dim contraccolpo As Double = delta_I / 153 * V / (3.6 * lungh)
                     dati.progressive.Add("Contraccolpo Ψ", Math.Round(contraccolpo, 4) & "m/s2")
                     writer.WriteLine("       > Contraccolpo Ψ = " & Math.Round(contraccolpo, 4) & "m/s2")
 
                     '=====ROLLIO
-                    Dim omega As Double = delta_D * Cs_start / (5400 * lungh)
+                    Dim omega As Double = delta_D * V / (5400 * lungh)
                     dati.progressive.Add("Rollio ω", Math.Round(omega, 4) & "rad/s")
                     writer.WriteLine("       > Rollio ω = " & Math.Round(omega, 4) & "rad/s")
 
                     '=====VELOCITA_SOLLEVAMENTO
-                    Dim delta_D_t As Double = delta_D * Cs_start / (3.6 * lungh)
+                    Dim delta_D_t As Double = delta_D * V / (3.6 * lungh)
                     dati.progressive.Add("Velocità sollevamento", Math.Round(delta_D_t, 0) & "mm/s")
                     writer.WriteLine("       > Velocità sollevamento = " & Math.Round(delta_D_t, 0) & "mm/s")
 
@@ -176,12 +175,12 @@ Partial Public Class mirafen
                     writer.WriteLine("       > Pendenza del raccordo dD/dL = " & Math.Round(pendenza_raccordo, 0) & "mm/m")
 
                     '=====RAPPORTO_VARIAZIONE_SOPRAELEVAZIONE
-                    Dim rapporto_variazione_sopraelevazione As Double = delta_D * Cs_start / (3.6 * lungh)
+                    Dim rapporto_variazione_sopraelevazione As Double = delta_D * V / (3.6 * lungh)
                     dati.progressive.Add("Rapporto di variazione di sopraelevazione dD/dt", Math.Round(rapporto_variazione_sopraelevazione, 0) & "mm/s")
                     writer.WriteLine("       > Rapporto di variazione di sopraelevazione dD/dt = " & Math.Round(rapporto_variazione_sopraelevazione, 0) & "mm/s")
 
                     '=====RAPPORTO_VARIAZIONE_INSUFFICIENZA_SOPRAELEVAZIONE
-                    Dim rapporto_variazione_insufficienza_sopraelevazione As Double = delta_I * Cs_start / (3.6 * lungh)
+                    Dim rapporto_variazione_insufficienza_sopraelevazione As Double = delta_I * V / (3.6 * lungh)
                     dati.progressive.Add("Rapporto di variazione dell'insufficienza di sopraelevazione dI/dt", Math.Round(rapporto_variazione_insufficienza_sopraelevazione, 0) & "mm/s")
                     writer.WriteLine("       > Rapporto di variazione dell'insufficienza di sopraelevazione dI/dt = " & Math.Round(rapporto_variazione_insufficienza_sopraelevazione, 0) & "mm/s")
 
@@ -197,7 +196,7 @@ Partial Public Class mirafen
                     ' Cases are tried in order, so 75 maps to v75, 80 or 100 to v100, and anything
                     ' faster to v500. The same bands are repeated for the recommended slope check
                     ' below, so both must stay in step.
-                    Select Case Cs_start
+                    Select Case V
                         Case Is <= 75
                             pendenza_max_raccordo_sopr2 = CDbl(leggeXML(norma, "VERIFICAFERROVIARIA", "Pendenza_max_raccordo_sopraelevazione2", "v75"))
                         Case Is <= 100
@@ -213,7 +212,7 @@ Partial Public Class mirafen
                     dati.editabili.Add("Lunghezza", lungh.ToString("0.0"))
 
                     '------------- Verifica lunghezza in funzione del rapporto di variazione della sopraelevazione
-                    Dim length_rap_var_limit As Double = Cs_start * delta_D / 3.6 * Pow(rapportovar_sopr_limite, -1)
+                    Dim length_rap_var_limit As Double = V * delta_D / 3.6 * Pow(rapportovar_sopr_limite, -1)
                     ' A length exactly equal to the minimum passes.
                     If lungh >= length_rap_var_limit Then
                         writer.WriteLine("       > Lunghezza in funzione del rapporto di variazione della sopraelevazione OK (lunghezza maggiore di " & Math.Round(length_rap_var_limit, 4) & "m)")
@@ -250,7 +249,7 @@ Partial Public Class mirafen
                     End If
 
                     '------------- Verifica lunghezza in funzione del rapporto di variazione della insufficienza della sopraelevazione
-                    Dim length_rap_var_insuff_sopr As Double = Cs_start * delta_I / 3.6 * Pow(rapportoinsuff_sopr_limite, -1)
+                    Dim length_rap_var_insuff_sopr As Double = V * delta_I / 3.6 * Pow(rapportoinsuff_sopr_limite, -1)
                     If lungh >= length_rap_var_insuff_sopr Then
                         writer.WriteLine("       > Lunghezza in funzione del rapporto di variazione dell'insufficienza di sopraelevazione OK (lunghezza maggiore di " & Math.Round(length_rap_var_insuff_sopr, 4) & "m)")
                         dati.verifiche.Add("Rapporto di variazione dell'insufficienza di sopraelevazione (lunghezza)", New List(Of String) From {"OK", Math.Round(lungh, 4) & "m", Math.Round(length_rap_var_insuff_sopr, 4) & "m"})
@@ -287,7 +286,7 @@ Partial Public Class mirafen
 
                     '=====VERIFICA PENDENZA RACCORDO raccomandato
                     Dim pendenza_raccordo_max2 As Double = 0 'pendenza del raccordo di sopraelevazione (valore raccomandato) in [mm/m]
-                    Select Case Cs_start
+                    Select Case V
                         Case Is <= 75
                             pendenza_raccordo_max2 = CDbl(leggeXML(norma, "VERIFICAFERROVIARIA", "Pendenza_max_raccordo_sopraelevazione2", "v75"))
                         Case Is <= 100
