@@ -31,7 +31,7 @@ Partial Public Class mirafen
             For Each cant As CANTCurve In m_Alignment.CANTCurves
                 'cerco se c'è una trasizione che agisce sul cant
                 If Math.Abs(cant.StartStation - oC.StartStation) < 0.1 Then
-                    Dim station = cant.CANTCriticalStations.Where(Function(x) CInt(x.StationType) = 770).FirstOrDefault
+                    Dim station = cant.CANTCriticalStations.Where(Function(x) x.StationType = Autodesk.Civil.SuperelevationCriticalStationType.BeginFullCant).FirstOrDefault
                     If station Is Nothing Then Exit For
                     Dim CantSX = station.AppliedCANT
                     Exit For

@@ -139,7 +139,7 @@ Partial Public Class mirafen
                             ' from the alignment-wide Dmax or Rmin by more than 0.1.
                             If Abs(Dmax - DmaxP) > 0.1 Or Abs(Rcalc - Rmin) > 0.1 Then
                                 For Each tronco In curve.CANTCriticalStations
-                                    If CInt(tronco.StationType) = 770 Or CInt(tronco.StationType) = 771 Then
+                                    If tronco.StationType = SuperelevationCriticalStationType.BeginFullCant Or tronco.StationType = SuperelevationCriticalStationType.EndFullCant Then
                                         ' Applied cant is scaled by the ratio of the section's
                                         ' design radius to this curve's radius, then divided by
                                         ' 1000. Example: Dmax 160, Rcalc 1000, raggio 2000 gives
