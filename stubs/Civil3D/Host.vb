@@ -146,13 +146,17 @@ Namespace Civil3D
         ''' the prompt's, whoever raised it (a command or a palette's button).
         ''' </summary>
         Friend Function Prompt(message As String) As String
-            Console.Out.Write(message)
-            Console.Out.Flush()
-            Dim line As String = Nothing
-            If interactive Then
+            ' Counted as waiting before it shows, so a line typed as soon as it shows is its own.
+            Dim waits = interactive
+            If waits Then
                 SyncLock promptLock
                     waitingPrompts += 1
                 End SyncLock
+            End If
+            Console.Out.Write(message)
+            Console.Out.Flush()
+            Dim line As String = Nothing
+            If waits Then
                 Try
                     Do Until Typed.TryTake(line, 50)
                         If Typed.IsCompleted Then Exit Do
